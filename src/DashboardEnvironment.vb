@@ -150,7 +150,7 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("SystemIconSize").Value = udIconSize.Value
         ' Images are reloaded and menus rebuilt so the new size shows at once.
         LoadImages()
-        dash.ReplaceMenus()
+        DorviRio.dash.ReplaceMenus()
     End Sub
 
     Private Sub udSecurityTimeout_ValueChanged(sender As Object, e As EventArgs) Handles udSecurityTimeout.ValueChanged

@@ -230,11 +230,11 @@ Public Class DataDump
 
         If Not String.IsNullOrEmpty(lastFile) Then
             If ShowBox.Checked Then
-                Process.Start(New System.IO.FileInfo(lastFile).DirectoryName)
+                System.Diagnostics.Process.Start(New System.IO.FileInfo(lastFile).DirectoryName)
             End If
 
             If OpenBox.Checked Then
-                Process.Start(lastFile)
+                System.Diagnostics.Process.Start(lastFile)
             End If
         End If
     End Sub

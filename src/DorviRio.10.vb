@@ -38,7 +38,7 @@ Partial Public Class DorviRio
         Dim thisSystem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         ' Nothing is fetched until the "AdministerPrintLayout" permission is granted. If it is
         ' refused, this handler shows no message of its own.
-        If Await BeltadorGlobal.DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLayout", Me) Then
+        If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLayout", Me) Then
             Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try
@@ -82,7 +82,7 @@ Partial Public Class DorviRio
     Private Async Sub AdministerPrintMappings(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim thisSystem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
-        If Await BeltadorGlobal.DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintMapping", Me) Then
+        If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintMapping", Me) Then
             Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try
@@ -112,7 +112,7 @@ Partial Public Class DorviRio
     Private Async Sub AdministerPrintLinks(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim thisSystem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
-        If Await BeltadorGlobal.DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLink", Me) Then
+        If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLink", Me) Then
             Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try

@@ -1,3 +1,4 @@
+Imports BeltadorNeighborhood
 Imports System.Data.SqlClient
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 Imports BeltadorAdministration.AdministrationManager

@@ -151,9 +151,6 @@ Partial Public Class DorviRio
             itemContext.Items.Add(strItems(i))
         Next
 
-        If systems.ContainsKey(sys) Then
-            systems.Item(sys) = itemTemp
-        End If
         tempPanel.MainMenu = itemContext
         tempPanel.ContextMenuStrip = itemContext
 

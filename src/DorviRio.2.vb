@@ -5,12 +5,12 @@ Imports System.Text
 Imports System.Threading
 Imports System.Xml
 Imports System.Xml.Serialization
-Imports DataservComponents
-Imports DataservComponents.Balloon
-Imports DataservComponents.Toasts
-Imports DataservEngine3
-Imports DataservEngine3.Global
-Imports DataservAnalytics
+Imports BeltadorComponents
+Imports BeltadorComponents.Balloon
+Imports BeltadorComponents.Toasts
+Imports BeltadorEngine3
+Imports BeltadorEngine3.Global
+Imports BeltadorAnalytics
 
 Partial Public Class DorviRio
     Inherits System.Windows.Forms.Form
@@ -50,7 +50,7 @@ Partial Public Class DorviRio
     End Sub
 
     Private Sub tagClick(sender As Object, e As EventArgs)
-        Dim dst = DirectCast((DirectCast(sender, ToolStripMenuItem).Tag), DataservNeighborhood.DataservSystem)
+        Dim dst = DirectCast((DirectCast(sender, ToolStripMenuItem).Tag), BeltadorNeighborhood.BeltadorSystem)
         Dim s As New SubTagViewer(dst)
         s.Show()
     End Sub
@@ -97,13 +97,13 @@ Partial Public Class DorviRio
         mnuParent.DropDownItems.Add(mnuTools)
     End Sub
 
-    Private Function GetConfigurationDataPath(myDataservSystem As DataservNeighborhood.DataservSystem) As String
+    Private Function GetConfigurationDataPath(myDataservSystem As BeltadorNeighborhood.BeltadorSystem) As String
         Dim strCommand = "http://" & myDataservSystem.HostToRead & ":" & myDataservSystem.ListenPort & "/GETSPECIALTAG?SPECIALTAG=CONFIGURATIONDATAPATH"
 
         'XML for response
         Const strResponseXml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
             "<xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">" &
-            "  <xs:element name=""DataServ_Response"">" &
+            "  <xs:element name=""BeltaDor_Response"">" &
             "    <xs:complexType>" &
             "      <xs:sequence>" &
             "        <xs:element name=""Response"">" &
@@ -133,12 +133,12 @@ Partial Public Class DorviRio
 
     End Function
 
-    Public Function FetchFile(sRetreivalCommand As String, Optional dsGetFile As DataSet = Nothing) As DataServFile
+    Public Function FetchFile(sRetreivalCommand As String, Optional dsGetFile As DataSet = Nothing) As BeltaDorFile
 
         'XML for response
         Const strResponseXml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
             "<xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">" &
-            "  <xs:element name=""DataServ_Response"">" &
+            "  <xs:element name=""BeltaDor_Response"">" &
             "    <xs:complexType>" &
             "      <xs:sequence>" &
             "        <xs:element name=""Response"">" &
@@ -169,19 +169,19 @@ Partial Public Class DorviRio
         Dim myReader As XmlReader = XmlReader.Create(request.GetResponse.GetResponseStream)
         dsGetFile.ReadXml(myReader)
 
-        Dim NewFile As DataServFile = DeserializeFromBase64(dsGetFile.Tables(0).Rows(0)("OBJECTDATA"))
+        Dim NewFile As BeltaDorFile = DeserializeFromBase64(dsGetFile.Tables(0).Rows(0)("OBJECTDATA"))
 
         Return NewFile
 
     End Function
 
     'get log file list, find most recent log
-    Private Function GetCurrentLogFile(dst As DataservNeighborhood.DataservSystem, path As String)
+    Private Function GetCurrentLogFile(dst As BeltadorNeighborhood.BeltadorSystem, path As String)
         Try
             Dim command As String = "http://" & dst.HostToRead & ":" & dst.ListenPort & "/GETDIRECTORYINFO?PATH=" & path
             Const strResponseXml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
                 "<xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">" &
-                "  <xs:element name=""DataServ_Response"">" &
+                "  <xs:element name=""BeltaDor_Response"">" &
                 "    <xs:complexType>" &
                 "      <xs:sequence>" &
                 "        <xs:element name=""Response"">" &
@@ -204,13 +204,13 @@ Partial Public Class DorviRio
             Dim ds As New DataSet
             ds.ReadXmlSchema(New StringReader(strResponseXml))
             ds.ReadXml(command)
-            Dim objRespDirectoryData As DataservDirectoryInfo = DeserializeFromBase64(ds.Tables(0).Rows(0)("OBJECTDATA"))
-            Dim fileinfos As DataservFileInfo() = objRespDirectoryData.GetFiles
-            Dim fileinfo = (From d As DataservFileInfo In fileinfos
+            Dim objRespDirectoryData As BeltadorDirectoryInfo = DeserializeFromBase64(ds.Tables(0).Rows(0)("OBJECTDATA"))
+            Dim fileinfos As BeltadorFileInfo() = objRespDirectoryData.GetFiles
+            Dim fileinfo = (From d As BeltadorFileInfo In fileinfos
                             Order By d.CreationTime Descending).ToArray(0)
 
             'fetch current log file
-            Dim FileToRetreive As DataServFile
+            Dim FileToRetreive As BeltaDorFile
             FileToRetreive = FetchFile("http://" & dst.HostToRead & ":" & dst.ListenPort & "/GETFILE?PATH=" & fileinfo.FullName, Nothing)
             FileToRetreive.Save(System.AppDomain.CurrentDomain.BaseDirectory & "Files\" & dst.HostName.Trim() & "_" & dst.ListenPort & "\Log\" & FileToRetreive.Name)
             Return System.AppDomain.CurrentDomain.BaseDirectory & "Files\" & dst.HostName.Trim() & "_" & dst.ListenPort & "\Log\" & FileToRetreive.Name
@@ -223,8 +223,8 @@ Partial Public Class DorviRio
         Dim sGroupName As String = ""
         sGroupName = InputBox("Enter New Group Name", "Add New Group", "New Group " & Now.ToString)
         If Not sGroupName = "" Then
-            Dim groupNew = New DataservNeighborhood.DataservSystemGroup(sGroupName)
-            DataservNeighborhood.DataservNeighborhood.GetInstance.SystemGroups.Add(groupNew)
+            Dim groupNew = New BeltadorNeighborhood.BeltadorSystemGroup(sGroupName)
+            BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.SystemGroups.Add(groupNew)
             Dim insertAtSeparatorPosition As Integer = GroupingsToolStripMenuItem.DropDownItems.IndexOf(mnuUnGrouped)
             Dim menuGroup As New ToolStripMenuItem
             menuGroup.Text = sGroupName
@@ -237,27 +237,27 @@ Partial Public Class DorviRio
             Dim seperator As New ToolStripSeparator
             GroupingsToolStripMenuItem.DropDownItems.Insert(insertAtSeparatorPosition + 1, seperator)
 
-            Dim toast As New DataservComponents.Toasts.ToastNotification(Me, "Grouping added!")
-            toast.SetType(DataservComponents.Toasts.NotificationType.Informative)
-            DataservComponents.Toasts.ToastManager.AddToast(toast)
+            Dim toast As New BeltadorComponents.Toasts.ToastNotification(Me, "Grouping added!")
+            toast.SetType(BeltadorComponents.Toasts.NotificationType.Informative)
+            BeltadorComponents.Toasts.ToastManager.AddToast(toast)
         End If
     End Sub
 
     Private Sub GroupClick(sender As Object, e As EventArgs)
-        Dim clickedgroup As DataservNeighborhood.DataservSystemGroup = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystemGroup)
+        Dim clickedgroup As BeltadorNeighborhood.BeltadorSystemGroup = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystemGroup)
         Dim frmGroup = New GroupForm()
         AddHandler frmGroup.GroupSettingsAccepted, AddressOf ChangeGroupMembership
         frmGroup.DisplayDialog(clickedgroup)
 
     End Sub
 
-    Private Sub ChangeGroupMembership(sender As Object, dsg As DataservNeighborhood.DataservSystemGroup, sMembers() As String)
+    Private Sub ChangeGroupMembership(sender As Object, dsg As BeltadorNeighborhood.BeltadorSystemGroup, sMembers() As String)
         RemoveHandler DirectCast(sender, GroupForm).GroupSettingsAccepted, AddressOf ChangeGroupMembership
         DirectCast(sender, GroupForm).Close()
 
         Dim listMembers As List(Of String) = sMembers.ToList()
 
-        For Each dst As DataservNeighborhood.DataservSystem In DataservNeighborhood.DataservNeighborhood.GetInstance.Systems
+        For Each dst As BeltadorNeighborhood.BeltadorSystem In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems
 
             If listMembers.Contains(dst.GUID) AndAlso dsg.Systems.Item(dst.Identity) Is Nothing Then
                 dsg.Systems.Add(dst)
@@ -295,7 +295,7 @@ Partial Public Class DorviRio
         'Add Dropdowns to the system item - Admin tools, open security, open document, etc ...
         AddGroupDropdowns(menuGroup)
         GroupingsToolStripMenuItem.DropDownItems.Add(menuGroup)
-        For Each s As DataservNeighborhood.DataservSystem In dsg.Systems
+        For Each s As BeltadorNeighborhood.BeltadorSystem In dsg.Systems
             Dim menu As New ToolStripMenuItem
             menu.Text = "    " & s.Display
             menu.Image = IIf(s.Online, Mod_DashboardMain.imgGreenDot, Mod_DashboardMain.imgRedDot)
@@ -308,7 +308,7 @@ Partial Public Class DorviRio
     End Sub
 
     Private Sub SystemClick(sender As Object, e As EventArgs)
-        Dim clickedSystem As DataservNeighborhood.DataservSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
+        Dim clickedSystem As BeltadorNeighborhood.BeltadorSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         Dim sOldName As String = clickedSystem.Display
         EditSystem(clickedSystem)
         If clickedSystem.Display = "Nothing" Then clickedSystem.Display = sOldName
@@ -318,7 +318,7 @@ Partial Public Class DorviRio
         Me.Cursor = Cursors.WaitCursor
         Dim nErrors = 0
         Dim nTables = 0
-        Dim StationToCache As DataservNeighborhood.DataservSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
+        Dim StationToCache As BeltadorNeighborhood.BeltadorSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         Dim TablestoCache As New DataSet
         'Get List of tables, ie. Table.xml
         Const strTableXml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
@@ -383,7 +383,7 @@ Partial Public Class DorviRio
         TablestoCache.ReadXmlSchema(New StringReader(strTableXml))
 
         'Get ds from server
-        TablestoCache.ReadDataservEngineXML("http://" & StationToCache.HostToRead & ":" & StationToCache.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
+        TablestoCache.ReadBeltadorEngineXML("http://" & StationToCache.HostToRead & ":" & StationToCache.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
 
         For Each t As DataRow In TablestoCache.Tables("Table").Rows
             Dim strTable As String = t("Name")
@@ -396,7 +396,7 @@ Partial Public Class DorviRio
                 'XML for response
                 Const strResponseXml As String = "<?xml version=""1.0"" encoding=""utf-8""?>" &
                     "<xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">" &
-                    "  <xs:element name=""DataServ_Response"">" &
+                    "  <xs:element name=""BeltaDor_Response"">" &
                     "    <xs:complexType>" &
                     "      <xs:sequence>" &
                     "        <xs:element name=""Response"">" &
@@ -418,23 +418,23 @@ Partial Public Class DorviRio
                     "</xs:schema>"
 
                 rcvbData.ReadXmlSchema(New StringReader(strResponseXml))
-                rcvbData.ReadDataservEngineXML(ResponseStr)
+                rcvbData.ReadBeltadorEngineXML(ResponseStr)
 
                 'Am taking for granted that only 1 row updates at a time and then notify changes
                 'and continue until loop completes
 
                 If rcvbData.Tables("RESPONSE").Rows(0)("ResponseStatus") = 1 Then 'success
 
-                    If rcvbData.Tables("RESPONSE").Rows(0)("ObjectClass") = "DataservEngine3.DataServFile" Then 'success
+                    If rcvbData.Tables("RESPONSE").Rows(0)("ObjectClass") = "BeltadorEngine3.BeltaDorFile" Then 'success
 
-                        Dim NewFile As DataServFile = Nothing
+                        Dim NewFile As BeltaDorFile = Nothing
                         If rcvbData.Tables("RESPONSE").Rows(0)("ObjectCompressed") Then
                             NewFile = DeserializeCompressedObjectFromBase64(rcvbData.Tables("RESPONSE").Rows(0)("ObjectData"))
                         Else
                             NewFile = DeserializeFromBase64(rcvbData.Tables("RESPONSE").Rows(0)("ObjectData"))
                         End If
 
-                        NewFile.Save(DataservNeighborhood.DataservNeighborhood.GetInstance.BasePath & StationToCache.HostName & "_" & StationToCache.ListenPort & "\" & strTable & ".xml")
+                        NewFile.Save(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.BasePath & StationToCache.HostName & "_" & StationToCache.ListenPort & "\" & strTable & ".xml")
                         nTables += 1
                     Else
                         MsgBox(rcvbData.Tables("RESPONSE").Rows(0)("ObjectClass"))
@@ -455,7 +455,7 @@ Partial Public Class DorviRio
 
     Private Sub GetDataDump(sender As Object, e As EventArgs)
         Analytics.Instance.Event("Data Dump")
-        Dim StationToCache As DataservNeighborhood.DataservSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
+        Dim StationToCache As BeltadorNeighborhood.BeltadorSystem = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         Dim newForm As New DataDump
         newForm.MdiParent = Me
         newForm.DisplayForm(StationToCache)

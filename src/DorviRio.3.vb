@@ -71,7 +71,7 @@ Partial Public Class DorviRio
             End Try
             dock.isSelected = False
             dock.BeginInvoke(
-                New Invoke(
+                New MethodInvoker(
                     Sub()
                         dock.MainMenu.Items.RemoveByKey(dock.MainMenu.Items.IndexOfKey("Backup"))
                     End Sub
@@ -95,7 +95,7 @@ Partial Public Class DorviRio
                 Next
                 Task.WaitAll(tasks.ToArray)
                 BeginInvoke(
-                    New Invoke(
+                    New MethodInvoker(
                         Sub()
                             Dim ToastNotification As New ToastNotification(Me, "Backups Completed!")
                             ToastManager.AddToast(ToastNotification)
@@ -233,7 +233,7 @@ Partial Public Class DorviRio
         MsgBox("Handle System Edit")
     End Sub
 
-    Private Sub DorviRio_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub DorviRio_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             e.Cancel = True
             For Each Item As MenuItem In myShowHideMenu.MenuItems
@@ -246,7 +246,6 @@ Partial Public Class DorviRio
         End If
     End Sub
 
-    Private systems As Dictionary(Of BeltadorSystem, ToolStripMenuItem)
 
     Private Sub AddUnGroupedSystemMenu(sys As BeltadorSystem)
         Dim tmenu As ToolStripMenuItem
@@ -366,7 +365,7 @@ Partial Public Class DorviRio
     End Sub
 
     Public Sub ReplaceMenus()
-        For Each dock In DockPanel.Controls
+        For Each dock As Control In DockPanel.Controls
             Dim system = CType(dock, SystemDockPanel).system
             Dim menu As New ContextMenuStrip
             Dim mnu As New ToolStripMenuItem("temp")
@@ -399,6 +398,17 @@ Partial Public Class DorviRio
             ToastNotification.SetType(NotificationType.Informative)
             ToastManager.AddToast(ToastNotification)
         Next
+    End Sub
+
+    Private Sub ClearRemoteCache(sys As BeltadorSystem)
+        Analytics.Instance.[Event]("Delete Cache")
+        Dim di As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory & "Files\" & sys.HostName.Trim() & "_" & sys.ListenPort)
+        If di.Exists Then
+            di.Delete(True)
+        End If
+        Dim ToastNotification As New ToastNotification(Me, "Cache deleted!")
+        ToastNotification.SetType(NotificationType.Informative)
+        ToastManager.AddToast(ToastNotification)
     End Sub
 
     Private Sub LoadConfigurationFileToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LoadConfigurationFileToolStripMenuItem.Click

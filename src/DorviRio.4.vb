@@ -1,6 +1,6 @@
-Imports DataservAnalytics
-Imports DataservAutoDiscovery
-Imports DataservNeighborhood
+Imports BeltadorAnalytics
+Imports BeltadorAutoDiscovery
+Imports BeltadorNeighborhood
 
 Partial Public Class DorviRio
 
@@ -12,7 +12,7 @@ Partial Public Class DorviRio
         Dim bl As BeaconLocation = probe.SelectBeacon
         ' Nothing means the probe window was closed or found no beacon.
         If bl IsNot Nothing Then
-            Dim dsys As New DataservSystem
+            Dim dsys As New BeltadorSystem
             dsys.Display = bl.Data
             dsys.SerialNumber = bl.Data
             dsys.HostName = ""
@@ -21,7 +21,7 @@ Partial Public Class DorviRio
             dsys.SystemType = "Refrigerant Charger"
             With dsys
                 .GUID = Guid.NewGuid().ToString
-                .Generation = DataservSystem.SystemGeneration.Dataserv_ThreeZero
+                .Generation = BeltadorSystem.SystemGeneration.Beltador_ThreeZero
             End With
             ' Nothing is added unless EditSystem returns True, so cancelling the edit leaves the
             ' dashboard unchanged.
@@ -32,16 +32,16 @@ Partial Public Class DorviRio
                 AddSystemPanel(dsys)
                 ' CheckTablesDone runs on every later property change of this system.
                 AddHandler dsys.PropertyChanged, AddressOf CheckTablesDone
-                Dim toast As New DataservComponents.Toasts.ToastNotification(Me, "System added!")
-                toast.SetType(DataservComponents.Toasts.NotificationType.Informative)
-                DataservComponents.Toasts.ToastManager.AddToast(toast)
+                Dim toast As New BeltadorComponents.Toasts.ToastNotification(Me, "System added!")
+                toast.SetType(BeltadorComponents.Toasts.NotificationType.Informative)
+                BeltadorComponents.Toasts.ToastManager.AddToast(toast)
             End If
         Else
             MsgBox("Autodiscover was exited or not able to locate any systems on the current network.")
         End If
     End Sub
 
-    Private Sub DorviRio_Resize(sender As Object, e As EventArgs)
+    Private Sub DorviRio_Resize(sender As Object, e As EventArgs) Handles Me.Resize
 
 #Region "Center Panel Resize"
         If Not CenterPanel Is Nothing Then
@@ -55,7 +55,7 @@ Partial Public Class DorviRio
 #End Region
     End Sub
 
-    Private Sub DorviRio_MdiChildActivate(sender As Object, e As EventArgs)
+    Private Sub DorviRio_MdiChildActivate(sender As Object, e As EventArgs) Handles Me.MdiChildActivate
         ' The last child is still in MdiChildren while it closes, so a single child that is
         ' disposing counts as no children.
         CenterPanel.Visible = (CenterPanel.SelectedDock IsNot Nothing) AndAlso 'Only show this Center Panel

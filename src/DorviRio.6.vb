@@ -278,6 +278,10 @@ Partial Public Class DorviRio
         DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem).WorkingOffline = True
     End Sub
 
+    Private Sub ShowSystemVersion(sys As BeltadorSystem)
+        MsgBox("System version: " & sys.AssemblyVersion, MsgBoxStyle.Information, sys.Display)
+    End Sub
+
 #End Region
 
 #End Region

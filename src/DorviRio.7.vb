@@ -1,54 +1,54 @@
 #Region "Imports"
-Imports DataservEngine3
-Imports DataservEngine3.Global
+Imports BeltadorEngine3
+Imports BeltadorEngine3.Global
 Imports System.IO
 Imports System.Xml
 Imports System.Text
 Imports System.Drawing
-Imports DataservNotification
+Imports BeltadorNotification
 Imports System.ComponentModel
 Imports System.Windows.Forms
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
 Imports System.Drawing.Imaging
-Imports DataservEngine3.Components
-Imports DataservEngine3.Components.PLC
-Imports DataservEngine3.Components.Cycle
-Imports DataservEngine3.Components.HMI
-Imports DataservEngine3.Components.Tags
-Imports DataservEngine3.Components.Security
-Imports DataservEngine3.Components.AutoDiscovery
-Imports DataservEngine3.Components.Configuration
+Imports BeltadorEngine3.Components
+Imports BeltadorEngine3.Components.PLC
+Imports BeltadorEngine3.Components.Cycle
+Imports BeltadorEngine3.Components.HMI
+Imports BeltadorEngine3.Components.Tags
+Imports BeltadorEngine3.Components.Security
+Imports BeltadorEngine3.Components.AutoDiscovery
+Imports BeltadorEngine3.Components.Configuration
 Imports System.Runtime.Serialization.Formatters
-Imports DataservEngine3.Components.Neighborhood
-Imports DataservEngine3.Components.Environment
+Imports BeltadorEngine3.Components.Neighborhood
+Imports BeltadorEngine3.Components.Environment
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.IO.Compression
-Imports DataservEngine3.Components.Notification
-Imports DataservEngine3.Components.Analytics
-Imports DataservEngine3.Components.Communications.Items
-Imports DataservEngine3.Components.Graphics
-Imports DataservEngine3.Components.Controls
-Imports DataservEngine3.Components.Communications
-Imports DataservEngine3.Components.Graphics.Symbols
-Imports DataservEngine3.Components.Graphics.Grab
-Imports DataservEngine3.Components.Communications.Processors
-Imports DataservEngine3.Components.Communications.EndPoints
-Imports DataservEngine3.Components.Graphics.Collections
-Imports DataservEngine3.Components.Graphics.Templates
-Imports DataservEngine3.Components.Graphics.Base
-Imports DataservEngine3.Components.Graphics.Schematic
-Imports DataservEngine3.Components.Graphics.Components
-Imports DataservEngine3.Components.Graphics.Networks
-Imports DataservEngine3.Components.Log
-Imports DataservComponents
+Imports BeltadorEngine3.Components.Notification
+Imports BeltadorEngine3.Components.Analytics
+Imports BeltadorEngine3.Components.Communications.Items
+Imports BeltadorEngine3.Components.Graphics
+Imports BeltadorEngine3.Components.Controls
+Imports BeltadorEngine3.Components.Communications
+Imports BeltadorEngine3.Components.Graphics.Symbols
+Imports BeltadorEngine3.Components.Graphics.Grab
+Imports BeltadorEngine3.Components.Communications.Processors
+Imports BeltadorEngine3.Components.Communications.EndPoints
+Imports BeltadorEngine3.Components.Graphics.Collections
+Imports BeltadorEngine3.Components.Graphics.Templates
+Imports BeltadorEngine3.Components.Graphics.Base
+Imports BeltadorEngine3.Components.Graphics.Schematic
+Imports BeltadorEngine3.Components.Graphics.Components
+Imports BeltadorEngine3.Components.Graphics.Networks
+Imports BeltadorEngine3.Components.Log
+Imports BeltadorComponents
 #End Region
 
 Partial Public Class DorviRio
     Inherits System.Windows.Forms.Form
 
     Private Async Sub AdministerTables(sender As Object, e As EventArgs)
-        Dim thisItem As DataservNeighborhood.DataservSystem = CType(CType(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
+        Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerTable", Me) Then
             Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
@@ -71,7 +71,7 @@ Partial Public Class DorviRio
     End Sub
 
     Private Async Sub AdministerIDLookups(sender As Object, e As EventArgs)
-        Dim thisItem As DataservNeighborhood.DataservSystem = CType(CType(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
+        Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerIDLookups", Me) Then
             Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
@@ -84,10 +84,10 @@ Partial Public Class DorviRio
 
                 Try
                     Dim temp As New DataSet
-                    Call ReadDataservEngineXML(temp, thisItem.HostToRead,
+                    Call ReadBeltadorEngineXML(temp, thisItem.HostToRead,
                                  thisItem.ListenPort, "GET /Read?TagScope=Taglist", 0)
-                    If temp.Tables(0).Rows(0)("ResponseStatus") = ResponseStatus.GeneralSuccess Then
-                        AdministrationIDLookups.DataservTagList = CType(Functions.DeserializeFromBase64(temp.Tables(0).Rows(0)("ObjectData")), DataservEngine3.Components.Tags.TagList)
+                    If temp.Tables(0).Rows(0)("ResponseStatus") = 1 Then
+                        AdministrationIDLookups.BeltadorTagList = CType(Functions.DeserializeFromBase64(temp.Tables(0).Rows(0)("ObjectData")), BeltadorEngine3.Components.Tags.TagList)
                     End If
                 Catch ex As Exception
                 End Try
@@ -101,8 +101,8 @@ Partial Public Class DorviRio
     End Sub
 
     Private Async Sub AdministerCircuits(sender As Object, e As EventArgs)
-        Dim thisItem As DataservNeighborhood.DataservSystem = CType(CType(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
-        DataservEngine3.Controls.AutoFillTextBox.DataservTags = GatherTagList(thisItem)
+        Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
+        BeltadorEngine3.Controls.AutoFillTextBox.BeltadorTags = GatherTagList(thisItem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerCircuit", Me) Then
             Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
@@ -125,8 +125,8 @@ Partial Public Class DorviRio
     End Sub
 
     Private Async Sub AdministerAnalogCalibrations(sender As Object, e As EventArgs)
-        Dim thisItem As DataservNeighborhood.DataservSystem = CType(CType(sender, ToolStripMenuItem).Tag, DataservNeighborhood.DataservSystem)
-        DataservEngine3.Controls.AutoFillTextBox.DataservTags = GatherTagList(thisItem)
+        Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
+        BeltadorEngine3.Controls.AutoFillTextBox.BeltadorTags = GatherTagList(thisItem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerAnalogCalibrations", Me) Then
             Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet

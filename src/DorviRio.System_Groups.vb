@@ -23,7 +23,6 @@ Partial Public Class DorviRio
 
 #End Region
 
-    Dim groups As Dictionary(Of BeltadorSystemGroup, ToolStripMenuItem)
 
     Private Sub AddSystemAndGroupMenuItems()
         AddGroupingToolStripMenuItem.ImageScaling = WF.ToolStripItemImageScaling.None

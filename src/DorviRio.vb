@@ -262,9 +262,8 @@ Partial Public Class DorviRio
         mnuVideo.Text = "Screen Recordings"
         mnuVideo.Image = imgLive
         mnuVideo.ImageScaling = ToolStripItemImageScaling.None
-        ' The closure captures the system that was in the Tag at build time, not the item itself.
         myScreenRecorderSystem = mnuVideo.Tag
-        AddHandler mnuVideo.Click, Sub() GotoRemoteFileHost(myScreenRecorderSystem)
+        AddHandler mnuVideo.Click, AddressOf ViewRemoteVideoRecorder
 
         mnuParent.DropDownItems.Add(mnuVideo)
 
@@ -280,7 +279,7 @@ Partial Public Class DorviRio
         mnuFileDrop.Image = imgBackup
         mnuFileDrop.ImageScaling = ToolStripItemImageScaling.None
         myFileDropSystem = mnuFileDrop.Tag
-        AddHandler mnuFileDrop.Click, Sub() GotoRemoteFileDropHost(myFileDropSystem)
+        AddHandler mnuFileDrop.Click, AddressOf LoadRemoteFileDrop
 
         mnuParent.DropDownItems.Add(mnuFileDrop)
 
@@ -294,7 +293,7 @@ Partial Public Class DorviRio
         mnuLastCache.Image = imgBackup
         mnuLastCache.ImageScaling = ToolStripItemImageScaling.None
 
-        AddHandler mnuLastCache.Click, Sub() LastCacheDateTime(mnuLastCache.Tag)
+        AddHandler mnuLastCache.Click, AddressOf ShowLastCacheTime
 
         mnuParent.DropDownItems.Add(mnuLastCache)
 
@@ -307,7 +306,7 @@ Partial Public Class DorviRio
         mnuWorkOffline.Text = "Work Offline"
         mnuWorkOffline.Image = imgFolder
         mnuWorkOffline.ImageScaling = ToolStripItemImageScaling.None
-        AddHandler mnuWorkOffline.Click, Sub() WorkOffline(mnuWorkOffline.Tag)
+        AddHandler mnuWorkOffline.Click, AddressOf SetWorkingOffline
 
         mnuParent.DropDownItems.Add(mnuWorkOffline)
 

@@ -35,6 +35,8 @@ Partial Public Class ProcessEvaluation
 
     Dim objRendering As New Object
 
+    Private components As System.ComponentModel.IContainer
+
     Private dtProductionReportStart As Date = DateTime.MinValue
     Private dtProductionReportStop As Date = DateTime.MinValue
 
@@ -198,11 +200,16 @@ Partial Public Class ProcessEvaluation
         RedrawSPCValues()
     End Sub
 
+    ''' <summary>Redraws the SPC figures and graphs from dpSPC.</summary>
+    Private Sub RedrawSPCValues()
+        ShowGraphs()
+    End Sub
+
 
     Private Sub cboTimeFrame_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboTimeFrame.SelectedIndexChanged
         If Not bFormChanging Then
             Dim etft As SPCTimeFrame.SPCTimeFrameTypes = DirectCast(DirectCast(cboTimeFrame.SelectedItem, ComboItem).Value, SPCTimeFrame.SPCTimeFrameTypes)
-            If etft = SPCTimeFrame.SPCTimeFrameTypes.eCustom Then
+            If etft = SPCTimeFrame.SPCTimeFrameTypes.Custom Then
                 Dim dp As New DatePicker
                 ' The dates are applied only when DatesChosen fires, and the handler then closes
                 ' the picker. Closing the picker any other way leaves the current range and data

@@ -468,6 +468,11 @@ Partial Public Class ProcessEvaluation
     End Sub
 
 #End Region
+    ''' <summary>Closes the date picker of a custom time range once its dates are chosen.</summary>
+    Private Sub CustomDatesChosen(sender As Object, dtStart As Date, dtStop As Date)
+        DirectCast(sender, BeltadorEngine3.DatePicker).Close()
+    End Sub
+
 #Region "Histogram"
     Private Sub HistogramGenerate_Click(sender As Object, e As EventArgs) Handles HistogramGenerate.Click
         Try

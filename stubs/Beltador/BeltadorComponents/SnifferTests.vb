@@ -1,0 +1,48 @@
+' Stand-in for the maker's BeltadorComponents library, which can't be had: sniffer tests of a station.
+
+Namespace BeltadorComponents.SnifferTests
+
+    Public MustInherit Class SnifferTestRepoBase
+        Public MustOverride Sub Load()
+    End Class
+
+    ''' <summary>The sniffer tests a station keeps, reached over HTTP.</summary>
+    Public Class SnifferTestHttpRepo
+        Inherits SnifferTestRepoBase
+        Public ReadOnly Property Host As String
+        Public ReadOnly Property Port As UShort
+        Public Property FileSharePath As String
+        Public Sub New(host As String, port As UShort)
+            Me.Host = host
+            Me.Port = port
+        End Sub
+        Public Overrides Sub Load()
+            Throw New NotImplementedException("Sniffer tests come with the live view jobs.")
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace BeltadorComponents.SnifferTests.Viewer
+    Public Class RecordViewer
+        Public Shared Property Repo As SnifferTestRepoBase
+    End Class
+
+    ''' <summary>A WPF window; Mono here has no WPF.</summary>
+    Public Class ResultsViewer
+        Inherits System.Windows.Window
+        Public Sub New(host As String, port As String)
+            Title = "Sniffer History - " & host & ":" & port
+        End Sub
+    End Class
+End Namespace
+
+Namespace BeltadorComponents.SnifferTests.Ui
+    ''' <summary>A WPF window; Mono here has no WPF.</summary>
+    Public Class TestsEditWindow
+        Inherits System.Windows.Window
+        Public Sub New(repo As SnifferTestRepoBase, editable As Boolean)
+            Title = "Sniffer Tests"
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,31 @@
+' Stand-in for the maker's BeltadorEngine3 library, which can't be had.
+Imports System.Net
+
+Namespace BeltadorEngine3
+
+    ''' <summary>Reads a station's BeltaDor_Response envelopes over HTTP.</summary>
+    Friend Module StationClient
+
+        ''' <summary>The Response row of the station's answer to a request path.</summary>
+        Function Request(host As String, port As String, path As String, Optional timeoutMs As Integer = 10000) As DataRow
+            Dim wr = WebRequest.Create("http://" & host & ":" & port & If(path.StartsWith("/"), "", "/") & path)
+            wr.Timeout = timeoutMs
+            Using resp = wr.GetResponse, stream = resp.GetResponseStream
+                Dim ds As New DataSet
+                ds.ReadXml(stream)
+                Return ds.Tables("Response").Rows(0)
+            End Using
+        End Function
+
+        ''' <summary>The object a successful answer carries; a failed one throws with the station's message.</summary>
+        Function RequestObject(host As String, port As String, path As String) As Object
+            Dim row = Request(host, port, path)
+            If CInt(row("ResponseStatus")) <> 1 Then Throw New IOException(CStr(row("ObjectData")))
+            If row.Table.Columns.Contains("ObjectCompressed") AndAlso CBool(row("ObjectCompressed")) Then
+                Return [Global].Functions.DeserializeCompressedObjectFromBase64(CStr(row("ObjectData")))
+            End If
+            Return [Global].Functions.DeserializeFromBase64(CStr(row("ObjectData")))
+        End Function
+    End Module
+
+End Namespace

@@ -1,0 +1,169 @@
+' Stand-in for the maker's BeltadorHybridUI library, which can't be had: the forms DorviRio opens,
+' each showing what it is handed.
+Imports BeltadorNeighborhood
+Imports BeltadorEngine3.FormView
+
+Namespace BeltadorHybridUI
+
+    ''' <summary>Edits a system's fields. OK writes them to the system; Cancel sets its Display to "Nothing", which the callers read as cancelled.</summary>
+    Public Class SystemForm
+        Inherits Form
+        Private ReadOnly grid As New PropertyGrid With {.Dock = DockStyle.Fill, .Name = "grid", .ToolbarVisible = False, .HelpVisible = False}
+        Private ReadOnly fields As New SystemFields
+
+        Public Sub New()
+            Text = "System Details"
+            Size = New Size(420, 360)
+            StartPosition = FormStartPosition.CenterParent
+            Dim ok As New Button With {.Text = "OK", .Name = "ok", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+            Dim cancel As New Button With {.Text = "Cancel", .Name = "cancel", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Bottom}
+            Controls.AddRange({grid, ok, cancel})
+            AcceptButton = ok
+            CancelButton = cancel
+        End Sub
+
+        Public Sub DisplayDialog(sys As BeltadorSystem)
+            fields.Read(sys)
+            grid.SelectedObject = fields
+            If ShowDialog() = DialogResult.OK Then
+                fields.Write(sys)
+            Else
+                sys.Display = "Nothing"
+            End If
+        End Sub
+
+        ''' <summary>The fields of a system the form edits.</summary>
+        Private Class SystemFields
+            Public Property Display As String
+            Public Property SerialNumber As String
+            Public Property HostName As String
+            Public Property IP As String
+            Public Property ListenPort As String
+            Public Property SystemType As String
+            Public Property Line As String
+            Public Property Generation As BeltadorSystem.SystemGeneration
+            Sub Read(s As BeltadorSystem)
+                Display = s.Display : SerialNumber = s.SerialNumber : HostName = s.HostName : IP = s.IP
+                ListenPort = s.ListenPort : SystemType = s.SystemType : Line = s.Line : Generation = s.Generation
+            End Sub
+            Sub Write(s As BeltadorSystem)
+                s.Display = Display : s.SerialNumber = SerialNumber : s.HostName = HostName : s.IP = IP
+                s.ListenPort = ListenPort : s.SystemType = SystemType : s.Line = Line : s.Generation = Generation
+            End Sub
+        End Class
+    End Class
+
+    ''' <summary>Shows a picture, to look at or print.</summary>
+    Public Class PrintImage
+        Inherits Form
+        Public Sub New()
+            Text = "Image"
+        End Sub
+        Public Sub DisplayForm(image As Image)
+            Controls.Add(New PictureBox With {.Image = image, .Dock = DockStyle.Fill, .SizeMode = PictureBoxSizeMode.Zoom, .Name = "picture"})
+            Show()
+        End Sub
+    End Class
+
+    Public Class Documentation
+        Inherits Form
+        Public Sub New()
+            Text = "Documentation"
+        End Sub
+        Public Sub DisplayForm(sys As BeltadorSystem)
+            Text = "Documentation - " & sys.Display
+            Show()
+        End Sub
+    End Class
+
+    ''' <summary>Shows a station's environment items.</summary>
+    Public Class Environment
+        Inherits Form
+        Public Sub New()
+            Text = "Environment"
+        End Sub
+        Public Sub DisplayForm(sys As BeltadorSystem, items As DataSet)
+            Text = "Environment - " & sys.Display
+            ShowDataSets(Me, items)
+            Show()
+        End Sub
+    End Class
+
+    Public Class FlowmeterStats
+        Inherits Form
+        Public Sub New(systems As NotifiableCollection(Of BeltadorSystem))
+            Text = "Flowmeters"
+            Dim list As New ListBox With {.Dock = DockStyle.Fill, .Name = "systems"}
+            list.Items.AddRange(systems.Select(Function(s) s.Display).ToArray)
+            Controls.Add(list)
+        End Sub
+    End Class
+
+    ''' <summary>What the output view shows for a system that works offline.</summary>
+    Public Class OutputControl
+        Public Property OfflineSystem As BeltadorSystem
+    End Class
+
+    Public Class Output
+        Inherits Form
+        Public ReadOnly Property OutputControl As New OutputControl
+        Public Sub New()
+            Text = "Output"
+        End Sub
+        Public Sub DisplayForm(sys As BeltadorSystem)
+            Text = "Output - " & sys.Display
+        End Sub
+        Public Sub DisplayForm(sys As BeltadorSystem, table As String, criteria As BeltadorEngine3.BeltadorData.CriterionCollection)
+            Text = "Output - " & sys.Display & " - " & table
+            Show()
+        End Sub
+    End Class
+
+    Public Class Recipe
+        Inherits Form
+        Public Property SnifferRepo As BeltadorComponents.SnifferTests.SnifferTestRepoBase
+        Public Sub New()
+            Text = "Recipes"
+        End Sub
+        Public Sub DisplayForm(host As String, port As String, recipeName As String, userName As String)
+            Text = "Recipes - " & recipeName
+            Show()
+        End Sub
+    End Class
+
+    Public Class RecipeRevisionViewer
+        Inherits Form
+        Public Sub New(configurationPath As String)
+            Text = "Recipe Revisions"
+        End Sub
+    End Class
+
+    Public Class RegionTest
+        Inherits Form
+        Public Sub New()
+            Text = "Region Test"
+        End Sub
+    End Class
+
+    Public Class SystemMonitor
+        Inherits Form
+        Public Sub New()
+            Text = "Station Monitor"
+            Dim list As New ListBox With {.Dock = DockStyle.Fill, .Name = "systems"}
+            list.Items.AddRange(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems.Select(Function(s) s.Display & If(s.Online, " (online)", " (offline)")).ToArray)
+            Controls.Add(list)
+        End Sub
+    End Class
+
+    Public Class frmReprints
+        Inherits Form
+        Public Sub New()
+            Text = "Reprint Labels"
+        End Sub
+        Public Sub DisplayDialog(host As String, port As String)
+            Text = "Reprint Labels - " & host & ":" & port
+            ShowDialog()
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,224 @@
+' Stand-in for the maker's BeltadorNeighborhood library, which can't be had.
+Imports System.ComponentModel
+Imports BeltadorEngine3
+Imports BeltadorEngine3.BeltadorData
+
+Namespace BeltadorNeighborhood
+
+    Public Class OnlineStateChangedEventArgs
+        Inherits EventArgs
+        Public ReadOnly Property Online As Boolean
+        Public Sub New(online As Boolean)
+            Me.Online = online
+        End Sub
+    End Class
+
+    ''' <summary>One station ("system") of the dashboard. Made with watch = True it asks its station
+    ''' in the background whether it answers, and raises OnlineStateChanged when that changes.</summary>
+    Public Class BeltadorSystem
+        Implements INotifyPropertyChanged, IKeyed
+
+        Public Enum SystemGeneration
+            Beltador_ThreeZero = 1
+            Beltador_TwoFive = 2
+            DataView = 3
+        End Enum
+
+        ''' <summary>A table's rows as cached from the station.</summary>
+        Public Class CachedSystemDataTable
+            Public ReadOnly Property DataSet As DataSet
+            Public Sub New(ds As DataSet)
+                DataSet = ds
+            End Sub
+            Public ReadOnly Property HasValidData As Boolean
+                Get
+                    Return DataSet IsNot Nothing AndAlso DataSet.Tables.Count > 0 AndAlso DataSet.Tables(0).Rows.Count > 0
+                End Get
+            End Property
+        End Class
+
+        ''' <summary>How often (milliseconds) the station is asked whether it answers.</summary>
+        Public Shared WatchInterval As Integer = 2000
+
+        Public Delegate Sub OnlineStateChangedHandler(sender As Object, e As OnlineStateChangedEventArgs)
+        Private onlineHandlers As OnlineStateChangedHandler
+        Private listenerAdded As Boolean
+
+        ''' <summary>Raised when the station starts or stops answering; a handler added is also told the state at the next check.</summary>
+        Public Custom Event OnlineStateChanged As OnlineStateChangedHandler
+            AddHandler(value As OnlineStateChangedHandler)
+                onlineHandlers = CType([Delegate].Combine(onlineHandlers, value), OnlineStateChangedHandler)
+                listenerAdded = True
+            End AddHandler
+            RemoveHandler(value As OnlineStateChangedHandler)
+                onlineHandlers = CType([Delegate].Remove(onlineHandlers, value), OnlineStateChangedHandler)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As OnlineStateChangedEventArgs)
+                onlineHandlers?.Invoke(sender, e)
+            End RaiseEvent
+        End Event
+        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+        Public Property Display As String = ""
+        Public Property GUID As String = System.Guid.NewGuid.ToString
+        Public Property SerialNumber As String = ""
+        Public Property HostName As String = ""
+        Public Property IP As String = ""
+        Public Property ListenPort As String = ""
+        Public Property SystemType As String = ""
+        Public Property Line As String = ""
+        Public Property Generation As SystemGeneration = SystemGeneration.Beltador_ThreeZero
+        Public Property WorkingOffline As Boolean
+        Public Property isCaching As Boolean
+        Public Property FirstTimeCache As Boolean
+        Public Property PercentCached As Integer
+        Public ReadOnly Property AssemblyVersion As String
+        Public ReadOnly Property Online As Boolean
+        Public ReadOnly Property Tables As New TableCollection
+        Public ReadOnly Property TablesReady As Boolean
+        Public ReadOnly Property EnvironmentItems As New NotifiableCollection(Of BeltadorEnvironmentItem)
+
+        Private ReadOnly watcher As Threading.Thread
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(row As DataRow, Optional watch As Boolean = True)
+            Display = Field(row, "Display")
+            GUID = Field(row, "GUID")
+            If GUID = "" Then GUID = System.Guid.NewGuid.ToString
+            SerialNumber = Field(row, "SIQSerial")
+            HostName = Field(row, "HostName")
+            IP = Field(row, "IP")
+            ListenPort = Field(row, "ListenPort")
+            SystemType = Field(row, "SystemType")
+            Line = Field(row, "Line")
+            Dim gen = Field(row, "Generation")
+            If gen <> "" Then Generation = CType(CInt(gen), SystemGeneration)
+            If watch Then
+                watcher = New Threading.Thread(AddressOf WatchStation) With {.IsBackground = True, .Name = "Watch " & Display}
+                watcher.Start()
+            End If
+        End Sub
+
+        Private Shared Function Field(row As DataRow, name As String) As String
+            If row.Table.Columns.Contains(name) AndAlso Not IsDBNull(row(name)) Then Return CStr(row(name))
+            Return ""
+        End Function
+
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return GUID
+            End Get
+        End Property
+
+        Public ReadOnly Property Identity As String
+            Get
+                Return GUID
+            End Get
+        End Property
+
+        ''' <summary>The address the station is reached at: its IP where one is set, else its host name.</summary>
+        Public ReadOnly Property HostToRead As String
+            Get
+                Return If(String.IsNullOrWhiteSpace(IP), HostName, IP)
+            End Get
+        End Property
+
+        ''' <summary>The system as a row of System.xml's SYSTEM table.</summary>
+        Public ReadOnly Property DataRow As DataRow
+            Get
+                Dim row = NeighborhoodManager.NewSystemTable().NewRow
+                row("Display") = Display
+                row("GUID") = GUID
+                row("SIQSerial") = SerialNumber
+                row("HostName") = HostName
+                row("IP") = IP
+                row("ListenPort") = ListenPort
+                row("SystemType") = SystemType
+                row("Line") = Line
+                row("Generation") = CInt(Generation)
+                Return row
+            End Get
+        End Property
+
+        ''' <summary>The folder the system's cached data is kept in.</summary>
+        Friend ReadOnly Property CacheFolder As String
+            Get
+                Return BeltadorNeighborhood.GetInstance.BasePath & HostName & "_" & ListenPort & "\"
+            End Get
+        End Property
+
+        ''' <summary>Asks the station every WatchInterval, on a thread of its own (the thread pool is busy with the tiles' screens).</summary>
+        Private Sub WatchStation()
+            Do
+                CheckStation()
+                Threading.Thread.Sleep(WatchInterval)
+            Loop
+        End Sub
+
+        Private Sub CheckStation()
+            Dim answers As Boolean = False
+            Try
+                Dim response = StationClient.Request(HostToRead, ListenPort, "/GETVERSION", 1500)
+                If CInt(response("ResponseStatus")) = 1 Then
+                    _AssemblyVersion = CStr(response("ObjectData"))
+                    answers = True
+                End If
+            Catch ex As Exception
+            End Try
+            If answers <> _Online OrElse listenerAdded Then
+                listenerAdded = False
+                _Online = answers
+                RaiseEvent OnlineStateChanged(Me, New OnlineStateChangedEventArgs(answers))
+                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Online"))
+            End If
+        End Sub
+
+        ''' <summary>The time of the newest file in the system's cache folder.</summary>
+        Public Function GetLastCacheDateTime() As String
+            Dim folder As New DirectoryInfo(CacheFolder)
+            If Not folder.Exists OrElse folder.GetFiles.Length = 0 Then Return "Never"
+            Return folder.GetFiles.Max(Function(f) f.LastWriteTime).ToString
+        End Function
+
+        ''' <summary>The cached rows of a table, read from the cache folder.</summary>
+        Public Function SystemData(tableName As String) As CachedSystemDataTable
+            Dim ds As New DataSet
+            Dim path = CacheFolder & tableName & ".xml"
+            If File.Exists(path) Then ds.ReadXml(path)
+            Return New CachedSystemDataTable(ds)
+        End Function
+
+        Public Sub CacheOutputData()
+            Throw New NotImplementedException("Caching output data comes with the data analysis jobs.")
+        End Sub
+    End Class
+
+    ''' <summary>A Generation 2 (2.5) system: reached through its web page, not watched.</summary>
+    Public Class BeltadorSystem_Legacy_2_5
+        Inherits BeltadorSystem
+        Public Sub New(row As DataRow)
+            MyBase.New(row, False)
+            Generation = SystemGeneration.Beltador_TwoFive
+        End Sub
+    End Class
+
+    Public Class BeltadorSystemGroup
+        Implements IKeyed
+        Public Property GroupName As String
+        Public ReadOnly Property Systems As New NotifiableCollection(Of BeltadorSystem)
+        Public Sub New(name As String)
+            GroupName = name
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return GroupName
+            End Get
+        End Property
+        Public Function Contains(sys As BeltadorSystem) As Boolean
+            Return Systems.Contains(sys)
+        End Function
+    End Class
+
+End Namespace

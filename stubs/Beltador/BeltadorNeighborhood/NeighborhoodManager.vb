@@ -1,0 +1,158 @@
+' Stand-in for the maker's BeltadorNeighborhood library, which can't be had.
+Imports System.Xml.Linq
+Imports BeltadorEngine3
+
+Namespace BeltadorNeighborhood
+
+    Public Module BeltadorNeighborhood
+        Private instance As NeighborhoodManager
+
+        ''' <summary>The one neighbourhood of the program, read from its data folder the first time it is asked for.</summary>
+        Public Function GetInstance() As NeighborhoodManager
+            If instance Is Nothing Then instance = New NeighborhoodManager(AppDomain.CurrentDomain.BaseDirectory & "Files\")
+            Return instance
+        End Function
+    End Module
+
+    ''' <summary>The dashboard's systems, groups, processes, mappings and settings, kept as XML files in BasePath.</summary>
+    Public Class NeighborhoodManager
+        Private Const SYSTEM_FILE = "System.xml"
+        Private Const GROUP_FILE = "SystemGroups.xml"
+        Private Const ENVIRONMENT_FILE = "Environment.xml"
+        Private Const DEFAULT_ENVIRONMENT_FILE = "DashboardEnvironment.xml"
+
+        Public ReadOnly Property BasePath As String
+        Public ReadOnly Property Systems As NotifiableCollection(Of BeltadorSystem)
+        Public ReadOnly Property SystemGroups As NotifiableCollection(Of BeltadorSystemGroup)
+        Public ReadOnly Property EnvironmentItems As NotifiableCollection(Of BeltadorEnvironmentItem)
+        Public ReadOnly Property Processes As New NotifiableCollection(Of Process)
+        Public ReadOnly Property RecipeToOutputSystems As New NotifiableCollection(Of RecipeToOutputMappingSystem)
+        Public ReadOnly Property RecipeGroups As New NotifiableCollection(Of RecipeGroup)
+        Public ReadOnly Property Lines As New List(Of Line)
+
+        Friend Sub New(path As String)
+            Load(path)
+        End Sub
+
+        ''' <summary>Reads the neighbourhood again from another data folder.</summary>
+        Public Sub ReloadNeighborhood(path As String)
+            Load(path)
+        End Sub
+
+        Private Sub Load(path As String)
+            If Not path.EndsWith("\") AndAlso Not path.EndsWith("/") Then path &= "\"
+            _BasePath = path
+            Directory.CreateDirectory(path)
+            _Systems = LoadSystems()
+            AddHandler _Systems.CollectionChanged, Sub() WriteSystemXml()
+            _SystemGroups = LoadGroups()
+            WatchGroups()
+            AddHandler _SystemGroups.CollectionChanged, Sub()
+                                                            WatchGroups()
+                                                            WriteGroupXml()
+                                                        End Sub
+            _EnvironmentItems = LoadEnvironment()
+        End Sub
+
+        Friend Shared Function NewSystemTable() As DataTable
+            Dim ds As New DataSet("SYSTEMS")
+            Dim t = ds.Tables.Add("SYSTEM")
+            For Each c In {"Display", "GUID", "SIQSerial", "HostName", "IP", "ListenPort", "SystemType", "Line"}
+                t.Columns.Add(c)
+            Next
+            t.Columns.Add("Generation", GetType(Integer))
+            Return t
+        End Function
+
+        Private Function LoadSystems() As NotifiableCollection(Of BeltadorSystem)
+            Dim result As New NotifiableCollection(Of BeltadorSystem)
+            If Not File.Exists(BasePath & SYSTEM_FILE) Then Return result
+            Dim ds As New DataSet
+            ds.ReadXml(BasePath & SYSTEM_FILE)
+            If Not ds.Tables.Contains("SYSTEM") Then Return result
+            For Each row As DataRow In ds.Tables("SYSTEM").Rows
+                If row.Table.Columns.Contains("Generation") AndAlso Not IsDBNull(row("Generation")) AndAlso CInt(row("Generation")) = 2 Then
+                    result.Add(New BeltadorSystem_Legacy_2_5(row))
+                Else
+                    result.Add(New BeltadorSystem(row, True))
+                End If
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Writes the systems, in their order, to System.xml.</summary>
+        Public Sub WriteSystemXml()
+            Dim t = NewSystemTable()
+            For Each s In Systems
+                t.Rows.Add(s.DataRow.ItemArray)
+            Next
+            t.DataSet.WriteXml(BasePath & SYSTEM_FILE)
+        End Sub
+
+        Private Function LoadGroups() As NotifiableCollection(Of BeltadorSystemGroup)
+            Dim result As New NotifiableCollection(Of BeltadorSystemGroup)
+            If File.Exists(BasePath & GROUP_FILE) Then
+                Dim doc = XDocument.Load(BasePath & GROUP_FILE)
+                For Each g In doc.Root.Elements("GROUP")
+                    Dim grp As New BeltadorSystemGroup(g.Element("NAME").Value)
+                    For Each guid In g.Elements("SYSTEM")
+                        Dim sys = Systems(guid.Value)
+                        If sys IsNot Nothing Then grp.Systems.Add(sys)
+                    Next
+                    result.Add(grp)
+                Next
+            End If
+            Return result
+        End Function
+
+        Private Sub WatchGroups()
+            For Each grp In SystemGroups
+                RemoveHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
+                AddHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
+            Next
+        End Sub
+
+        Private Sub GroupMembersChanged(sender As Object, e As CollectionChangedEventArgs)
+            WriteGroupXml()
+        End Sub
+
+        ''' <summary>Writes the groups and the GUIDs of their members to SystemGroups.xml.</summary>
+        Friend Sub WriteGroupXml()
+            Dim root As New XElement("GROUPS")
+            For Each grp In SystemGroups
+                root.Add(New XElement("GROUP", New XElement("NAME", grp.GroupName), grp.Systems.Select(Function(s) New XElement("SYSTEM", s.GUID))))
+            Next
+            root.Save(BasePath & GROUP_FILE)
+        End Sub
+
+        Private Function LoadEnvironment() As NotifiableCollection(Of BeltadorEnvironmentItem)
+            Dim result As New NotifiableCollection(Of BeltadorEnvironmentItem)
+            For Each file In {AppDomain.CurrentDomain.BaseDirectory & DEFAULT_ENVIRONMENT_FILE, BasePath & ENVIRONMENT_FILE}
+                If Not IO.File.Exists(file) Then Continue For
+                For Each el In XDocument.Load(file).Root.Elements("ITEM")
+                    Dim name = el.Element("Name").Value
+                    Dim item = result(name)
+                    If item Is Nothing Then
+                        result.Add(New BeltadorEnvironmentItem(name, el.Element("Value").Value))
+                    Else
+                        item.Value = el.Element("Value").Value
+                    End If
+                Next
+            Next
+            For Each item In result
+                AddHandler item.ValueChanged, AddressOf WriteEnvironmentXml
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Keeps the environment items' values in Environment.xml.</summary>
+        Private Sub WriteEnvironmentXml()
+            Dim root As New XElement("ENVIRONMENT")
+            For Each item In EnvironmentItems
+                root.Add(New XElement("ITEM", New XElement("Name", item.Name), New XElement("Value", item.Value)))
+            Next
+            root.Save(BasePath & ENVIRONMENT_FILE)
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,129 @@
+' Stand-in for the maker's BeltadorNeighborhood library, which can't be had.
+
+Namespace BeltadorNeighborhood
+
+    Public Enum ResponseCodes
+        Completed = 1
+    End Enum
+
+    ''' <summary>A production process: an ordered step made of the systems that run it.</summary>
+    Public Class Process
+        Implements IKeyed
+        Public Property Name As String
+        Public Property Position As Integer
+        Public Property GUID As String = System.Guid.NewGuid.ToString
+        Public ReadOnly Property ProcessSystems As New NotifiableCollection(Of ProcessSystem)
+        Public Sub New(name As String, position As Integer)
+            Me.Name = name
+            Me.Position = position
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return GUID
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A system's part in a process: where its recipes and its output are kept.</summary>
+    Public Class ProcessSystem
+        Implements IKeyed
+        Public Property GUID As String
+        Public Property RecipeTable As String
+        Public Property RecipeModelField As String
+        Public Property OutputTable As String
+        Public Property Identity As Integer
+        Public Sub New(guid As String, recipeTable As String, recipeModelField As String, outputTable As String)
+            Me.GUID = guid
+            Me.RecipeTable = recipeTable
+            Me.RecipeModelField = recipeModelField
+            Me.OutputTable = outputTable
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return GUID
+            End Get
+        End Property
+    End Class
+
+    Public Class RecipeGroup
+        Implements IKeyed
+        Public Property Name As String
+        Public Property MasterSystem As String
+        Public ReadOnly Property Members As New NotifiableCollection(Of RecipeGroupMember)
+        Public Sub New(name As String)
+            Me.Name = name
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return Name
+            End Get
+        End Property
+    End Class
+
+    Public Class RecipeGroupMember
+        Implements IKeyed
+        Public ReadOnly Property SystemGUID As String
+        Public ReadOnly Property ProcessGUID As String
+        Public Sub New(systemGUID As String, processGUID As String)
+            Me.SystemGUID = systemGUID
+            Me.ProcessGUID = processGUID
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return SystemGUID
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A recipe field (or a MIN/MAX pair) that an output field is checked against.</summary>
+    Public Class RecipeToOutputField
+        Public ReadOnly Property Type As String
+        Public Property MaxRecipeField As String
+        Public Property MinRecipeField As String
+        Public ReadOnly Property RecipeTable As String
+        Public Property OutputField As String
+        Public ReadOnly Property OutputTable As String
+        Public Sub New(type As String, maxRecipeField As String, minRecipeField As String, recipeTable As String, outputField As String, outputTable As String)
+            Me.Type = type
+            Me.MaxRecipeField = maxRecipeField
+            Me.MinRecipeField = minRecipeField
+            Me.RecipeTable = recipeTable
+            Me.OutputField = outputField
+            Me.OutputTable = outputTable
+        End Sub
+    End Class
+
+    Public Class RecipeToOutputMappingSystem
+        Implements IKeyed
+        Public ReadOnly Property SystemGUID As String
+        Public ReadOnly Property Fields As New List(Of RecipeToOutputField)
+        Public Sub New(systemGUID As String)
+            Me.SystemGUID = systemGUID
+        End Sub
+        Private ReadOnly Property Key As String Implements IKeyed.Key
+            Get
+                Return SystemGUID
+            End Get
+        End Property
+    End Class
+
+    Public Class Line
+        Public Property Name As String
+        Public ReadOnly Property Shifts As New List(Of Shift)
+        Public Sub New(name As String)
+            Me.Name = name
+        End Sub
+    End Class
+
+    Public Class Shift
+        Public Property Name As String
+        Public Property StartTime As String
+        Public Property EndTime As String
+        Public Sub New(name As String, startTime As String, endTime As String)
+            Me.Name = name
+            Me.StartTime = startTime
+            Me.EndTime = endTime
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,148 @@
+' The stand-in station's requests and answers. HTTP requests get a BeltaDor_Response envelope (or a
+' raw configuration file); raw "GET /..." lines with no HTTP version (the screen and input
+' requests) share the port and keep their connection open.
+Imports System.Drawing.Imaging
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Xml.Linq
+Imports BeltadorEngine3.Global
+
+Public Class StationServer
+    Private Const CONFIG_TOKEN = "%%SPECIAL::CONFIGURATIONDATAPATH%%"
+
+    Public ReadOnly Property DataFolder As String
+    Public ReadOnly Property Name As String
+    Public ReadOnly Property Version As String
+
+    Public Sub New(folder As String)
+        DataFolder = Path.GetFullPath(folder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        Dim station = XDocument.Load(DataFolder & "Station.xml").Root
+        Name = station.Element("Name").Value
+        Version = station.Element("Version").Value
+    End Sub
+
+    Public Sub Serve(client As TcpClient)
+        Using client
+            Try
+                Dim stream = client.GetStream
+                Do
+                    Dim line = ReadLine(stream)
+                    If line Is Nothing Then Return
+                    If line = "" Then Continue Do
+                    Dim parts = line.Split(" "c)
+                    Dim target = If(parts.Length > 1, parts(1), "")
+                    If parts.Length > 2 AndAlso parts(2).StartsWith("HTTP/") Then
+                        While ReadLine(stream) <> ""
+                        End While
+                        AnswerHttp(stream, target)
+                        Return
+                    End If
+                    AnswerRaw(stream, target)
+                Loop
+            Catch ex As IOException
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Function ReadLine(stream As NetworkStream) As String
+        Dim bytes As New List(Of Byte)
+        Do
+            Dim b = stream.ReadByte
+            If b < 0 Then Return If(bytes.Count = 0, Nothing, Encoding.ASCII.GetString(bytes.ToArray))
+            If b = 10 Then Exit Do
+            If b <> 13 Then bytes.Add(CByte(b))
+        Loop
+        Return Encoding.ASCII.GetString(bytes.ToArray)
+    End Function
+
+    ''' <summary>The request's path with the configuration token made plain; "+" is left as it is.</summary>
+    Private Shared Function Normalize(target As String) As String
+        Return target.Replace("%25%25SPECIAL::CONFIGURATIONDATAPATH%25%25", CONFIG_TOKEN).Replace("%25%25SPECIAL%3A%3ACONFIGURATIONDATAPATH%25%25", CONFIG_TOKEN).TrimStart("/"c)
+    End Function
+
+    Private Shared Function Query(target As String) As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim q = target.IndexOf("?"c)
+        If q < 0 Then Return result
+        For Each pair In target.Substring(q + 1).Split("&"c)
+            Dim eq = pair.IndexOf("="c)
+            If eq > 0 Then result(pair.Substring(0, eq)) = Uri.UnescapeDataString(pair.Substring(eq + 1))
+        Next
+        Return result
+    End Function
+
+    ''' <summary>A file of the data folder by a name relative to it, matched case-insensitively; Nothing outside it or missing.</summary>
+    Private Function DataFile(relative As String) As String
+        Dim full = Path.GetFullPath(Path.Combine(DataFolder, relative.Replace("\"c, Path.DirectorySeparatorChar)))
+        If Not full.StartsWith(DataFolder) Then Return Nothing
+        Dim dir = Path.GetDirectoryName(full)
+        If Not Directory.Exists(dir) Then Return Nothing
+        Return Directory.GetFiles(dir).FirstOrDefault(Function(f) String.Equals(Path.GetFileName(f), Path.GetFileName(full), StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Private Sub AnswerHttp(stream As NetworkStream, target As String)
+        Dim request = Normalize(target)
+        Dim command = request.Split("?"c)(0).ToUpperInvariant
+        Dim body As String
+        Dim status = "200 OK"
+        If request.StartsWith(CONFIG_TOKEN) Then
+            Dim file = DataFile("Configuration\" & Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
+            If file Is Nothing Then
+                status = "404 Not Found"
+                body = "Not found"
+            Else
+                body = IO.File.ReadAllText(file)
+            End If
+        Else
+            Select Case command
+                Case "GETVERSION"
+                    body = Envelope(target, 1, "System.String", Version)
+                Case Else
+                    body = Envelope(target, 0, "System.String", "The station does not serve " & command)
+            End Select
+        End If
+        Dim bytes = Encoding.UTF8.GetBytes(body)
+        Dim head = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Type: text/xml; charset=utf-8" & vbCrLf & "Content-Length: " & bytes.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+        stream.Write(head, 0, head.Length)
+        stream.Write(bytes, 0, bytes.Length)
+    End Sub
+
+    Private Shared Function Envelope(request As String, status As Integer, objectClass As String, data As String, Optional compressed As Boolean = False) As String
+        Return New XElement("BeltaDor_Response", New XElement("Response",
+            New XElement("OriginalRequest", request),
+            New XElement("RequestGUID", Guid.NewGuid.ToString),
+            New XElement("ResponseStatus", status),
+            New XElement("ObjectClass", objectClass),
+            New XElement("ObjectVersion", 1),
+            New XElement("ObjectData", data),
+            New XElement("ObjectCompressed", compressed))).ToString(SaveOptions.DisableFormatting)
+    End Function
+
+    ''' <summary>The raw requests: READSCREEN answers an Int32 length and the compressed image.</summary>
+    Private Sub AnswerRaw(stream As NetworkStream, target As String)
+        Dim command = Normalize(target).Split("?"c)(0).ToUpperInvariant
+        Dim q = Query(target)
+        Select Case command
+            Case "READSCREEN"
+                Dim size = If(q.ContainsKey("SIZE"), q("SIZE"), "800x600").Split("x"c)
+                Dim data = Functions.Compress(RenderScreen(Math.Max(1, CInt(size(0))), Math.Max(1, CInt(size(1)))))
+                Dim length = BitConverter.GetBytes(data.Length)
+                stream.Write(length, 0, 4)
+                stream.Write(data, 0, data.Length)
+        End Select
+    End Sub
+
+    ''' <summary>The station's screen: its name and the time, as PNG bytes.</summary>
+    Private Function RenderScreen(width As Integer, height As Integer) As Byte()
+        Using bmp As New Bitmap(width, height), g = Graphics.FromImage(bmp), ms As New MemoryStream
+            g.Clear(Color.FromArgb(30, 60, 90))
+            Using f As New Font(FontFamily.GenericSansSerif, Math.Max(6, height / 10.0F), GraphicsUnit.Pixel)
+                Dim format As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
+                g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss"), f, Brushes.White, New RectangleF(0, 0, width, height), format)
+            End Using
+            bmp.Save(ms, ImageFormat.Png)
+            Return ms.ToArray
+        End Using
+    End Function
+
+End Class

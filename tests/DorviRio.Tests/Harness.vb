@@ -1,0 +1,85 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+
+''' <summary>What the tests share: a stand-in station on a free port, a data folder, and the main form as the program makes it.</summary>
+Public Module Harness
+
+    Public Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    ''' <summary>Starts the stand-in station on a free port, serving the data folder given (its own by default).</summary>
+    Public Function StartStation(ByRef port As Integer, Optional dataFolder As String = Nothing) As Process
+        port = FreePort()
+        Dim exe = Path.Combine(TestContext.CurrentContext.TestDirectory, "Station.exe")
+        Dim args = """" & exe & """ " & port & If(dataFolder Is Nothing, "", " """ & dataFolder & """")
+        Dim p = Process.Start(New ProcessStartInfo("mono", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        p.StandardOutput.ReadLine()
+        Return p
+    End Function
+
+    ''' <summary>A new empty data folder, made the neighbourhood's, with a System.xml of the systems given (name, port).</summary>
+    Public Function NewNeighborhood(ParamArray systems As Tuple(Of String, Integer)()) As String
+        Dim folder = Path.Combine(Path.GetTempPath, "dorvirio-" & Guid.NewGuid.ToString("N")) & "/"
+        Directory.CreateDirectory(folder)
+        Dim root As New XElement("SYSTEMS")
+        Dim i = 0
+        For Each s In systems
+            i += 1
+            root.Add(New XElement("SYSTEM", New XElement("Display", s.Item1), New XElement("GUID", Guid.NewGuid.ToString),
+                New XElement("SIQSerial", 1000 + i), New XElement("HostName", "localhost"), New XElement("IP", "127.0.0.1"),
+                New XElement("ListenPort", s.Item2), New XElement("SystemType", "Refrigerant Charger"), New XElement("Generation", 1)))
+        Next
+        root.Save(folder & "System.xml")
+        BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.ReloadNeighborhood(folder)
+        Return folder
+    End Function
+
+    ''' <summary>The main form as the program's MyApplication makes it, shown.</summary>
+    Public Function MainForm() As Global.DorviRio.DorviRio
+        Dim appType = GetType(Global.DorviRio.DorviRio).Assembly.GetType("DorviRio.My.MyApplication")
+        Dim app = Activator.CreateInstance(appType, True)
+        appType.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app, Nothing)
+        Dim form = CType(appType.GetProperty("MainForm", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(app), Global.DorviRio.DorviRio)
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>Pumps the window messages until the condition holds; False if it does not within the time.</summary>
+    Public Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 15) As Boolean
+        Dim until = Now.AddSeconds(seconds)
+        While Now < until
+            Application.DoEvents()
+            If condition() Then Return True
+            Threading.Thread.Sleep(50)
+        End While
+        Return condition()
+    End Function
+
+    ''' <summary>Every control of that type inside the control, at any depth, in order.</summary>
+    Public Function Descendants(Of T As Control)(parent As Control) As List(Of T)
+        Dim result As New List(Of T)
+        For Each c As Control In parent.Controls
+            If TypeOf c Is T Then result.Add(CType(c, T))
+            result.AddRange(Descendants(Of T)(c))
+        Next
+        Return result
+    End Function
+
+    ''' <summary>A menu item by the path of its texts (trimmed), from the form's menu strip.</summary>
+    Public Function MenuItem(form As Form, ParamArray path As String()) As ToolStripMenuItem
+        Dim items As ToolStripItemCollection = form.MainMenuStrip.Items
+        Dim found As ToolStripMenuItem = Nothing
+        For Each p In path
+            found = items.OfType(Of ToolStripMenuItem).First(Function(m) m.Text.Replace("&", "").Trim = p)
+            items = found.DropDownItems
+        Next
+        Return found
+    End Function
+End Module

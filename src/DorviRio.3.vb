@@ -382,8 +382,10 @@ Partial Public Class DorviRio
             CType(dock, SystemDockPanel).Tag = GenerateMultiMenu()
         Next
         systems.Clear()
+        groups.Clear()
         GroupingsToolStripMenuItem.DropDownItems.Clear()
-        mnuUnGrouped.DropDownItems.Clear()
+        GroupingsToolStripMenuItem.DropDownItems.AddRange({AddGroupingToolStripMenuItem, XxxToolStripMenuItem})
+        mnuUnGrouped = Nothing
         AddSystemAndGroupMenuItems()
     End Sub
 

@@ -8,17 +8,23 @@ Public Module Mod_DashboardMain
         imgPrinting, imgRecipie, imgRedDot, imgRedX, imgRestart, imgSaveData, imgSecurity, imgSniffer,
         imgSnifferHistory, imgTag, imgTrash, imgVersion As Image
 
-    ''' <summary>The tray icon's menu: an item for each window, tagged with it, that shows or hides it.</summary>
-    Public ReadOnly myShowHideMenu As New ContextMenu
-    Private ReadOnly trayIcon As New NotifyIcon With {.Text = "DorviRio", .ContextMenu = myShowHideMenu}
+    Private ReadOnly trayMenu As New ContextMenu
+    Private ReadOnly trayIcon As New NotifyIcon With {.Text = "DorviRio", .ContextMenu = trayMenu}
 
     Sub New()
         LoadImages()
-        AddHandler myShowHideMenu.Popup, Sub() AddWindowItems()
-        AddHandler Application.Idle, AddressOf AddWindowItems
+        AddHandler trayMenu.Popup, Sub() AddWindowItems()
         trayIcon.Icon = DorviRio.dash?.Icon
         trayIcon.Visible = True
     End Sub
+
+    ''' <summary>The tray icon's menu: an item for each open window, tagged with it, that shows or hides it.</summary>
+    Public ReadOnly Property myShowHideMenu As ContextMenu
+        Get
+            AddWindowItems()
+            Return trayMenu
+        End Get
+    End Property
 
     ''' <summary>(Re)makes the menu images at the SystemIconSize environment item's size.</summary>
     Public Sub LoadImages()
@@ -37,16 +43,16 @@ Public Module Mod_DashboardMain
     ''' <summary>Gives each open top-level window an item in the tray menu, named for what a click does.</summary>
     Private Sub AddWindowItems()
         For Each f As Form In Application.OpenForms
-            If f.IsMdiChild OrElse f.Name = "Toast" Then Continue For
-            Dim item = myShowHideMenu.MenuItems.Cast(Of MenuItem).FirstOrDefault(Function(m) m.Tag Is f)
+            If f.IsMdiChild OrElse f.Name = "Toast" OrElse f.GetType.Assembly Is GetType(Form).Assembly Then Continue For
+            Dim item = trayMenu.MenuItems.Cast(Of MenuItem).FirstOrDefault(Function(m) m.Tag Is f)
             If item Is Nothing Then
                 item = New MenuItem With {.Tag = f}
                 AddHandler item.Click, Sub()
                                            If f.Visible Then f.Hide() Else f.Show() : f.Activate()
                                        End Sub
                 AddHandler f.VisibleChanged, Sub() item.Text = If(f.Visible, "Hide '", "Show '") & f.Text & "'"
-                AddHandler f.FormClosed, Sub() myShowHideMenu.MenuItems.Remove(item)
-                myShowHideMenu.MenuItems.Add(item)
+                AddHandler f.FormClosed, Sub() trayMenu.MenuItems.Remove(item)
+                trayMenu.MenuItems.Add(item)
                 If trayIcon.Icon Is Nothing Then trayIcon.Icon = f.Icon
             End If
             item.Text = If(f.Visible, "Hide '", "Show '") & f.Text & "'"

@@ -97,6 +97,8 @@ Public Class StationServer
             Select Case command
                 Case "GETVERSION"
                     body = Envelope(target, 1, "System.String", Version)
+                Case "GETBEACON"
+                    body = Envelope(target, 1, "System.String", Name)
                 Case Else
                     body = Envelope(target, 0, "System.String", "The station does not serve " & command)
             End Select

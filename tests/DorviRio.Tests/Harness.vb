@@ -62,6 +62,45 @@ Public Module Harness
         Return condition()
     End Function
 
+    ''' <summary>Once a form that matches opens (a modal one included), runs the action on it; returns a check that it ran.</summary>
+    Public Function WhenShown(match As Func(Of Form, Boolean), action As Action(Of Form)) As Func(Of Boolean)
+        Dim done = False
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso match(x))
+                               If f Is Nothing Then Return
+                               t.Stop()
+                               t.Dispose()
+                               action(f)
+                               done = True
+                           End Sub
+        t.Start()
+        Return Function() done
+    End Function
+
+    ''' <summary>Clicks the button with that text in the form.</summary>
+    Public Sub Click(form As Form, text As String)
+        Descendants(Of Button)(form).First(Function(b) b.Text = text).PerformClick()
+    End Sub
+
+    ''' <summary>Answers the next file dialog with a file name.</summary>
+    Public Function ChooseFile(path As String, Optional button As String = "Open") As Func(Of Boolean)
+        Return WhenShown(Function(f) f.GetType.Name = "DialogForm", Sub(f)
+                                                                        Descendants(Of ComboBox)(f).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = path
+                                                                        Click(f, button)
+                                                                    End Sub)
+    End Function
+
+    ''' <summary>Whether the form is a message box.</summary>
+    Public Function IsMessageBox(f As Form) As Boolean
+        Return f.GetType.Name = "MessageBoxForm"
+    End Function
+
+    ''' <summary>The text of a message box.</summary>
+    Public Function MessageText(box As Form) As String
+        Return CStr(box.GetType.GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(box))
+    End Function
+
     ''' <summary>Every control of that type inside the control, at any depth, in order.</summary>
     Public Function Descendants(Of T As Control)(parent As Control) As List(Of T)
         Dim result As New List(Of T)

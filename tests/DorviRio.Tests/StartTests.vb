@@ -2,23 +2,11 @@ Imports DorviRio.Controls
 
 <TestFixture>
 Public Class StartTests
-    Private station As Process
-
-    <TearDown>
-    Public Sub StopStation()
-        If station IsNot Nothing AndAlso Not station.HasExited Then station.Kill()
-        For Each f In Application.OpenForms.Cast(Of Form).ToList
-            f.Dispose()
-        Next
-    End Sub
+    Inherits DashboardTest
 
     <Test>
     Public Sub MainWindowShowsATileAndAnOnlineDotPerSystem()
-        Dim port As Integer
-        station = StartStation(port)
-        NewNeighborhood(Tuple.Create("Charger 1", port), Tuple.Create("Dead Station", FreePort()))
-
-        Dim form = MainForm()
+        Dim form = Start(Tuple.Create("Dead Station", FreePort()))
         Dim tiles = Descendants(Of SystemDockPanel)(form)
         Assert.That(tiles.Select(Function(t) t.system.Display), [Is].EquivalentTo({"Charger 1", "Dead Station"}))
 

@@ -5,7 +5,8 @@ Imports BeltadorEngine3.FormView
 
 Namespace BeltadorHybridUI
 
-    ''' <summary>Edits a system's fields. OK writes them to the system; Cancel sets its Display to "Nothing", which the callers read as cancelled.</summary>
+    ''' <summary>Edits a system's fields. OK writes them to the system and keeps them in System.xml (a system new to the
+    ''' neighbourhood joins it); Cancel sets its Display to "Nothing", which the callers read as cancelled.</summary>
     Public Class SystemForm
         Inherits Form
         Private ReadOnly grid As New PropertyGrid With {.Dock = DockStyle.Fill, .Name = "grid", .ToolbarVisible = False, .HelpVisible = False}
@@ -27,6 +28,13 @@ Namespace BeltadorHybridUI
             grid.SelectedObject = fields
             If ShowDialog() = DialogResult.OK Then
                 fields.Write(sys)
+                Dim hood = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance
+                If hood.Systems(sys.GUID) Is Nothing Then
+                    sys.StartWatching()
+                    hood.Join(sys)
+                Else
+                    hood.WriteSystemXml()
+                End If
             Else
                 sys.Display = "Nothing"
             End If

@@ -78,7 +78,8 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property TablesReady As Boolean
         Public ReadOnly Property EnvironmentItems As New NotifiableCollection(Of BeltadorEnvironmentItem)
 
-        Private ReadOnly watcher As Threading.Thread
+        Private watcher As Threading.Thread
+        Private watching As Boolean
 
         Public Sub New()
         End Sub
@@ -96,8 +97,8 @@ Namespace BeltadorNeighborhood
             Dim gen = Field(row, "Generation")
             If gen <> "" Then Generation = CType(CInt(gen), SystemGeneration)
             If watch Then
-                watcher = New Threading.Thread(AddressOf WatchStation) With {.IsBackground = True, .Name = "Watch " & Display}
-                watcher.Start()
+                StartWatching()
+                BeltadorNeighborhood.GetInstance.Join(Me)
             End If
         End Sub
 
@@ -149,12 +150,21 @@ Namespace BeltadorNeighborhood
             End Get
         End Property
 
-        ''' <summary>Asks the station every WatchInterval, on a thread of its own (the thread pool is busy with the tiles' screens).</summary>
-        Private Sub WatchStation()
-            Do
-                CheckStation()
-                Threading.Thread.Sleep(WatchInterval)
-            Loop
+        ''' <summary>Starts asking the station every WatchInterval whether it answers, on a thread of its own (the thread pool is busy with the tiles' screens).</summary>
+        Friend Sub StartWatching()
+            If watching Then Return
+            watching = True
+            watcher = New Threading.Thread(Sub()
+                                               While watching
+                                                   CheckStation()
+                                                   Threading.Thread.Sleep(WatchInterval)
+                                               End While
+                                           End Sub) With {.IsBackground = True, .Name = "Watch " & Display}
+            watcher.Start()
+        End Sub
+
+        Friend Sub StopWatching()
+            watching = False
         End Sub
 
         Private Sub CheckStation()
@@ -206,7 +216,17 @@ Namespace BeltadorNeighborhood
 
     Public Class BeltadorSystemGroup
         Implements IKeyed
+        Private _groupName As String
+        Friend Event NameChanged()
         Public Property GroupName As String
+            Get
+                Return _groupName
+            End Get
+            Set(value As String)
+                _groupName = value
+                RaiseEvent NameChanged()
+            End Set
+        End Property
         Public ReadOnly Property Systems As New NotifiableCollection(Of BeltadorSystem)
         Public Sub New(name As String)
             GroupName = name

@@ -43,6 +43,11 @@ Namespace BeltadorNeighborhood
             If Not path.EndsWith("\") AndAlso Not path.EndsWith("/") Then path &= "\"
             _BasePath = path
             Directory.CreateDirectory(path)
+            If _Systems IsNot Nothing Then
+                For Each s In _Systems
+                    s.StopWatching()
+                Next
+            End If
             _Systems = LoadSystems()
             AddHandler _Systems.CollectionChanged, Sub() WriteSystemXml()
             _SystemGroups = LoadGroups()
@@ -74,11 +79,29 @@ Namespace BeltadorNeighborhood
                 If row.Table.Columns.Contains("Generation") AndAlso Not IsDBNull(row("Generation")) AndAlso CInt(row("Generation")) = 2 Then
                     result.Add(New BeltadorSystem_Legacy_2_5(row))
                 Else
-                    result.Add(New BeltadorSystem(row, True))
+                    Dim sys As New BeltadorSystem(row, False)
+                    sys.StartWatching()
+                    result.Add(sys)
                 End If
             Next
             Return result
         End Function
+
+        ''' <summary>Makes a system part of the neighbourhood: it takes the place of the system with its GUID, in the
+        ''' systems and the groups, or else is added. System.xml and the groups follow.</summary>
+        Friend Sub Join(sys As BeltadorSystem)
+            Dim old = Systems(sys.GUID)
+            If old Is sys Then Return
+            If old Is Nothing Then
+                Systems.Add(sys)
+                Return
+            End If
+            old.StopWatching()
+            Systems(Systems.IndexOf(old)) = sys
+            For Each grp In SystemGroups.Where(Function(g) g.Systems.Contains(old))
+                grp.Systems(grp.Systems.IndexOf(old)) = sys
+            Next
+        End Sub
 
         ''' <summary>Writes the systems, in their order, to System.xml.</summary>
         Public Sub WriteSystemXml()
@@ -109,6 +132,8 @@ Namespace BeltadorNeighborhood
             For Each grp In SystemGroups
                 RemoveHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
                 AddHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
+                RemoveHandler grp.NameChanged, AddressOf WriteGroupXml
+                AddHandler grp.NameChanged, AddressOf WriteGroupXml
             Next
         End Sub
 

@@ -13,7 +13,7 @@ Namespace BeltadorSecurity
         Public Property Mode As Location_Mode = Location_Mode.Local
         Public Property RemoteHost As String = ""
         Public Property RemotePort As Integer
-        ''' <summary>Minutes a sign-in holds.</summary>
+        ''' <summary>Milliseconds a sign-in holds.</summary>
         Public Property LogoutTime As Integer
         Public ReadOnly Property LoggedInUserName As String
 

@@ -1,0 +1,26 @@
+''' <summary>A test of the dashboard: a stand-in station, a data folder of its own, and nothing left open after it.</summary>
+Public MustInherit Class DashboardTest
+    Protected station As Process
+    Protected port As Integer
+    Protected folder As String
+
+    ''' <summary>Starts the stand-in station and makes a neighbourhood of it (and of any other systems named) in a new data folder.</summary>
+    Protected Function Start(ParamArray others As Tuple(Of String, Integer)()) As Global.DorviRio.DorviRio
+        station = StartStation(port)
+        folder = NewNeighborhood({Tuple.Create("Charger 1", port)}.Concat(others).ToArray)
+        Return MainForm()
+    End Function
+
+    <TearDown>
+    Public Sub CloseAll()
+        If station IsNot Nothing AndAlso Not station.HasExited Then station.Kill()
+        For Each f In Application.OpenForms.Cast(Of Form).ToList
+            f.Dispose()
+        Next
+    End Sub
+
+    ''' <summary>The Display of each SYSTEM of the data folder's System.xml, in order.</summary>
+    Protected Function SavedSystems() As List(Of String)
+        Return XDocument.Load(folder & "System.xml").Root.Elements("SYSTEM").Select(Function(e) e.Element("Display").Value).ToList
+    End Function
+End Class

@@ -149,9 +149,7 @@ Partial Public Class DorviRio
         Dim menuGroup = DirectCast(DirectCast(sender, ToolStripMenuItem).OwnerItem, ToolStripMenuItem)
         For i = GroupingsToolStripMenuItem.DropDownItems.IndexOf(menuGroup) To 2 Step -1
             If TypeOf GroupingsToolStripMenuItem.DropDownItems(i).Tag Is BeltadorSystemGroup Then
-                BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.SystemGroups.Remove(
-                    CType(GroupingsToolStripMenuItem.DropDownItems(i).Tag, BeltadorSystemGroup)
-                )
+                CType(GroupingsToolStripMenuItem.DropDownItems(i).Tag, BeltadorSystemGroup).Systems.Remove(s)
                 CType(menuGroup.OwnerItem, ToolStripMenuItem).DropDownItems.Remove(menuGroup)
                 For j = 0 To GroupingsToolStripMenuItem.DropDownItems.Count - 1
                     If GroupingsToolStripMenuItem.DropDownItems(j).Tag Is menuGroup.Tag Then Exit For
@@ -420,6 +418,8 @@ Partial Public Class DorviRio
             Dim directory As String = dlg.SelectedPath & "/"
             DockPanel.Controls.Clear()
             GroupingsToolStripMenuItem.DropDownItems.Clear()
+            GroupingsToolStripMenuItem.DropDownItems.AddRange({AddGroupingToolStripMenuItem, XxxToolStripMenuItem})
+            mnuUnGrouped = Nothing
             BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().ReloadNeighborhood(directory)
             AddSystemAndGroupMenuItems()
             For Each item As BeltadorSystem In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems

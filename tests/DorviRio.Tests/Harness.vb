@@ -78,6 +78,12 @@ Public Module Harness
         Return Function() done
     End Function
 
+    ''' <summary>Raises a mouse event (Down, Move, Up) on a control as the mouse would.</summary>
+    Public Sub Mouse(c As Control, what As String, button As MouseButtons, x As Integer, y As Integer)
+        c.GetType.GetMethod("OnMouse" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(button, 1, x, y, 0)})
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>Clicks the button with that text in the form.</summary>
     Public Sub Click(form As Form, text As String)
         Descendants(Of Button)(form).First(Function(b) b.Text = text).PerformClick()
@@ -89,6 +95,53 @@ Public Module Harness
                                                                         Descendants(Of ComboBox)(f).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = path
                                                                         Click(f, button)
                                                                     End Sub)
+    End Function
+
+    ''' <summary>Answers the next folder dialog with a folder, opening the tree down to it from My Computer.</summary>
+    Public Function ChooseFolder(path As String) As Func(Of Boolean)
+        Return WhenShown(Function(f) f.Text = "Browse For Folder", Sub(f)
+                                                                       Dim tree = Descendants(Of TreeView)(f).Single
+                                                                       Dim realPath = Function(n As TreeNode) CStr(n.GetType.GetField("realPath", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(n))
+                                                                       Dim node = tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "My Computer")
+                                                                       node.Expand()
+                                                                       node = node.Nodes.Cast(Of TreeNode).First(Function(n) realPath(n) = "/")
+                                                                       For Each part In path.Trim("/"c).Split("/"c)
+                                                                           node.Expand()
+                                                                           Application.DoEvents()
+                                                                           node = node.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = part)
+                                                                       Next
+                                                                       tree.SelectedNode = node
+                                                                       Click(f, "OK")
+                                                                   End Sub)
+    End Function
+
+    ''' <summary>Answers the next InputBox with a text.</summary>
+    Public Function AnswerInput(title As String, text As String) As Func(Of Boolean)
+        Return WhenShown(Function(f) f.Text = title, Sub(f)
+                                                         Descendants(Of TextBox)(f).Single.Text = text
+                                                         Click(f, "OK")
+                                                     End Sub)
+    End Function
+
+    ''' <summary>Answers the next SystemForm: sets the fields named (name, value, name, value ...) and clicks the button.</summary>
+    Public Function AnswerSystemForm(button As String, ParamArray fields As String()) As Func(Of Boolean)
+        Return WhenShown(Function(f) TypeOf f Is BeltadorHybridUI.SystemForm, Sub(f)
+                                                                                  Dim edited = Descendants(Of PropertyGrid)(f).Single.SelectedObject
+                                                                                  For i = 0 To fields.Length - 1 Step 2
+                                                                                      edited.GetType.GetProperty(fields(i)).SetValue(edited, fields(i + 1))
+                                                                                  Next
+                                                                                  Click(f, button)
+                                                                              End Sub)
+    End Function
+
+    ''' <summary>Answers the next message box with OK (or the button named), keeping its text.</summary>
+    Public Function AnswerMessage(Optional button As String = "OK") As Func(Of String)
+        Dim text As String = Nothing
+        WhenShown(AddressOf IsMessageBox, Sub(f)
+                                              text = MessageText(f)
+                                              Click(f, button)
+                                          End Sub)
+        Return Function() text
     End Function
 
     ''' <summary>Whether the form is a message box.</summary>

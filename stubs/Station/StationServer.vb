@@ -99,6 +99,13 @@ Public Class StationServer
                     body = Envelope(target, 1, "System.String", Version)
                 Case "GETBEACON"
                     body = Envelope(target, 1, "System.String", Name)
+                Case "LOGIN"
+                    body = Login(target, Query(target))
+                Case "GETALLENVIRONMENTITEMS"
+                    Dim items = XDocument.Load(DataFolder & "Environment.xml").Root.Elements("ITEM").ToDictionary(Function(i) i.Element("Name").Value, Function(i) i.Element("Value").Value)
+                    body = Envelope(target, 1, items.GetType.FullName, Functions.SerializeToBase64(items))
+                Case "READ"
+                    body = Envelope(target, 1, "BeltadorEngine3.Components.Tags.TagList", Functions.SerializeToBase64(TagList()))
                 Case Else
                     body = Envelope(target, 0, "System.String", "The station does not serve " & command)
             End Select
@@ -108,6 +115,35 @@ Public Class StationServer
         stream.Write(head, 0, head.Length)
         stream.Write(bytes, 0, bytes.Length)
     End Sub
+
+    ''' <summary>Whether the user and password of Users.xml match, and the user may do what is asked: 1 yes, 2 signed in but not permitted, 0 no.</summary>
+    Private Function Login(target As String, q As Dictionary(Of String, String)) As String
+        Dim user = XDocument.Load(DataFolder & "Users.xml").Root.Elements("USER").FirstOrDefault(Function(u) u.Element("Name").Value = q("USER") AndAlso u.Element("Password").Value = q("PASSWORD"))
+        If user Is Nothing Then Return Envelope(target, 0, "System.String", "Unknown user or wrong password.")
+        Dim permissions = user.Elements("Permission").Select(Function(p) p.Value).ToList
+        If permissions.Contains("*") OrElse permissions.Contains(q("PERMISSION")) Then Return Envelope(target, 1, "System.String", "Permitted.")
+        Return Envelope(target, 2, "System.String", "User '" & q("USER") & "' may not " & q("PERMISSION") & ".")
+    End Function
+
+    ''' <summary>The station's tags (Tag.xml, TagGroup.xml) with their current values.</summary>
+    Private Function TagList() As BeltadorEngine3.Components.Tags.TagList
+        Dim list As New BeltadorEngine3.Components.Tags.TagList
+        Dim config = DataFolder & "Configuration" & Path.DirectorySeparatorChar
+        For Each g In XDocument.Load(config & "TagGroup.xml").Root.Elements("TAGGROUP")
+            Dim grp As New BeltadorEngine3.Components.Tags.TagGroup With {.GroupName = g.Element("GroupName").Value}
+            For Each t In XDocument.Load(config & "Tag.xml").Root.Elements("TAG").Where(Function(x) x.Element("GroupName").Value = grp.GroupName)
+                grp.Tags.Add(New BeltadorEngine3.Components.Tags.Tag With {.Name = t.Element("Name").Value, .GroupName = grp.GroupName, .Alias = t.Element("Alias")?.Value, .Value = TagValue(t)})
+            Next
+            list.TagGroups.Add(grp)
+        Next
+        Return list
+    End Function
+
+    ''' <summary>A tag's value now: its initial value, or a number that changes every second.</summary>
+    Private Shared Function TagValue(tag As XElement) As Object
+        If tag.Element("InitialValue") IsNot Nothing Then Return tag.Element("InitialValue").Value
+        Return Now.Second Mod 10
+    End Function
 
     Private Shared Function Envelope(request As String, status As Integer, objectClass As String, data As String, Optional compressed As Boolean = False) As String
         Return New XElement("BeltaDor_Response", New XElement("Response",

@@ -13,6 +13,7 @@ Public MustInherit Class DashboardTest
 
     <TearDown>
     Public Sub CloseAll()
+        StopAnswering()
         If station IsNot Nothing AndAlso Not station.HasExited Then station.Kill()
         For Each f In Application.OpenForms.Cast(Of Form).ToList
             f.Dispose()

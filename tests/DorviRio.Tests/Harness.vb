@@ -115,6 +115,24 @@ Public Module Harness
                                                                    End Sub)
     End Function
 
+    ''' <summary>Answers the next sign-in dialog with a user and password (Nothing: Cancel).</summary>
+    Public Function SignIn(user As String, Optional password As String = Nothing) As Func(Of Boolean)
+        Return WhenShown(Function(f) f.GetType.Name = "LoginScreen", Sub(f)
+                                                                         If user Is Nothing Then
+                                                                             Click(f, "Cancel")
+                                                                             Return
+                                                                         End If
+                                                                         Descendants(Of TextBox)(f).Single(Function(t) t.Name = "user").Text = user
+                                                                         Descendants(Of TextBox)(f).Single(Function(t) t.Name = "password").Text = If(password, user)
+                                                                         Click(f, "OK")
+                                                                     End Sub)
+    End Function
+
+    ''' <summary>The rows a stand-in form shows in its grids and trees.</summary>
+    Public Function ShownRows(f As Form) As Integer
+        Return Descendants(Of DataGridView)(f).Sum(Function(g) CType(g.DataSource, DataTable).Rows.Count) + Descendants(Of TreeView)(f).Sum(Function(t) t.Nodes.Count) + Descendants(Of ListView)(f).Sum(Function(l) l.Items.Count)
+    End Function
+
     ''' <summary>Answers the next InputBox with a text.</summary>
     Public Function AnswerInput(title As String, text As String) As Func(Of Boolean)
         Return WhenShown(Function(f) f.Text = title, Sub(f)
@@ -143,6 +161,28 @@ Public Module Harness
                                           End Sub)
         Return Function() text
     End Function
+
+    Private ReadOnly answering As New List(Of Timer)
+
+    ''' <summary>From now until StopAnswering, answers every message box with OK and keeps its text.</summary>
+    Public Function CollectMessages() As List(Of String)
+        Dim texts As New List(Of String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso IsMessageBox(x)).ToList
+                                   texts.Add(MessageText(f))
+                                   Click(f, "OK")
+                               Next
+                           End Sub
+        answering.Add(t)
+        t.Start()
+        Return texts
+    End Function
+
+    Public Sub StopAnswering()
+        answering.ForEach(Sub(t) t.Dispose())
+        answering.Clear()
+    End Sub
 
     ''' <summary>Whether the form is a message box.</summary>
     Public Function IsMessageBox(f As Form) As Boolean

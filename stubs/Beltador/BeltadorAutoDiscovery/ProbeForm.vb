@@ -44,14 +44,16 @@ Namespace BeltadorAutoDiscovery
             Return result
         End Function
 
-        ''' <summary>Asks each address, shows the stations that answer, and returns the one chosen (Nothing on Cancel).</summary>
+        ''' <summary>Asks each address (a thread each: the thread pool is busy with the tiles' screens), shows the stations
+        ''' that answer, and returns the one chosen (Nothing on Cancel).</summary>
         Public Function SelectBeacon() As BeaconLocation
-            Dim probes = Endpoints.Select(Function(ep) Task.Run(Function() Probe(ep.Item1, ep.Item2))).ToArray
             AddHandler Shown, Sub()
-                                  For Each t In probes
-                                      t.ContinueWith(Sub(done)
-                                                         If done.Result IsNot Nothing AndAlso Not IsDisposed Then BeginInvoke(Sub() found.Items.Add(done.Result))
-                                                     End Sub)
+                                  For Each ep In Endpoints()
+                                      Dim t As New Threading.Thread(Sub()
+                                                                        Dim beacon = Probe(ep.Item1, ep.Item2)
+                                                                        If beacon IsNot Nothing AndAlso Not IsDisposed Then BeginInvoke(Sub() found.Items.Add(beacon))
+                                                                    End Sub) With {.IsBackground = True}
+                                      t.Start()
                                   Next
                               End Sub
             If ShowDialog() = DialogResult.OK AndAlso found.SelectedItem IsNot Nothing Then Return CType(found.SelectedItem, Beacon).Location

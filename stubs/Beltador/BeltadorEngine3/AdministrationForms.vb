@@ -10,6 +10,13 @@ Namespace BeltadorEngine3
         Public Sub New()
             Text = "AnalogCalibration"
         End Sub
+        ''' <summary>Loads AnalogCalibration.xml from DataPath and shows it.</summary>
+        Protected Overrides Sub OnLoad(e As EventArgs)
+            Dim data As New DataSet
+            data.ReadBeltadorEngineXML(DataPath & "AnalogCalibration.xml")
+            ShowDataSets(Me, data)
+            MyBase.OnLoad(e)
+        End Sub
     End Class
 
     Public Class AdministrationCircuit

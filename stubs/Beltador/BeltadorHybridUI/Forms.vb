@@ -1,6 +1,7 @@
 ' Stand-in for the maker's BeltadorHybridUI library, which can't be had: the forms DorviRio opens,
 ' each showing what it is handed.
 Imports BeltadorNeighborhood
+Imports BeltadorEngine3
 Imports BeltadorEngine3.FormView
 
 Namespace BeltadorHybridUI
@@ -78,8 +79,11 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Documentation"
         End Sub
+        ''' <summary>Shows what the dashboard knows of the system.</summary>
         Public Sub DisplayForm(sys As BeltadorSystem)
             Text = "Documentation - " & sys.Display
+            ShowText(Me, String.Join(vbCrLf, {"System: " & sys.Display, "Type: " & sys.SystemType, "Serial number: " & sys.SerialNumber,
+                                               "Address: " & sys.HostToRead & ":" & sys.ListenPort, "Version: " & sys.AssemblyVersion}))
             Show()
         End Sub
     End Class
@@ -90,9 +94,17 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Environment"
         End Sub
-        Public Sub DisplayForm(sys As BeltadorSystem, items As DataSet)
+        ''' <summary>Shows the environment items that the station's answer carries.</summary>
+        Public Sub DisplayForm(sys As BeltadorSystem, answer As DataSet)
             Text = "Environment - " & sys.Display
-            ShowDataSets(Me, items)
+            Dim items = CType(BeltadorEngine3.Global.Functions.DeserializeFromBase64(CStr(answer.Tables("Response").Rows(0)("ObjectData"))), Dictionary(Of String, String))
+            Dim grid As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .Name = "items"}
+            grid.Columns.Add("Name", 220)
+            grid.Columns.Add("Value", 220)
+            For Each item In items
+                grid.Items.Add(New ListViewItem({item.Key, item.Value}))
+            Next
+            Controls.Add(grid)
             Show()
         End Sub
     End Class
@@ -133,16 +145,24 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Recipes"
         End Sub
+        ''' <summary>Shows the recipe's definition from the station's Recipe.xml, for the user signed in.</summary>
         Public Sub DisplayForm(host As String, port As String, recipeName As String, userName As String)
-            Text = "Recipes - " & recipeName
+            Text = "Recipes - " & recipeName & " (" & userName & ")"
+            Dim recipes As New DataSet
+            recipes.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Recipe.xml")
+            ShowDataSets(Me, recipes)
             Show()
         End Sub
     End Class
 
     Public Class RecipeRevisionViewer
         Inherits Form
+        ''' <summary>Loads the station's recipe revisions (RecipeRevisions.xml) to show them.</summary>
         Public Sub New(configurationPath As String)
             Text = "Recipe Revisions"
+            Dim revisions As New DataSet
+            revisions.ReadBeltadorEngineXML(configurationPath & "RecipeRevisions.xml")
+            ShowDataSets(Me, revisions)
         End Sub
     End Class
 
@@ -168,8 +188,12 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Reprint Labels"
         End Sub
+        ''' <summary>Shows the labels the station can print again (its PrintLink.xml).</summary>
         Public Sub DisplayDialog(host As String, port As String)
             Text = "Reprint Labels - " & host & ":" & port
+            Dim links As New DataSet
+            links.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%PrintLink.xml")
+            ShowDataSets(Me, links)
             ShowDialog()
         End Sub
     End Class

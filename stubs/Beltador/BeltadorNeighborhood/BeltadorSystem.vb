@@ -76,7 +76,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property Online As Boolean
         Public ReadOnly Property Tables As New TableCollection
         Public ReadOnly Property TablesReady As Boolean
-        Public ReadOnly Property EnvironmentItems As New NotifiableCollection(Of BeltadorEnvironmentItem)
+        Private _environmentItems As NotifiableCollection(Of BeltadorEnvironmentItem)
 
         Private watcher As Threading.Thread
         Private watching As Boolean
@@ -184,6 +184,22 @@ Namespace BeltadorNeighborhood
                 RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Online"))
             End If
         End Sub
+
+        ''' <summary>The station's environment items, asked for the first time they are wanted (none while it does not answer).</summary>
+        Public ReadOnly Property EnvironmentItems As NotifiableCollection(Of BeltadorEnvironmentItem)
+            Get
+                If _environmentItems IsNot Nothing Then Return _environmentItems
+                Dim items As New NotifiableCollection(Of BeltadorEnvironmentItem)
+                Try
+                    For Each item In CType(StationClient.RequestObject(HostToRead, ListenPort, "/GETALLENVIRONMENTITEMS"), Dictionary(Of String, String))
+                        items.Add(New BeltadorEnvironmentItem(item.Key, item.Value))
+                    Next
+                    _environmentItems = items
+                Catch ex As Exception
+                End Try
+                Return items
+            End Get
+        End Property
 
         ''' <summary>The time of the newest file in the system's cache folder.</summary>
         Public Function GetLastCacheDateTime() As String

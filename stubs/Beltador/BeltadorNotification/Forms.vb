@@ -1,4 +1,6 @@
 ' Stand-in for the maker's BeltadorNotification library, which can't be had.
+Imports BeltadorEngine3
+Imports BeltadorEngine3.FormView
 
 Namespace BeltadorNotification
     Public Class MailConfigForm
@@ -6,8 +8,11 @@ Namespace BeltadorNotification
         Public Sub New()
             Text = "Mail"
         End Sub
+        ''' <summary>Loads the station's Mail.xml and shows it.</summary>
         Public Sub DisplayFromRemote(host As String, port As String)
-            Text &= " - " & host & ":" & port
+            Dim mail As New DataSet
+            mail.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Mail.xml")
+            ShowDataSets(Me, mail)
             Show()
         End Sub
     End Class

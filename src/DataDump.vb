@@ -176,6 +176,7 @@ Public Class DataDump
                     lblMessage.Text = "Fetching export of table '" & tableName & "'"
                     endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName
                     Try
+                        ds = New DataSet
                         ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
                         ds.ReadXml(endpoint)
                         If ds.Tables("RESPONSE").Rows(0).Item("ResponseStatus") = 1 Then

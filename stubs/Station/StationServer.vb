@@ -5,6 +5,7 @@ Imports System.Drawing.Imaging
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Xml.Linq
+Imports System.Data
 Imports BeltadorEngine3.Global
 
 Public Class StationServer
@@ -94,27 +95,148 @@ Public Class StationServer
                 body = IO.File.ReadAllText(file)
             End If
         Else
-            Select Case command
-                Case "GETVERSION"
-                    body = Envelope(target, 1, "System.String", Version)
-                Case "GETBEACON"
-                    body = Envelope(target, 1, "System.String", Name)
-                Case "LOGIN"
-                    body = Login(target, Query(target))
-                Case "GETALLENVIRONMENTITEMS"
-                    Dim items = XDocument.Load(DataFolder & "Environment.xml").Root.Elements("ITEM").ToDictionary(Function(i) i.Element("Name").Value, Function(i) i.Element("Value").Value)
-                    body = Envelope(target, 1, items.GetType.FullName, Functions.SerializeToBase64(items))
-                Case "READ"
-                    body = Envelope(target, 1, "BeltadorEngine3.Components.Tags.TagList", Functions.SerializeToBase64(TagList()))
-                Case Else
-                    body = Envelope(target, 0, "System.String", "The station does not serve " & command)
-            End Select
+            Try
+                body = Answer(target, command)
+            Catch ex As Exception
+                body = Envelope(target, 0, "System.String", ex.Message)
+            End Try
         End If
         Dim bytes = Encoding.UTF8.GetBytes(body)
         Dim head = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Type: text/xml; charset=utf-8" & vbCrLf & "Content-Length: " & bytes.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
         stream.Write(head, 0, head.Length)
         stream.Write(bytes, 0, bytes.Length)
     End Sub
+
+    ''' <summary>The envelope answering a request; one the station cannot serve has a ResponseStatus other than 1 and says why.</summary>
+    Private Function Answer(target As String, command As String) As String
+        Dim body As String
+        Select Case command
+            Case "GETVERSION"
+                body = Envelope(target, 1, "System.String", Version)
+            Case "GETBEACON"
+                body = Envelope(target, 1, "System.String", Name)
+            Case "LOGIN"
+                body = Login(target, Query(target))
+            Case "GETALLENVIRONMENTITEMS"
+                Dim items = XDocument.Load(DataFolder & "Environment.xml").Root.Elements("ITEM").ToDictionary(Function(i) i.Element("Name").Value, Function(i) i.Element("Value").Value)
+                body = Envelope(target, 1, items.GetType.FullName, Functions.SerializeToBase64(items))
+            Case "READ"
+                body = Envelope(target, 1, "BeltadorEngine3.Components.Tags.TagList", Functions.SerializeToBase64(TagList()))
+            Case "GETSPECIALTAG"
+                body = Envelope(target, 1, "System.String", ConfigFolder)
+            Case "GETDIRECTORYINFO"
+                Dim folder = StationPath(Query(target)("PATH"))
+                body = If(folder Is Nothing OrElse Not Directory.Exists(folder), Envelope(target, 0, "System.String", "No such folder."),
+                          Envelope(target, 1, "BeltadorEngine3.BeltadorDirectoryInfo", Functions.SerializeToBase64(New BeltadorEngine3.BeltadorDirectoryInfo(New DirectoryInfo(folder), Query(target)("PATH")))))
+            Case "GETFILE"
+                Dim file = StationPath(Query(target)("PATH"))
+                body = If(file Is Nothing OrElse Not IO.File.Exists(file), Envelope(target, 0, "System.String", "No such file."),
+                          Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeToBase64(New BeltadorEngine3.BeltaDorFile(file))))
+            Case "GETCONFIGURATIONBACKUP"
+                body = Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeToBase64(Backup(Query(target))))
+            Case "RESTART"
+                Dim q = Query(target)
+                Record("Restart KillHMI=" & q("KillHMI") & " UpdateStaged=" & q("UpdateStaged") & " ZipFile=" & q("ZipFile"))
+                body = Envelope(target, 1, "System.String", "Restart requested (KillHMI=" & q("KillHMI") & ", UpdateStaged=" & q("UpdateStaged") & ", ZipFile=" & q("ZipFile") & ").")
+            Case "PUTUPDATEZIP"
+                Dim zip = CType(Functions.DeserializeFromBase64(Query(target)("File")), BeltadorEngine3.BeltaDorFile)
+                Directory.CreateDirectory(DataFolder & "Updates")
+                zip.Save(DataFolder & "Updates" & Path.DirectorySeparatorChar & Path.GetFileName(zip.Name))
+                Record("PutUpdateZip " & zip.Name)
+                body = Envelope(target, 1, "System.String", "Update " & zip.Name & " staged.")
+            Case "GETDATA"
+                body = GetData(target, Query(target))
+            Case "COMMAND"
+                body = Envelope(target, 1, "System.String", RunCommand(Query(target)("TEXT")))
+            Case Else
+                body = Envelope(target, 0, "System.String", "The station does not serve " & command)
+        End Select
+        Return body
+    End Function
+
+    ''' <summary>Where the station keeps its configuration, as it tells it.</summary>
+    Private ReadOnly Property ConfigFolder As String
+        Get
+            Return DataFolder & "Configuration" & Path.DirectorySeparatorChar
+        End Get
+    End Property
+
+    ''' <summary>A path the dashboard names (with the configuration token, or under ConfigFolder) as a path of the data folder; Nothing outside it.</summary>
+    Private Function StationPath(requested As String) As String
+        Dim p = requested.Replace(CONFIG_TOKEN, ConfigFolder).Replace("\"c, Path.DirectorySeparatorChar)
+        If Not Path.IsPathRooted(p) Then p = ConfigFolder & p
+        p = Path.GetFullPath(p)
+        Return If(p.StartsWith(DataFolder), p, Nothing)
+    End Function
+
+    ''' <summary>Keeps what the station was asked to do in Requests.log.</summary>
+    Private Sub Record(text As String)
+        SyncLock Me
+            IO.File.AppendAllText(DataFolder & "Requests.log", Now.ToString("s") & " " & text & Environment.NewLine)
+        End SyncLock
+    End Sub
+
+    ''' <summary>A zip of the configuration files and of the parts of the data folder asked for.</summary>
+    Private Function Backup(q As Dictionary(Of String, String)) As BeltadorEngine3.BeltaDorFile
+        Dim parts As New List(Of String) From {"Configuration"}
+        For Each part In {"LOG:Configuration/Log", "CACHE:Cache", "BACKUP:Backups", "BINARIES:Binaries", "SYSTEMDB:SystemDB"}
+            Dim kv = part.Split(":"c)
+            If q.ContainsKey(kv(0)) AndAlso q(kv(0)).ToUpper = "TRUE" Then parts.Add(kv(1))
+        Next
+        Using ms As New MemoryStream
+            Using zip As New Compression.ZipArchive(ms, Compression.ZipArchiveMode.Create)
+                For Each part In parts
+                    Dim folder = DataFolder & part.Replace("/"c, Path.DirectorySeparatorChar)
+                    If Not Directory.Exists(folder) Then Continue For
+                    Dim files = If(part = "Configuration", Directory.GetFiles(folder), Directory.GetFiles(folder, "*", SearchOption.AllDirectories))
+                    For Each file In files
+                        Dim entry = zip.CreateEntry(file.Substring(DataFolder.Length).Replace(Path.DirectorySeparatorChar, "/"c))
+                        Using es = entry.Open
+                            Dim bytes = IO.File.ReadAllBytes(file)
+                            es.Write(bytes, 0, bytes.Length)
+                        End Using
+                    Next
+                Next
+            End Using
+            Return New BeltadorEngine3.BeltaDorFile(Name.Replace(" ", "") & "_Backup_" & Now.ToString("yyyyMMdd_HHmmss") & ".zip", ms.ToArray)
+        End Using
+    End Function
+
+    ''' <summary>The rows of a table of the station (Tables folder) as a file of CSV or XML, compressed.</summary>
+    Private Function GetData(target As String, q As Dictionary(Of String, String)) As String
+        Dim table = If(q.ContainsKey("TABLE"), q("TABLE"), "")
+        Dim file = DataFile("Tables\" & table & ".xml")
+        If file Is Nothing Then Return Envelope(target, 0, "System.String", "The station has no table '" & table & "'.")
+        Dim data As New DataSet
+        data.ReadXml(file)
+        Dim csv = q.ContainsKey("RETURNFORMAT") AndAlso q("RETURNFORMAT").ToUpper = "CSV"
+        Dim text As String = data.GetXml
+        If csv Then
+            Dim t = data.Tables(0)
+            Dim quote = Function(v As Object) """" & Convert.ToString(v).Replace("""", """""") & """"
+            text = String.Join(",", t.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)) & vbCrLf &
+                   String.Concat(t.Rows.Cast(Of DataRow).Select(Function(r) String.Join(",", r.ItemArray.Select(quote)) & vbCrLf))
+        End If
+        Dim export As New BeltadorEngine3.BeltaDorFile(table & If(csv, ".csv", ".xml"), Encoding.UTF8.GetBytes(text))
+        Return Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeCompressedObjectToBase64(export), True)
+    End Function
+
+    ''' <summary>The stand-in station runs nothing: it lists (dir) and shows (type) the files of its configuration folder.</summary>
+    Private Function RunCommand(text As String) As String
+        Dim words = text.Trim.Split({" "c}, 2)
+        Select Case words(0).ToLower
+            Case "dir"
+                Dim folder = StationPath(If(words.Length > 1, words(1), ""))
+                If folder Is Nothing OrElse Not Directory.Exists(folder) Then Return "No such folder."
+                Return String.Join(vbCrLf, Directory.GetDirectories(folder).Select(Function(d) "<DIR> " & Path.GetFileName(d)).Concat(Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f))))
+            Case "type"
+                Dim file = If(words.Length > 1, StationPath(words(1)), Nothing)
+                If file Is Nothing OrElse Not IO.File.Exists(file) Then Return "No such file."
+                Return IO.File.ReadAllText(file)
+            Case Else
+                Return "The stand-in station runs no programs; it knows 'dir [folder]' and 'type <file>'."
+        End Select
+    End Function
 
     ''' <summary>Whether the user and password of Users.xml match, and the user may do what is asked: 1 yes, 2 signed in but not permitted, 0 no.</summary>
     Private Function Login(target As String, q As Dictionary(Of String, String)) As String

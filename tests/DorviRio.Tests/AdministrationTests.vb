@@ -72,12 +72,7 @@ Public Class AdministrationTests
 
     <Test>
     Public Sub AStationFileThatIsMissingGivesTheLoadFailureMessage()
-        Dim data = Path.Combine(Path.GetTempPath, "station-" & Guid.NewGuid.ToString("N"))
-        My.Computer.FileSystem.CopyDirectory(Path.Combine(TestContext.CurrentContext.TestDirectory, "data"), data)
-        File.Delete(Path.Combine(data, "Configuration", "PLC.xml"))
-        station = StartStation(port, data)
-        folder = NewNeighborhood(Tuple.Create("Charger 1", port))
-        Dim form = MainForm()
+        Dim form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "PLC.xml"))))
         SignIn("admin")
         Dim told = AnswerMessage()
         StationMenu(form, "Admin Tools", "Administration", "PLC Administration").PerformClick()

@@ -16,6 +16,7 @@ Namespace BeltadorComponents.Video
         Public Property Address As String
         Public Sub New(configurationPath As String)
             Text = "Remote File Drop"
+            Controls.Add(New Label With {.Dock = DockStyle.Fill, .Name = "path", .Text = "Files dropped here go to " & configurationPath})
         End Sub
     End Class
 End Namespace

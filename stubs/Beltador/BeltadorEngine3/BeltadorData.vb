@@ -108,8 +108,13 @@ Namespace BeltadorEngine3.BeltadorData
     End Class
 
     Public Class modGenerateExcelReport
+        ''' <summary>Writes the data set's first table as the one sheet of an .xlsx file (with MiniExcel); returns the file's path.</summary>
         Public Shared Function SingleSheetExcelDocument(ds As DataSet) As Task(Of String)
-            Throw New NotImplementedException("Excel export comes with the output data jobs.")
+            Return Task.Run(Function()
+                                Dim path = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xlsx")
+                                MiniExcelLibs.MiniExcel.SaveAs(path, ds.Tables(0))
+                                Return path
+                            End Function)
         End Function
     End Class
 

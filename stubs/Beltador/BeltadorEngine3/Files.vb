@@ -13,13 +13,20 @@ Namespace BeltadorEngine3
             FileBytes = File.ReadAllBytes(path)
         End Sub
 
+        Public Sub New(name As String, bytes As Byte())
+            Me.Name = name
+            FileBytes = bytes
+        End Sub
+
         Public ReadOnly Property Length As Long
             Get
                 Return FileBytes.LongLength
             End Get
         End Property
 
+        ''' <summary>Writes the file, making its folder where there is none.</summary>
         Public Sub Save(path As String)
+            Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(path)))
             File.WriteAllBytes(path, FileBytes)
         End Sub
     End Class

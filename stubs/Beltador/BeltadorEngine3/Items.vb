@@ -1,5 +1,7 @@
 ' Stand-in for the maker's BeltadorEngine3 library, which can't be had.
 
+Imports BeltadorEngine3.FormView
+
 Namespace BeltadorEngine3
 
     ''' <summary>A named setting of the dashboard or a station. Setting Value raises ValueChanged, so its owner can keep it.</summary>
@@ -89,8 +91,10 @@ Namespace BeltadorEngine3
             Me.log = log
             Show()
         End Sub
-        Public Sub LoadLogFiles(sender As Object, e As Object)
-            Throw New NotImplementedException("The engine log comes with the station file jobs.")
+        ''' <summary>Shows the log files named (local copies of the station's).</summary>
+        Public Sub LoadLogFiles(sender As Object, files As String())
+            Controls.Clear()
+            ShowText(Me, String.Join(vbCrLf, files.Where(Function(f) f IsNot Nothing AndAlso File.Exists(f)).Select(Function(f) File.ReadAllText(f))))
         End Sub
     End Class
 

@@ -130,8 +130,24 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Output"
         End Sub
+        ''' <summary>Shows each of the system's tables and its rows: from the station (GetData), or from the cache when the system works offline.</summary>
         Public Sub DisplayForm(sys As BeltadorSystem)
             Text = "Output - " & sys.Display
+            Dim tables As New List(Of DataSet)
+            If OutputControl.OfflineSystem IsNot Nothing Then
+                For Each file In If(Directory.Exists(sys.CacheFolder), Directory.GetFiles(sys.CacheFolder, "*.xml"), {})
+                    Dim name = Path.GetFileNameWithoutExtension(file)
+                    If name.ToUpper <> "ENVIRONMENT_INFO" Then tables.Add(sys.SystemData(name).DataSet)
+                Next
+            Else
+                Dim definitions As New DataSet
+                definitions.ReadBeltadorEngineXML("http://" & sys.HostToRead & ":" & sys.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
+                For Each table As DataRow In definitions.Tables("Table").Rows
+                    Dim rows = sys.FetchTable(CStr(table("Name")))
+                    If rows IsNot Nothing Then tables.Add(rows)
+                Next
+            End If
+            ShowDataSets(Me, tables.ToArray)
         End Sub
         Public Sub DisplayForm(sys As BeltadorSystem, table As String, criteria As BeltadorEngine3.BeltadorData.CriterionCollection)
             Text = "Output - " & sys.Display & " - " & table

@@ -177,6 +177,12 @@ Namespace BeltadorNeighborhood
                 End If
             Catch ex As Exception
             End Try
+            If answers AndAlso Not TablesReady Then
+                Try
+                    LoadTables()
+                Catch ex As Exception
+                End Try
+            End If
             If answers <> _Online OrElse listenerAdded Then
                 listenerAdded = False
                 _Online = answers
@@ -216,8 +222,46 @@ Namespace BeltadorNeighborhood
             Return New CachedSystemDataTable(ds)
         End Function
 
+        ''' <summary>A table's rows as the station sends them (its GetData as XML); Nothing when it refuses.</summary>
+        Friend Function FetchTable(name As String) As DataSet
+            Dim row = StationClient.Request(HostToRead, ListenPort, "/GetData?RETURNFORMAT=XML&TABLE=" & Uri.EscapeDataString(name))
+            If CInt(row("ResponseStatus")) <> 1 Then Return Nothing
+            Dim file = CType([Global].Functions.DeserializeCompressedObjectFromBase64(CStr(row("ObjectData"))), BeltaDorFile)
+            Dim ds As New DataSet
+            ds.ReadXml(New MemoryStream(file.FileBytes))
+            Return ds
+        End Function
+
+        ''' <summary>Keeps the rows of each of the station's tables in the cache folder, for working offline.</summary>
         Public Sub CacheOutputData()
-            Throw New NotImplementedException("Caching output data comes with the data analysis jobs.")
+            FirstTimeCache = Not Directory.Exists(CacheFolder) OrElse Directory.GetFiles(CacheFolder, "*.xml").Length = 0
+            isCaching = True
+            PercentCached = 0
+            Directory.CreateDirectory(CacheFolder)
+            For i = 0 To Tables.Count - 1
+                FetchTable(Tables(i).Name)?.WriteXml(CacheFolder & Tables(i).Name & ".xml")
+                PercentCached = (i + 1) * 100 \ Tables.Count
+            Next
+            isCaching = False
+        End Sub
+
+        ''' <summary>Reads the station's table definitions (its Table.xml) into Tables; TablesReady follows.</summary>
+        Private Sub LoadTables()
+            Dim definitions As New DataSet
+            definitions.ReadBeltadorEngineXML("http://" & HostToRead & ":" & ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
+            Dim text = Function(r As DataRow, c As String) If(r.Table.Columns.Contains(c) AndAlso Not IsDBNull(r(c)), CStr(r(c)), "")
+            Tables.Clear()
+            For Each t As DataRow In definitions.Tables("Table").Rows
+                Dim table As New Table With {.Name = text(t, "Name"), .DatabaseName = text(t, "DatabaseName"), .Display = text(t, "Display"),
+                    .CodeField = text(t, "CodeField"), .SerialField = text(t, "SerialField"), .DateField = text(t, "DateField")}
+                If table.DatabaseName = "" Then table.DatabaseName = table.Name
+                For Each f In t.GetChildRows("Table_Field")
+                    table.Fields.Add(New Field(f))
+                Next
+                Tables.Add(table)
+            Next
+            _TablesReady = True
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("TablesReady"))
         End Sub
     End Class
 

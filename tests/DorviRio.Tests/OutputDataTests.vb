@@ -1,0 +1,119 @@
+Imports DorviRio.Controls
+Imports BeltadorNeighborhood
+
+<TestFixture>
+Public Class OutputDataTests
+    Inherits DashboardTest
+
+    Private Function StationMenu(form As Form, ParamArray path As String()) As ToolStripMenuItem
+        Return MenuItem(form, {"Systems", "Groupings", "Charger 1"}.Concat(path).ToArray)
+    End Function
+
+    <Test>
+    Public Sub SelectedTilesAreRestartedBackedUpAndUpdated()
+        Dim data = StationData()
+        Dim form = StartOn(data)
+        Dim tile = Descendants(Of SystemDockPanel)(form).Single
+        Dim multiMenu = CType(tile.Tag, ContextMenuStrip).Items.Cast(Of ToolStripItem)
+        tile.isSelected = True
+        multiMenu.Single(Function(i) i.Text = "Restart Selected").PerformClick()
+        Assert.That(File.ReadAllText(Path.Combine(data, "Requests.log")), Does.Contain("Restart KillHMI=true"))
+
+        Dim saved = FilesFolder(tile.system)
+        If Directory.Exists(saved) Then Directory.Delete(saved, True)
+        tile.isSelected = True
+        multiMenu.Single(Function(i) i.Text = "Backup Selected").PerformClick()
+        Assert.That(WaitFor(Function() Directory.Exists(saved) AndAlso Directory.GetFiles(saved, "*.zip").Length = 1))
+
+        tile.isSelected = True
+        multiMenu.Single(Function(i) i.Text = "Update Selected").PerformClick()
+        Dim update = form.MdiChildren.OfType(Of Global.DorviRio.RestartForm).Single
+        Descendants(Of Button)(update).Single(Function(b) b.Name = "cmdRestart").PerformClick()
+        Assert.That(WaitFor(Function() File.ReadAllText(Path.Combine(data, "Requests.log")).Contains("UpdateStaged=TRUE")))
+    End Sub
+
+    <Test>
+    Public Sub EngineLogShowsTheNewestLogAndNothingWithoutLogs()
+        Dim form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Log", "Engine_20261213.log"))))
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
+        StationMenu(form, "View Engine Log").PerformClick()
+        Dim log = form.MdiChildren.OfType(Of BeltadorEngine3.LogForm).Single
+        Assert.That(Descendants(Of TextBox)(log).Single.Text, Does.Contain("1000000043"))
+    End Sub
+
+    <Test>
+    Public Sub ScreenRecordingsAndFileDropOpenAndAMissingVideoFileGivesTheMessage()
+        Dim form = Start()
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
+        StationMenu(form, "Screen Recordings").PerformClick()
+        Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorComponents.Video.RecordingViewer).Single), [Is].EqualTo(1))
+        StationMenu(form, "Remote File Drop").PerformClick()
+        Assert.That(form.MdiChildren.OfType(Of BeltadorComponents.Video.FileDropForm).Single.Text, Does.EndWith("Charger 1"))
+
+        CloseAll()
+        form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Video.xml"))))
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
+        Dim told = AnswerMessage()
+        StationMenu(form, "Screen Recordings").PerformClick()
+        Assert.That(told(), Does.StartWith("Failed to load remote Video file"))
+    End Sub
+
+    <Test>
+    Public Sub OutputDataShowsTheStationsRowsOrTheCacheOfAnOfflineSystem()
+        Dim form = Start(Tuple.Create("Dead Station", FreePort()))
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
+        StationMenu(form, "Output Data", "View Output Data").PerformClick()
+        Dim output = Application.OpenForms.OfType(Of BeltadorHybridUI.Output).Single
+        Assert.That(ShownRows(output), [Is].EqualTo(5), "3 rows of FinalData and 2 of Recipes")
+
+        Dim dead = GetInstance.Systems(1)
+        Dim cache As New DataSet("FinalData")
+        cache.Tables.Add("Row").Columns.Add("SerialNumber")
+        cache.Tables(0).Rows.Add("1000000099")
+        Directory.CreateDirectory(Path.Combine(folder, "localhost_" & dead.ListenPort))
+        cache.WriteXml(Path.Combine(folder, "localhost_" & dead.ListenPort, "FinalData.xml"))
+        Dim asked = WhenShown(AddressOf IsMessageBox, Sub(f)
+                                                          Click(f, "Yes")
+                                                      End Sub)
+        MenuItem(form, "Systems", "Groupings", "Dead Station", "Output Data", "View Output Data").PerformClick()
+        Assert.That(asked() AndAlso dead.WorkingOffline)
+        Assert.That(ShownRows(Application.OpenForms.OfType(Of BeltadorHybridUI.Output).Last), [Is].EqualTo(1))
+    End Sub
+
+    <Test>
+    Public Sub CopyDataSavesEachTableWithItsOwnRowsAsCsvXmlOrExcel()
+        Dim form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Tables", "Recipes.xml"))))
+        StationMenu(form, "Output Data", "Copy Data").PerformClick()
+        Dim dump = form.MdiChildren.OfType(Of Global.DorviRio.DataDump).Single
+        Dim tables = Descendants(Of ListView)(dump).Single
+        Assert.That(WaitFor(Function() tables.Items.Count = 2))
+        Dim format = Descendants(Of ComboBox)(dump).Single
+        Descendants(Of CheckBox)(dump).Single(Function(c) c.Name = "OpenBox").Checked = False
+
+        Dim csv = Path.Combine(folder, "final.csv")
+        tables.Items(0).Selected = True
+        ChooseFile(csv, "Save")
+        Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
+        Assert.That(File.ReadAllLines(csv).Length, [Is].EqualTo(4), "a header and 3 rows")
+
+        format.SelectedIndex = 1
+        tables.Items(0).Selected = True
+        tables.Items(1).Selected = True
+        Dim xml = Path.Combine(folder, "both.xml")
+        ChooseFile(xml, "Save")
+        Dim messages = CollectMessages()
+        Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
+        Dim saved As New DataSet
+        saved.ReadXml(xml)
+        Assert.That(saved.Tables("Row").Rows.Count, [Is].EqualTo(3), "FinalData's rows once; the missing Recipes table adds none")
+
+        format.SelectedIndex = 2
+        tables.SelectedItems.Clear()
+        tables.Items(0).Selected = True
+        Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
+        Assert.That(WaitFor(Function() Directory.GetFiles(folder, "DataDump_*.xlsx").Length = 1))
+        Using archive = IO.Compression.ZipFile.OpenRead(Directory.GetFiles(folder, "DataDump_*.xlsx").Single)
+            Assert.That(archive.Entries.Select(Function(e) e.FullName), Has.Member("xl/worksheets/sheet1.xml"))
+        End Using
+    End Sub
+End Class

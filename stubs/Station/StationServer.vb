@@ -113,6 +113,10 @@ Public Class StationServer
         Select Case command
             Case "GETVERSION"
                 body = Envelope(target, 1, "System.String", Version)
+            Case "STARTRECORDING", "STOPRECORDING"
+                recording = command = "STARTRECORDING"
+                Record(command)
+                body = Envelope(target, 1, "System.String", If(recording, "Recording.", "Recording stopped."))
             Case "GETBEACON"
                 body = Envelope(target, 1, "System.String", Name)
             Case "LOGIN"
@@ -289,16 +293,31 @@ Public Class StationServer
                 Dim length = BitConverter.GetBytes(data.Length)
                 stream.Write(length, 0, 4)
                 stream.Write(data, 0, data.Length)
+            Case "SENDMOUSEEVENT"
+                If q("EVENT") = "MOVE" Then
+                    pointer = New Point(CInt(q("X")), CInt(q("Y")))
+                Else
+                    lastInput = "Mouse " & q("BUTTON") & " " & q("DIR")
+                    Record(lastInput)
+                End If
+            Case "SENDKEYEVENT"
+                lastInput = "Key " & q("KEY") & " " & q("DIR")
+                Record(lastInput)
         End Select
     End Sub
 
-    ''' <summary>The station's screen: its name and the time, as PNG bytes.</summary>
+    Private pointer As Point
+    Private lastInput As String = ""
+    Private recording As Boolean
+
+    ''' <summary>The station's screen: its name, the time, the pointer and the last input it was sent, and whether it records, as PNG bytes.</summary>
     Private Function RenderScreen(width As Integer, height As Integer) As Byte()
         Using bmp As New Bitmap(width, height), g = Graphics.FromImage(bmp), ms As New MemoryStream
             g.Clear(Color.FromArgb(30, 60, 90))
             Using f As New Font(FontFamily.GenericSansSerif, Math.Max(6, height / 10.0F), GraphicsUnit.Pixel)
                 Dim format As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-                g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss"), f, Brushes.White, New RectangleF(0, 0, width, height), format)
+                g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss") & vbLf & lastInput & If(recording, vbLf & "REC", ""), f, Brushes.White, New RectangleF(0, 0, width, height), format)
+                g.FillEllipse(Brushes.Yellow, pointer.X * width \ 800 - 4, pointer.Y * height \ 600 - 4, 8, 8)
             End Using
             bmp.Save(ms, ImageFormat.Png)
             Return ms.ToArray

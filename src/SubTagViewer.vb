@@ -154,9 +154,9 @@ Public Class SubTagViewer
 
                                                            Dim values As String() = Nothing
                                                            Try
-                                                               values = {"", tag.Name, tag.Value.ToString()}
+                                                               values = {"", tag.Name, tag.Value.ToString(), tag.Alias}
                                                            Catch ex As Exception
-                                                               values = {"", tag.Name, "ERR"}
+                                                               values = {"", tag.Name, "ERR", tag.Alias}
                                                            End Try
 
                                                            'I think this is hackery to push things to the top of the Taglist/combo box.

@@ -34,7 +34,7 @@ Namespace BeltadorHMI
         Public Sub New()
             Text = "Tag Viewer"
             Size = New Size(600, 500)
-            For Each c In {"Name", "Value", "Group", "Alias"}
+            For Each c In {"Group", "Name", "Value", "Alias"}
                 lvTagList.Columns.Add(c, 140)
             Next
             lvTagList.ContextMenuStrip = New ContextMenuStrip
@@ -48,15 +48,13 @@ Namespace BeltadorHMI
         Protected Overridable Sub AddToMonitorToolStripMenuItem_Click(sender As Object, e As EventArgs)
         End Sub
 
-        ''' <summary>Adds a row to the list, in the list view group of its tag's group.</summary>
+        ''' <summary>Adds a row to the list (from any thread).</summary>
         Protected Sub AddLVIToListView(item As ListViewItem)
-            Dim t = TryCast(item.Tag, Tag)
-            If t IsNot Nothing Then
-                Dim grp = lvTagList.Groups(t.GroupName)
-                If grp Is Nothing Then grp = lvTagList.Groups.Add(t.GroupName, t.GroupName)
-                item.Group = grp
+            If lvTagList.InvokeRequired Then
+                lvTagList.BeginInvoke(Sub() lvTagList.Items.Add(item))
+            Else
+                lvTagList.Items.Add(item)
             End If
-            lvTagList.Items.Add(item)
         End Sub
 
         ''' <summary>Shows this viewer as the monitor of another one.</summary>

@@ -13,9 +13,9 @@ Public Module Harness
         Return port
     End Function
 
-    ''' <summary>Starts the stand-in station on a free port, serving the data folder given (its own by default).</summary>
-    Public Function StartStation(ByRef port As Integer, Optional dataFolder As String = Nothing) As Process
-        port = FreePort()
+    ''' <summary>Starts the stand-in station on a free port (or again on the one given), serving the data folder given (its own by default).</summary>
+    Public Function StartStation(ByRef port As Integer, Optional dataFolder As String = Nothing, Optional samePort As Boolean = False) As Process
+        If Not samePort Then port = FreePort()
         Dim exe = Path.Combine(TestContext.CurrentContext.TestDirectory, "Station.exe")
         Dim args = """" & exe & """ " & port & If(dataFolder Is Nothing, "", " """ & dataFolder & """")
         Dim p = Process.Start(New ProcessStartInfo("mono", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})

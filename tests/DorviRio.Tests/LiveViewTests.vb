@@ -24,4 +24,34 @@ Public Class LiveViewTests
         Assert.That(WaitFor(Function() watched.Items.Count = 1))
         Assert.That(CStr(watched.Items(0).Tag), [Is].EqualTo("Charge.Weight"))
     End Sub
+
+    <Test>
+    Public Sub LiveScreenTakesControlAndRecords()
+        Dim data = StationData()
+        Dim form = StartOn(data)
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
+        MenuItem(form, "Systems", "Groupings", "Charger 1", "Open Live Screen").PerformClick()
+        Dim live = form.MdiChildren.OfType(Of Global.DorviRio.LiveScreen).Single
+        Dim menu = CType(live.GetType.GetProperty("ContextMenuStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(live), ContextMenuStrip).Items.OfType(Of ToolStripMenuItem)
+        SignIn("admin")
+        menu.Single(Function(i) i.Text = "Take Control").PerformClick()
+        live.GetType.GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(live, {New KeyEventArgs(Keys.A)})
+        Dim requests = Function() If(File.Exists(Path.Combine(data, "Requests.log")), File.ReadAllText(Path.Combine(data, "Requests.log")), "")
+        Assert.That(WaitFor(Function() requests().Contains("Key 65 UP")), "the key reaches the station")
+
+        menu.Single(Function(i) i.Text = "Record Screen").PerformClick()
+        Assert.That(requests(), Does.Contain("STARTRECORDING"))
+        Assert.That(menu.Any(Function(i) i.Text = "Stop Recording"))
+    End Sub
+
+    <Test>
+    Public Sub ATileShowsItsStationGoingOfflineAndRecovers()
+        Dim form = Start()
+        Dim tile = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Single
+        Assert.That(WaitFor(Function() tile.system.Online))
+        station.Kill()
+        Assert.That(WaitFor(Function() Not tile.system.Online), "the tile's station stopped answering")
+        station = StartStation(port, samePort:=True)
+        Assert.That(WaitFor(Function() tile.system.Online), "it answers again")
+    End Sub
 End Class

@@ -117,6 +117,8 @@ Public Class StationServer
                 recording = command = "STARTRECORDING"
                 Record(command)
                 body = Envelope(target, 1, "System.String", If(recording, "Recording.", "Recording stopped."))
+            Case "GETPERFORMANCE"
+                body = Envelope(target, 1, "System.String", Performance())
             Case "GETBEACON"
                 body = Envelope(target, 1, "System.String", Name)
             Case "LOGIN"
@@ -305,6 +307,21 @@ Public Class StationServer
                 Record(lastInput)
         End Select
     End Sub
+
+    Private lastCpu As TimeSpan
+    Private lastCpuAt As Date = Now
+
+    ''' <summary>The station process's CPU use (percent, since it was last asked) and memory (MB), as "cpu;memory".</summary>
+    Private Function Performance() As String
+        Dim self = Diagnostics.Process.GetCurrentProcess
+        SyncLock Me
+            Dim cpu = self.TotalProcessorTime
+            Dim usage = (cpu - lastCpu).TotalMilliseconds / Math.Max(1, (Now - lastCpuAt).TotalMilliseconds) / Environment.ProcessorCount * 100
+            lastCpu = cpu
+            lastCpuAt = Now
+            Return Math.Round(usage, 1) & ";" & self.WorkingSet64 \ (1024 * 1024)
+        End SyncLock
+    End Function
 
     Private pointer As Point
     Private lastInput As String = ""

@@ -45,6 +45,15 @@ Public Class LiveViewTests
     End Sub
 
     <Test>
+    Public Sub ATilesPerformanceClientCollectsItsStationsCpuAndMemory()
+        Dim form = Start()
+        Dim tile = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Single
+        Assert.That(WaitFor(Function() tile.PerformanceClient.MemoryData.Count >= 2))
+        Assert.That(CDbl(tile.PerformanceClient.MemoryData.Last.MemoryValue), [Is].GreaterThan(0))
+        Assert.That(CDbl(tile.PerformanceClient.CpuData.Last.Value), [Is].GreaterThanOrEqualTo(0))
+    End Sub
+
+    <Test>
     Public Sub ATileShowsItsStationGoingOfflineAndRecovers()
         Dim form = Start()
         Dim tile = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Single

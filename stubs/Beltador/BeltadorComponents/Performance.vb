@@ -17,14 +17,39 @@ Namespace BeltadorComponents.Performance
         End Sub
     End Class
 
-    ''' <summary>Collects the performance figures a station at a host reports.</summary>
+    ''' <summary>Collects, every PollInterval, the CPU and memory figures that the station at a host reports (its
+    ''' /GETPERFORMANCE request; the port is that of the neighbourhood's system at the host), keeping the last MaxPoints.</summary>
     Public Class DataClient
+        Public Shared PollInterval As Integer = 1000
+        Public Shared MaxPoints As Integer = 60
         Public Event OnDataAdded(sender As Object, e As DataAddedArgs)
         Public ReadOnly Property Host As String
         Public ReadOnly Property CpuData As New Queue(Of PerformanceData)
         Public ReadOnly Property MemoryData As New Queue(Of PerformanceData)
         Public Sub New(host As String)
             Me.Host = host
+            Dim t As New Threading.Thread(AddressOf Poll) With {.IsBackground = True, .Name = "Performance " & host}
+            t.Start()
+        End Sub
+
+        Private Sub Poll()
+            Do
+                Threading.Thread.Sleep(PollInterval)
+                Dim sys = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems.FirstOrDefault(Function(x) x.HostToRead = Host AndAlso x.Online)
+                If sys Is Nothing Then Continue Do
+                Try
+                    Dim figures = CStr(BeltadorEngine3.StationClient.Request(Host, sys.ListenPort, "/GETPERFORMANCE", 2000)("ObjectData")).Split(";"c)
+                    Dim point As New PerformanceData With {.Source = Host, .Time = Now, .Value = figures(0), .MemoryValue = figures(1)}
+                    SyncLock Me
+                        For Each q In {CpuData, MemoryData}
+                            q.Enqueue(point)
+                            If q.Count > MaxPoints Then q.Dequeue()
+                        Next
+                    End SyncLock
+                    RaiseEvent OnDataAdded(Me, New DataAddedArgs(point))
+                Catch ex As Exception
+                End Try
+            Loop
         End Sub
         ''' <summary>Drops the handlers of OnDataAdded.</summary>
         Public Sub ResetHandler()

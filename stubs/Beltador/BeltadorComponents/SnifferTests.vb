@@ -16,8 +16,13 @@ Namespace BeltadorComponents.SnifferTests
             Me.Host = host
             Me.Port = port
         End Sub
+        ''' <summary>The station's sniffer tests, as Load read them.</summary>
+        Friend ReadOnly Property Tests As New DataSet
+
+        ''' <summary>Reads the station's sniffer tests (its SnifferTests.xml).</summary>
         Public Overrides Sub Load()
-            Throw New NotImplementedException("Sniffer tests come with the live view jobs.")
+            Tests.Clear()
+            BeltadorEngine3.Extensions.ReadBeltadorEngineXML(Tests, "http://" & Host & ":" & Port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%SnifferTests.xml")
         End Sub
     End Class
 

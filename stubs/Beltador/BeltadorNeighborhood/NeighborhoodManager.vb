@@ -20,6 +20,7 @@ Namespace BeltadorNeighborhood
         Private Const GROUP_FILE = "SystemGroups.xml"
         Private Const ENVIRONMENT_FILE = "Environment.xml"
         Private Const DEFAULT_ENVIRONMENT_FILE = "DashboardEnvironment.xml"
+        Private Const LINE_FILE = "Lines.xml"
 
         Public ReadOnly Property BasePath As String
         Public ReadOnly Property Systems As NotifiableCollection(Of BeltadorSystem)
@@ -28,7 +29,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property Processes As New NotifiableCollection(Of Process)
         Public ReadOnly Property RecipeToOutputSystems As New NotifiableCollection(Of RecipeToOutputMappingSystem)
         Public ReadOnly Property RecipeGroups As New NotifiableCollection(Of RecipeGroup)
-        Public ReadOnly Property Lines As New List(Of Line)
+        Public ReadOnly Property Lines As NotifiableCollection(Of Line)
 
         Friend Sub New(path As String)
             Load(path)
@@ -57,6 +58,39 @@ Namespace BeltadorNeighborhood
                                                             WriteGroupXml()
                                                         End Sub
             _EnvironmentItems = LoadEnvironment()
+            _Lines = LoadLines()
+            WatchLines()
+            AddHandler _Lines.CollectionChanged, Sub()
+                                                     WatchLines()
+                                                     WriteLineXml()
+                                                 End Sub
+        End Sub
+
+        Private Function LoadLines() As NotifiableCollection(Of Line)
+            Dim result As New NotifiableCollection(Of Line)
+            If Not File.Exists(BasePath & LINE_FILE) Then Return result
+            For Each l In XDocument.Load(BasePath & LINE_FILE).Root.Elements("LINE")
+                Dim line As New Line(l.Element("NAME").Value)
+                For Each sh In l.Elements("SHIFT")
+                    line.Shifts.Add(New Shift(sh.Element("NAME").Value, sh.Element("START").Value, sh.Element("END").Value))
+                Next
+                result.Add(line)
+            Next
+            Return result
+        End Function
+
+        Private Sub WatchLines()
+            For Each l In Lines
+                RemoveHandler l.Changed, AddressOf WriteLineXml
+                AddHandler l.Changed, AddressOf WriteLineXml
+            Next
+        End Sub
+
+        ''' <summary>Writes the lines and their shifts to Lines.xml.</summary>
+        Private Sub WriteLineXml()
+            Dim root As New XElement("LINES", Lines.Select(Function(l) New XElement("LINE", New XElement("NAME", l.Name),
+                l.Shifts.Select(Function(sh) New XElement("SHIFT", New XElement("NAME", sh.Name), New XElement("START", sh.StartTime), New XElement("END", sh.EndTime))))))
+            root.Save(BasePath & LINE_FILE)
         End Sub
 
         Friend Shared Function NewSystemTable() As DataTable

@@ -107,23 +107,70 @@ Namespace BeltadorNeighborhood
         End Property
     End Class
 
+    ''' <summary>A production line and its shifts; a change is told through Changed, so the neighbourhood keeps it.</summary>
     Public Class Line
-        Public Property Name As String
-        Public ReadOnly Property Shifts As New List(Of Shift)
+        Private _name As String
+        Friend Event Changed()
+        Public ReadOnly Property Shifts As New NotifiableCollection(Of Shift)
         Public Sub New(name As String)
-            Me.Name = name
+            _name = name
+            AddHandler Shifts.CollectionChanged, Sub()
+                                                     For Each s In Shifts
+                                                         RemoveHandler s.Changed, AddressOf OnChanged
+                                                         AddHandler s.Changed, AddressOf OnChanged
+                                                     Next
+                                                     OnChanged()
+                                                 End Sub
+        End Sub
+        Public Property Name As String
+            Get
+                Return _name
+            End Get
+            Set(value As String)
+                _name = value
+                OnChanged()
+            End Set
+        End Property
+        Private Sub OnChanged()
+            RaiseEvent Changed()
         End Sub
     End Class
 
     Public Class Shift
-        Public Property Name As String
-        Public Property StartTime As String
-        Public Property EndTime As String
+        Private _name, _startTime, _endTime As String
+        Friend Event Changed()
         Public Sub New(name As String, startTime As String, endTime As String)
-            Me.Name = name
-            Me.StartTime = startTime
-            Me.EndTime = endTime
+            _name = name
+            _startTime = startTime
+            _endTime = endTime
         End Sub
+        Public Property Name As String
+            Get
+                Return _name
+            End Get
+            Set(value As String)
+                _name = value
+                RaiseEvent Changed()
+            End Set
+        End Property
+        Public Property StartTime As String
+            Get
+                Return _startTime
+            End Get
+            Set(value As String)
+                _startTime = value
+                RaiseEvent Changed()
+            End Set
+        End Property
+        Public Property EndTime As String
+            Get
+                Return _endTime
+            End Get
+            Set(value As String)
+                _endTime = value
+                RaiseEvent Changed()
+            End Set
+        End Property
     End Class
 
 End Namespace

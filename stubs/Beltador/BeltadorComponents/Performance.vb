@@ -32,10 +32,12 @@ Namespace BeltadorComponents.Performance
             t.Start()
         End Sub
 
+        ''' <summary>Polls while the neighbourhood it was made in is the program's (a reloaded one drops its tiles).</summary>
         Private Sub Poll()
-            Do
+            Dim systems = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems
+            Do While systems Is BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems
                 Threading.Thread.Sleep(PollInterval)
-                Dim sys = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems.FirstOrDefault(Function(x) x.HostToRead = Host AndAlso x.Online)
+                Dim sys = systems.FirstOrDefault(Function(x) x.HostToRead = Host AndAlso x.Online)
                 If sys Is Nothing Then Continue Do
                 Try
                     Dim figures = CStr(BeltadorEngine3.StationClient.Request(Host, sys.ListenPort, "/GETPERFORMANCE", 2000)("ObjectData")).Split(";"c)

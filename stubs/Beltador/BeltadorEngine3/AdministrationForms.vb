@@ -210,14 +210,14 @@ End Namespace
 
 Namespace BeltadorEngine3
 
-    ''' <summary>The forms that load their station file themselves from the configuration path.</summary>
-    Public Class AdministrationLeakPrompts
+    ''' <summary>A form that loads one of the station's files itself, from the configuration path it is made with, and shows it.</summary>
+    Public MustInherit Class StationFileForm
         Inherits Form
         Public Property DataPath As String
         Private ReadOnly data As New DataSet
-        Public Sub New(path As String)
-            Text = "Leak Prompts"
-            data.ReadXml(path & "LeakPrompt.xml")
+        Protected Sub New(title As String, path As String, file As String)
+            Text = title
+            data.ReadXml(path & file)
         End Sub
         Protected Overrides Sub OnLoad(e As EventArgs)
             ShowDataSets(Me, data)
@@ -225,17 +225,17 @@ Namespace BeltadorEngine3
         End Sub
     End Class
 
-    Public Class AdministrationPeriodicBackups
-        Inherits Form
-        Public Property DataPath As String
-        Private ReadOnly data As New DataSet
+    Public Class AdministrationLeakPrompts
+        Inherits StationFileForm
         Public Sub New(path As String)
-            Text = "Periodic Backups"
-            data.ReadXml(path & "Backup.xml")
+            MyBase.New("Leak Prompts", path, "LeakPrompt.xml")
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, data)
-            MyBase.OnLoad(e)
+    End Class
+
+    Public Class AdministrationPeriodicBackups
+        Inherits StationFileForm
+        Public Sub New(path As String)
+            MyBase.New("Periodic Backups", path, "Backup.xml")
         End Sub
     End Class
 

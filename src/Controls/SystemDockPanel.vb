@@ -195,7 +195,7 @@ Public Class SystemDockPanel
                          Do While True
                              If system IsNot Nothing AndAlso system.Online Then
                                  GetScreen()
-                                 Invalidate()
+                                 If IsHandleCreated Then BeginInvoke(Sub() Invalidate())
                              End If
                              Thread.Sleep(500)
                          Loop
@@ -274,7 +274,7 @@ Public Class SystemDockPanel
         Catch ex As Exception
             consecutiveFails += 1
         End Try
-        Invalidate()
+        If IsHandleCreated Then BeginInvoke(Sub() Invalidate())
     End Sub
     Private Sub ParseIncomming(ByRef sIncomming As String)
         Dim oIndex As Integer = -1

@@ -245,15 +245,19 @@ Public Class ProcessForm
         For i As Integer = 0 To lstProcesses.Items.Count - 1
             Dim item_i As ListViewItem = TryCast(lstProcesses.Items(i), ListViewItem)
             If item_i IsNot Nothing Then
-                ' Retrieve the DataRow from the ListViewItem's Tag.
-                Dim row As DataRow = TryCast(item_i.Tag, DataRow)
-                If row IsNot Nothing Then
-                    ' Update the row's "POSITION" field using the new index.
-                    row("POSITION") = i + 1
+                ' Retrieve the Process from the ListViewItem's Tag.
+                Dim remaining As BeltadorNeighborhood.Process = TryCast(item_i.Tag, BeltadorNeighborhood.Process)
+                If remaining IsNot Nothing Then
+                    ' Update its Position using the new index, as Add Process numbers them.
+                    remaining.Position = i
                 End If
             End If
         Next
 
+    End Sub
+
+    Private Sub cmdSave_Click(sender As System.Object, e As System.EventArgs) Handles cmdSave.Click
+        GetInstance().WriteProcessXml()
     End Sub
 
     Private Sub ProcessForm_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load

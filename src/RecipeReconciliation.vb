@@ -475,11 +475,11 @@ Public Class RecipeReconciliation
 
                         Case BeltadorDataMismatch.BeltadorDataMismatchType.ModelExistsInChildNotMaster
 
-                            strOutput = itm & " Exists in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item1).Display & " and not in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item2).Display
+                            strOutput = itm & " Exists in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item2).Display & " and not in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item1).Display
 
                         Case BeltadorDataMismatch.BeltadorDataMismatchType.ModelExistsInMasterNotChild
 
-                            strOutput = itm & " Exists in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item2).Display & " and not in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item1).Display
+                            strOutput = itm & " Exists in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item1).Display & " and not in " & BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems(difference.Item2).Display
 
                         Case BeltadorDataMismatch.BeltadorDataMismatchType.NotSet
 

@@ -435,6 +435,7 @@ Public Class RecipeToOutputForm
     Private Sub lstCircuits_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstCircuits.SelectedIndexChanged
         If lstCircuits.SelectedItems.Count = 1 Then
             SetRelationships()
+            gbRelations.Enabled = True
         Else
             lstRecipe.Items.Clear()
             lstOutput.Items.Clear()

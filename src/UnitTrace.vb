@@ -223,7 +223,7 @@ Public Class UnitTrace
 
     Private Function GenerateQuery(P As BeltadorNeighborhood.Process, PS As BeltadorNeighborhood.ProcessSystem, ByVal sSerial As String) As String
         ''Using a GUID, this routine builds the GetData query for the System and Table that match that GUID. 
-        Dim System As BeltadorNeighborhood.BeltadorSystem = AllBeltadorStations(PS.Identity)
+        Dim System As BeltadorNeighborhood.BeltadorSystem = AllBeltadorStations(PS.GUID)
         Dim ret As String = ""
 
         If System Is Nothing OrElse System.Tables Is Nothing OrElse System.Tables(PS.OutputTable) Is Nothing Then

@@ -215,7 +215,8 @@ Public Class StationServer
         If file Is Nothing Then Return Envelope(target, 0, "System.String", "The station has no table '" & table & "'.")
         Dim data As New DataSet
         data.ReadXml(file)
-        Dim csv = q.ContainsKey("RETURNFORMAT") AndAlso q("RETURNFORMAT").ToUpper = "CSV"
+        If Not q.ContainsKey("RETURNFORMAT") Then Return Envelope(target, 1, "System.Data.DataSet", Functions.SerializeCompressedObjectToBase64(Selected(data, q)), True)
+        Dim csv = q("RETURNFORMAT").ToUpper = "CSV"
         Dim text As String = data.GetXml
         If csv Then
             Dim t = data.Tables(0)
@@ -225,6 +226,27 @@ Public Class StationServer
         End If
         Dim export As New BeltadorEngine3.BeltaDorFile(table & If(csv, ".csv", ".xml"), Encoding.UTF8.GetBytes(text))
         Return Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeCompressedObjectToBase64(export), True)
+    End Function
+
+    ''' <summary>The rows of the table that meet the serialized criteria (Equal, Between), ordered by the sort field.</summary>
+    Private Shared Function Selected(data As DataSet, q As Dictionary(Of String, String)) As DataSet
+        Dim criteria = If(q.ContainsKey("CRITERIA"), CType(Functions.DeserializeFromBase64(q("CRITERIA")), BeltadorEngine3.BeltadorData.CriterionCollection), New BeltadorEngine3.BeltadorData.CriterionCollection)
+        Dim result = data.Clone
+        If data.Tables.Count = 0 Then Return result
+        Dim rows = data.Tables(0).Rows.Cast(Of DataRow).Where(Function(r) criteria.All(Function(c) Meets(r, c)))
+        If q.ContainsKey("SORTFIELD") AndAlso data.Tables(0).Columns.Contains(q("SORTFIELD")) Then rows = rows.OrderBy(Function(r) Convert.ToString(r(q("SORTFIELD"))))
+        For Each r In rows
+            result.Tables(0).ImportRow(r)
+        Next
+        Return result
+    End Function
+
+    Private Shared Function Meets(row As DataRow, c As BeltadorEngine3.BeltadorData.Criterion) As Boolean
+        If Not row.Table.Columns.Contains(c.Field.Name) OrElse IsDBNull(row(c.Field.Name)) Then Return False
+        Dim value = Convert.ToString(row(c.Field.Name))
+        If c.Compare = BeltadorEngine3.BeltadorData.Criterion.CompareType.Equal Then Return String.Equals(value, Convert.ToString(c.Value1), StringComparison.OrdinalIgnoreCase)
+        If TypeOf c.Value1 Is Date Then Return CDate(value) >= CDate(c.Value1) AndAlso CDate(value) <= CDate(c.Value2)
+        Return CDbl(value) >= CDbl(c.Value1) AndAlso CDbl(value) <= CDbl(c.Value2)
     End Function
 
     ''' <summary>The stand-in station runs nothing: it lists (dir) and shows (type) the files of its configuration folder.</summary>

@@ -27,10 +27,6 @@ End Class
 Public Class ShiftTests
     Inherits DashboardTest
 
-    Private Function Member(Of T)(form As Form, name As String) As T
-        Return CType(form.GetType.GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(form), T)
-    End Function
-
     <Test>
     Public Sub LinesAndShiftsAreAddedTimedAndKept()
         Dim form = Start()

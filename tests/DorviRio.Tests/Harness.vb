@@ -78,6 +78,11 @@ Public Module Harness
         Return Function() done
     End Function
 
+    ''' <summary>A control or menu item of a form, by its field name.</summary>
+    Public Function Member(Of T)(form As Form, name As String) As T
+        Return CType(form.GetType.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), T)
+    End Function
+
     ''' <summary>Raises a mouse event (Down, Move, Up) on a control as the mouse would.</summary>
     Public Sub Mouse(c As Control, what As String, button As MouseButtons, x As Integer, y As Integer)
         c.GetType.GetMethod("OnMouse" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(button, 1, x, y, 0)})

@@ -32,7 +32,7 @@ Public Class LiveViewTests
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Open Live Screen").PerformClick()
         Dim live = form.MdiChildren.OfType(Of Global.DorviRio.LiveScreen).Single
-        Dim menu = CType(live.GetType.GetProperty("ContextMenuStrip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(live), ContextMenuStrip).Items.OfType(Of ToolStripMenuItem)
+        Dim menu = Member(Of ContextMenuStrip)(live, "ContextMenuStrip1").Items.OfType(Of ToolStripMenuItem)
         SignIn("admin")
         menu.Single(Function(i) i.Text = "Take Control").PerformClick()
         live.GetType.GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(live, {New KeyEventArgs(Keys.A)})

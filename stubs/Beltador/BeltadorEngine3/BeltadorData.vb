@@ -35,6 +35,7 @@ Namespace BeltadorEngine3.BeltadorData
         Public Property Display As String = ""
         Public Property CodeField As String = ""
         Public Property SerialField As String = ""
+        Public Property ModelField As String = ""
         Public Property DateField As String = ""
         Public ReadOnly Property Fields As New FieldCollection
     End Class
@@ -97,11 +98,12 @@ Namespace BeltadorEngine3.BeltadorData
     End Class
 
     Public Class Normalizer
-        ''' <summary>The rows of a station table with its columns named by the fields' display names.</summary>
+        ''' <summary>The rows of a station table with its serial, date, model and completion code columns under the names
+        ''' every station shares (SerialNumber, RunDate, ModelNumber, CompletionCode), whatever the table calls them.</summary>
         Public Function GetNormalizedDataTable(definition As Table, data As DataTable) As DataTable
             Dim result = data.Copy
-            For Each f In definition.Fields
-                If result.Columns.Contains(f.Name) AndAlso f.Display <> "" AndAlso Not result.Columns.Contains(f.Display) Then result.Columns(f.Name).ColumnName = f.Display
+            For Each pair In {({definition.SerialField, "SerialNumber"}), ({definition.DateField, "RunDate"}), ({definition.ModelField, "ModelNumber"}), ({definition.CodeField, "CompletionCode"})}
+                If pair(0) <> "" AndAlso result.Columns.Contains(pair(0)) AndAlso Not result.Columns.Contains(pair(1)) Then result.Columns(pair(0)).ColumnName = pair(1)
             Next
             Return result
         End Function

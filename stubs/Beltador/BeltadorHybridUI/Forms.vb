@@ -149,8 +149,10 @@ Namespace BeltadorHybridUI
             End If
             ShowDataSets(Me, tables.ToArray)
         End Sub
+        ''' <summary>Shows the rows of one table that meet the criteria, as the station selects them.</summary>
         Public Sub DisplayForm(sys As BeltadorSystem, table As String, criteria As BeltadorEngine3.BeltadorData.CriterionCollection)
             Text = "Output - " & sys.Display & " - " & table
+            ShowDataSets(Me, CType(StationClient.RequestObject(sys.HostToRead, sys.ListenPort, "/GetData?Table=" & Uri.EscapeDataString(table) & "&Criteria=" & [Global].Functions.SerializeToBase64(criteria)), DataSet))
             Show()
         End Sub
     End Class

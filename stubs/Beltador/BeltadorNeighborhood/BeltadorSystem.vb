@@ -180,6 +180,9 @@ Namespace BeltadorNeighborhood
             If answers AndAlso Not TablesReady Then
                 Try
                     LoadTables()
+                    If CBool(BeltadorNeighborhood.GetInstance.EnvironmentItems("AutoCacheData")?.Value) Then CacheOutputData()
+                    _TablesReady = True
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("TablesReady"))
                 Catch ex As Exception
                 End Try
             End If
@@ -245,23 +248,22 @@ Namespace BeltadorNeighborhood
             isCaching = False
         End Sub
 
-        ''' <summary>Reads the station's table definitions (its Table.xml) into Tables; TablesReady follows.</summary>
+        ''' <summary>Reads the station's table definitions (its Table.xml) into Tables.</summary>
         Private Sub LoadTables()
+            Directory.CreateDirectory(CacheFolder)
             Dim definitions As New DataSet
             definitions.ReadBeltadorEngineXML("http://" & HostToRead & ":" & ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
             Dim text = Function(r As DataRow, c As String) If(r.Table.Columns.Contains(c) AndAlso Not IsDBNull(r(c)), CStr(r(c)), "")
             Tables.Clear()
             For Each t As DataRow In definitions.Tables("Table").Rows
                 Dim table As New Table With {.Name = text(t, "Name"), .DatabaseName = text(t, "DatabaseName"), .Display = text(t, "Display"),
-                    .CodeField = text(t, "CodeField"), .SerialField = text(t, "SerialField"), .DateField = text(t, "DateField")}
+                    .CodeField = text(t, "CodeField"), .SerialField = text(t, "SerialField"), .ModelField = text(t, "ModelField"), .DateField = text(t, "DateField")}
                 If table.DatabaseName = "" Then table.DatabaseName = table.Name
                 For Each f In t.GetChildRows("Table_Field")
                     table.Fields.Add(New Field(f))
                 Next
                 Tables.Add(table)
             Next
-            _TablesReady = True
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("TablesReady"))
         End Sub
     End Class
 

@@ -21,14 +21,17 @@ Namespace BeltadorNeighborhood
         Private Const ENVIRONMENT_FILE = "Environment.xml"
         Private Const DEFAULT_ENVIRONMENT_FILE = "DashboardEnvironment.xml"
         Private Const LINE_FILE = "Lines.xml"
+        Private Const PROCESS_FILE = "Process.xml"
+        Private Const MAPPING_FILE = "RecipeToOutputMappings.xml"
+        Private Const RECIPE_GROUP_FILE = "RecipeGroups.xml"
 
         Public ReadOnly Property BasePath As String
         Public ReadOnly Property Systems As NotifiableCollection(Of BeltadorSystem)
         Public ReadOnly Property SystemGroups As NotifiableCollection(Of BeltadorSystemGroup)
         Public ReadOnly Property EnvironmentItems As NotifiableCollection(Of BeltadorEnvironmentItem)
-        Public ReadOnly Property Processes As New NotifiableCollection(Of Process)
-        Public ReadOnly Property RecipeToOutputSystems As New NotifiableCollection(Of RecipeToOutputMappingSystem)
-        Public ReadOnly Property RecipeGroups As New NotifiableCollection(Of RecipeGroup)
+        Public ReadOnly Property Processes As NotifiableCollection(Of Process)
+        Public ReadOnly Property RecipeToOutputSystems As NotifiableCollection(Of RecipeToOutputMappingSystem)
+        Public ReadOnly Property RecipeGroups As NotifiableCollection(Of RecipeGroup)
         Public ReadOnly Property Lines As NotifiableCollection(Of Line)
 
         Friend Sub New(path As String)
@@ -59,11 +62,94 @@ Namespace BeltadorNeighborhood
                                                         End Sub
             _EnvironmentItems = LoadEnvironment()
             _Lines = LoadLines()
-            WatchLines()
-            AddHandler _Lines.CollectionChanged, Sub()
-                                                     WatchLines()
-                                                     WriteLineXml()
-                                                 End Sub
+            Watch(Lines, AddressOf WriteLineXml)
+            _Processes = LoadProcesses()
+            _RecipeToOutputSystems = LoadMappings()
+            Watch(RecipeToOutputSystems, AddressOf WriteMappingXml)
+            _RecipeGroups = LoadRecipeGroups()
+            Watch(RecipeGroups, AddressOf WriteRecipeGroupXml)
+            ' Unit Trace reads the processes and mappings files itself, so they are there from the start.
+            If Not File.Exists(BasePath & PROCESS_FILE) Then WriteProcessXml()
+            If Not File.Exists(BasePath & MAPPING_FILE) Then WriteMappingXml()
+        End Sub
+
+        ''' <summary>Writes a file again whenever the collection or one of its items changes.</summary>
+        Private Sub Watch(Of T As IChanging)(items As NotifiableCollection(Of T), write As IChanging.ChangedEventHandler)
+            Dim hook = Sub()
+                           For Each item As IChanging In items
+                               RemoveHandler item.Changed, write
+                               AddHandler item.Changed, write
+                           Next
+                       End Sub
+            hook()
+            AddHandler items.CollectionChanged, Sub()
+                                                    hook()
+                                                    write.Invoke()
+                                                End Sub
+        End Sub
+
+        Private Function LoadProcesses() As NotifiableCollection(Of Process)
+            Dim result As New NotifiableCollection(Of Process)
+            If Not File.Exists(BasePath & PROCESS_FILE) Then Return result
+            For Each p In XDocument.Load(BasePath & PROCESS_FILE).Root.Elements("PROCESS")
+                Dim process As New Process(p.Element("NAME").Value, CInt(p.Element("POSITION").Value))
+                If p.Element("GUID") IsNot Nothing Then process.GUID = p.Element("GUID").Value
+                For Each ps In p.Elements("SYSTEM")
+                    process.ProcessSystems.Add(New ProcessSystem(ps.Element("RECIPETABLE").Value, ps.Element("RECIPEMODELFIELD").Value, ps.Element("OUTPUTTABLE").Value, ps.Element("GUID").Value))
+                Next
+                result.Add(process)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Writes the processes and their member systems to Process.xml.</summary>
+        Public Sub WriteProcessXml()
+            Dim root As New XElement("PROCESSSYSTEMS", Processes.Select(Function(p) New XElement("PROCESS", New XElement("NAME", p.Name), New XElement("POSITION", p.Position), New XElement("GUID", p.GUID),
+                p.ProcessSystems.Select(Function(ps) New XElement("SYSTEM", New XElement("GUID", ps.GUID), New XElement("RECIPETABLE", ps.RecipeTable),
+                    New XElement("RECIPEMODELFIELD", ps.RecipeModelField), New XElement("OUTPUTTABLE", ps.OutputTable))))))
+            root.Save(BasePath & PROCESS_FILE)
+        End Sub
+
+        Private Function LoadMappings() As NotifiableCollection(Of RecipeToOutputMappingSystem)
+            Dim result As New NotifiableCollection(Of RecipeToOutputMappingSystem)
+            If Not File.Exists(BasePath & MAPPING_FILE) Then Return result
+            For Each s In XDocument.Load(BasePath & MAPPING_FILE).Root.Elements("SYSTEM")
+                Dim mapping As New RecipeToOutputMappingSystem(s.Element("GUID").Value)
+                For Each f In s.Elements("FIELD")
+                    mapping.Fields.Add(New RecipeToOutputField(f.Element("TYPE").Value, f.Element("MAXRECIPE").Value, If(f.Element("MINRECIPE")?.Value, ""),
+                        f.Element("RECIPETABLE").Value, f.Element("OUTPUT").Value, f.Element("OUTPUTTABLE").Value))
+                Next
+                result.Add(mapping)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Writes the recipe-to-output mappings to RecipeToOutputMappings.xml.</summary>
+        Private Sub WriteMappingXml()
+            Dim root As New XElement("RECIPETOPUTPUTMAPPINGS", RecipeToOutputSystems.Select(Function(s) New XElement("SYSTEM", New XElement("GUID", s.SystemGUID),
+                s.Fields.Select(Function(f) New XElement("FIELD", New XElement("TYPE", f.Type), New XElement("MAXRECIPE", f.MaxRecipeField), New XElement("MINRECIPE", f.MinRecipeField),
+                    New XElement("RECIPETABLE", f.RecipeTable), New XElement("OUTPUT", f.OutputField), New XElement("OUTPUTTABLE", f.OutputTable))))))
+            root.Save(BasePath & MAPPING_FILE)
+        End Sub
+
+        Private Function LoadRecipeGroups() As NotifiableCollection(Of RecipeGroup)
+            Dim result As New NotifiableCollection(Of RecipeGroup)
+            If Not File.Exists(BasePath & RECIPE_GROUP_FILE) Then Return result
+            For Each g In XDocument.Load(BasePath & RECIPE_GROUP_FILE).Root.Elements("GROUP")
+                Dim group As New RecipeGroup(g.Element("NAME").Value) With {.MasterSystem = g.Element("MASTER")?.Value}
+                For Each m In g.Elements("MEMBER")
+                    group.Members.Add(New RecipeGroupMember(m.Element("SYSTEM").Value, m.Element("PROCESS").Value))
+                Next
+                result.Add(group)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>Writes the recipe groups, their masters and members to RecipeGroups.xml.</summary>
+        Private Sub WriteRecipeGroupXml()
+            Dim root As New XElement("RECIPEGROUPS", RecipeGroups.Select(Function(g) New XElement("GROUP", New XElement("NAME", g.Name), New XElement("MASTER", g.MasterSystem),
+                g.Members.Select(Function(m) New XElement("MEMBER", New XElement("SYSTEM", m.SystemGUID), New XElement("PROCESS", m.ProcessGUID))))))
+            root.Save(BasePath & RECIPE_GROUP_FILE)
         End Sub
 
         Private Function LoadLines() As NotifiableCollection(Of Line)
@@ -78,13 +164,6 @@ Namespace BeltadorNeighborhood
             Next
             Return result
         End Function
-
-        Private Sub WatchLines()
-            For Each l In Lines
-                RemoveHandler l.Changed, AddressOf WriteLineXml
-                AddHandler l.Changed, AddressOf WriteLineXml
-            Next
-        End Sub
 
         ''' <summary>Writes the lines and their shifts to Lines.xml.</summary>
         Private Sub WriteLineXml()

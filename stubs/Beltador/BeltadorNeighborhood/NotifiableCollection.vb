@@ -8,6 +8,11 @@ Namespace BeltadorNeighborhood
         ReadOnly Property Key As String
     End Interface
 
+    ''' <summary>An item that tells when it changes, so the neighbourhood keeps it.</summary>
+    Friend Interface IChanging
+        Event Changed()
+    End Interface
+
     Public Class CollectionChangedEventArgs
         Inherits EventArgs
     End Class

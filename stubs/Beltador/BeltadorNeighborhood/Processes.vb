@@ -31,8 +31,7 @@ Namespace BeltadorNeighborhood
         Public Property RecipeTable As String
         Public Property RecipeModelField As String
         Public Property OutputTable As String
-        Public Property Identity As Integer
-        Public Sub New(guid As String, recipeTable As String, recipeModelField As String, outputTable As String)
+        Public Sub New(recipeTable As String, recipeModelField As String, outputTable As String, guid As String)
             Me.GUID = guid
             Me.RecipeTable = recipeTable
             Me.RecipeModelField = recipeModelField
@@ -45,14 +44,34 @@ Namespace BeltadorNeighborhood
         End Property
     End Class
 
+    ''' <summary>Stations whose recipes should agree, one of them the master; a change is told through Changed.</summary>
     Public Class RecipeGroup
-        Implements IKeyed
-        Public Property Name As String
-        Public Property MasterSystem As String
+        Implements IKeyed, IChanging
+        Private _name, _masterSystem As String
+        Friend Event Changed() Implements IChanging.Changed
         Public ReadOnly Property Members As New NotifiableCollection(Of RecipeGroupMember)
         Public Sub New(name As String)
-            Me.Name = name
+            _name = name
+            AddHandler Members.CollectionChanged, Sub() RaiseEvent Changed()
         End Sub
+        Public Property Name As String
+            Get
+                Return _name
+            End Get
+            Set(value As String)
+                _name = value
+                RaiseEvent Changed()
+            End Set
+        End Property
+        Public Property MasterSystem As String
+            Get
+                Return _masterSystem
+            End Get
+            Set(value As String)
+                _masterSystem = value
+                RaiseEvent Changed()
+            End Set
+        End Property
         Private ReadOnly Property Key As String Implements IKeyed.Key
             Get
                 Return Name
@@ -75,30 +94,68 @@ Namespace BeltadorNeighborhood
         End Property
     End Class
 
-    ''' <summary>A recipe field (or a MIN/MAX pair) that an output field is checked against.</summary>
+    ''' <summary>A recipe field (or a MIN/MAX pair) that an output field is checked against; a change is told through Changed.</summary>
     Public Class RecipeToOutputField
+        Private _maxRecipeField, _minRecipeField, _outputField As String
+        Friend Event Changed()
         Public ReadOnly Property Type As String
-        Public Property MaxRecipeField As String
-        Public Property MinRecipeField As String
         Public ReadOnly Property RecipeTable As String
-        Public Property OutputField As String
         Public ReadOnly Property OutputTable As String
         Public Sub New(type As String, maxRecipeField As String, minRecipeField As String, recipeTable As String, outputField As String, outputTable As String)
             Me.Type = type
-            Me.MaxRecipeField = maxRecipeField
-            Me.MinRecipeField = minRecipeField
+            _maxRecipeField = maxRecipeField
+            _minRecipeField = minRecipeField
             Me.RecipeTable = recipeTable
-            Me.OutputField = outputField
+            _outputField = outputField
             Me.OutputTable = outputTable
         End Sub
+        Public Property MaxRecipeField As String
+            Get
+                Return _maxRecipeField
+            End Get
+            Set(value As String)
+                _maxRecipeField = value
+                RaiseEvent Changed()
+            End Set
+        End Property
+        Public Property MinRecipeField As String
+            Get
+                Return _minRecipeField
+            End Get
+            Set(value As String)
+                _minRecipeField = value
+                RaiseEvent Changed()
+            End Set
+        End Property
+        Public Property OutputField As String
+            Get
+                Return _outputField
+            End Get
+            Set(value As String)
+                _outputField = value
+                RaiseEvent Changed()
+            End Set
+        End Property
     End Class
 
+    ''' <summary>The recipe-to-output mappings of one system; a change to them is told through Changed.</summary>
     Public Class RecipeToOutputMappingSystem
-        Implements IKeyed
+        Implements IKeyed, IChanging
+        Friend Event Changed() Implements IChanging.Changed
         Public ReadOnly Property SystemGUID As String
-        Public ReadOnly Property Fields As New List(Of RecipeToOutputField)
+        Public ReadOnly Property Fields As New NotifiableCollection(Of RecipeToOutputField)
         Public Sub New(systemGUID As String)
             Me.SystemGUID = systemGUID
+            AddHandler Fields.CollectionChanged, Sub()
+                                                     For Each f In Fields
+                                                         RemoveHandler f.Changed, AddressOf OnChanged
+                                                         AddHandler f.Changed, AddressOf OnChanged
+                                                     Next
+                                                     OnChanged()
+                                                 End Sub
+        End Sub
+        Private Sub OnChanged()
+            RaiseEvent Changed()
         End Sub
         Private ReadOnly Property Key As String Implements IKeyed.Key
             Get
@@ -109,8 +166,9 @@ Namespace BeltadorNeighborhood
 
     ''' <summary>A production line and its shifts; a change is told through Changed, so the neighbourhood keeps it.</summary>
     Public Class Line
+        Implements IChanging
         Private _name As String
-        Friend Event Changed()
+        Friend Event Changed() Implements IChanging.Changed
         Public ReadOnly Property Shifts As New NotifiableCollection(Of Shift)
         Public Sub New(name As String)
             _name = name

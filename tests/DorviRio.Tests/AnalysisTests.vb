@@ -8,7 +8,7 @@ Public Class AnalysisTests
     Public Sub StationMonitorCachesTheOnlineStationsAndShowsTheSystems()
         Dim form = Start(Tuple.Create("Dead Station", FreePort()))
         Dim sys = GetInstance.Systems(0)
-        Assert.That(WaitFor(Function() sys.Online AndAlso sys.TablesReady))
+        Assert.That(WaitFor(Function() sys.Online AndAlso sys.Tables.Count = 2))
         MenuItem(form, "Data Analysis", "Station Monitor").PerformClick()
         Assert.That(sys.SystemData("FinalData").DataSet.Tables(0).Rows.Count, [Is].EqualTo(3), "the online station's output is cached")
         Dim monitor = Application.OpenForms.OfType(Of BeltadorHybridUI.SystemMonitor).Single

@@ -8,7 +8,7 @@ Public Class DataConfigurationTests
     Public Sub ProcessesAreAddedOrderedDeletedAndSaved()
         Dim form = Start()
         Dim sys = GetInstance.Systems(0)
-        Assert.That(WaitFor(Function() sys.TablesReady))
+        Assert.That(WaitFor(Function() sys.Tables.Count = 2))
         MenuItem(form, "Data Analysis", "Configuration", "Processes").PerformClick()
         Dim processes = form.MdiChildren.OfType(Of Global.DorviRio.ProcessForm).Single
         For Each name In {"Leak Test", "Charging", "Packing"}
@@ -53,7 +53,7 @@ Public Class DataConfigurationTests
     Public Sub UnitTraceListsTheUnitsRunsAndOpensTheDetailedRecord()
         Dim form = Start()
         Dim sys = GetInstance.Systems(0)
-        Assert.That(WaitFor(Function() sys.Online AndAlso sys.TablesReady))
+        Assert.That(WaitFor(Function() sys.Online AndAlso sys.Tables.Count = 2))
         ChargingProcess(sys)
         MenuItem(form, "Data Analysis", "Unit Trace").PerformClick()
         Dim trace = form.MdiChildren.OfType(Of Global.DorviRio.UnitTrace).Single

@@ -67,8 +67,8 @@ Public Class OutputDataTests
         Assert.That(ShownRows(output), [Is].EqualTo(5), "3 rows of FinalData and 2 of Recipes")
 
         Dim dead = GetInstance.Systems(1)
-        Dim cache As New DataSet("FinalData")
-        cache.Tables.Add("Row").Columns.Add("SerialNumber")
+        Dim cache As New DataSet
+        cache.Tables.Add("FinalData").Columns.Add("SerialNumber")
         cache.Tables(0).Rows.Add("1000000099")
         Directory.CreateDirectory(Path.Combine(folder, "localhost_" & dead.ListenPort))
         cache.WriteXml(Path.Combine(folder, "localhost_" & dead.ListenPort, "FinalData.xml"))
@@ -105,7 +105,7 @@ Public Class OutputDataTests
         Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
         Dim saved As New DataSet
         saved.ReadXml(xml)
-        Assert.That(saved.Tables("Row").Rows.Count, [Is].EqualTo(3), "FinalData's rows once; the missing Recipes table adds none")
+        Assert.That(saved.Tables("FinalData").Rows.Count, [Is].EqualTo(3), "FinalData's rows once; the missing Recipes table adds none")
 
         format.SelectedIndex = 2
         tables.SelectedItems.Clear()

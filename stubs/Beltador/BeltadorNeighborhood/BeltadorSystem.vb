@@ -75,6 +75,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property AssemblyVersion As String
         Public ReadOnly Property Online As Boolean
         Public ReadOnly Property Tables As New TableCollection
+        ''' <summary>Whether the station's tables are known and their data is in the cache (cached when AutoCacheData is set).</summary>
         Public ReadOnly Property TablesReady As Boolean
         Private _environmentItems As NotifiableCollection(Of BeltadorEnvironmentItem)
 
@@ -177,12 +178,14 @@ Namespace BeltadorNeighborhood
                 End If
             Catch ex As Exception
             End Try
-            If answers AndAlso Not TablesReady Then
+            If answers AndAlso Tables.Count = 0 Then
                 Try
                     LoadTables()
-                    If CBool(BeltadorNeighborhood.GetInstance.EnvironmentItems("AutoCacheData")?.Value) Then CacheOutputData()
-                    _TablesReady = True
-                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("TablesReady"))
+                    If CBool(BeltadorNeighborhood.GetInstance.EnvironmentItems("AutoCacheData")?.Value) Then
+                        CacheOutputData()
+                    ElseIf Directory.GetFiles(CacheFolder, "*.xml").Length > 0 Then
+                        SetTablesReady()
+                    End If
                 Catch ex As Exception
                 End Try
             End If
@@ -225,12 +228,19 @@ Namespace BeltadorNeighborhood
             Return New CachedSystemDataTable(ds)
         End Function
 
-        ''' <summary>A table's rows as the station sends them (its GetData as XML); Nothing when it refuses.</summary>
+        ''' <summary>A table's rows as the station sends them (its GetData as XML), typed as its fields say; Nothing when it refuses.</summary>
         Friend Function FetchTable(name As String) As DataSet
             Dim row = StationClient.Request(HostToRead, ListenPort, "/GetData?RETURNFORMAT=XML&TABLE=" & Uri.EscapeDataString(name))
             If CInt(row("ResponseStatus")) <> 1 Then Return Nothing
             Dim file = CType([Global].Functions.DeserializeCompressedObjectFromBase64(CStr(row("ObjectData"))), BeltaDorFile)
             Dim ds As New DataSet
+            Dim definition = Tables(name)
+            If definition IsNot Nothing Then
+                Dim typed = ds.Tables.Add(definition.DatabaseName)
+                For Each f In definition.Fields
+                    typed.Columns.Add(f.Name, If(Type.GetType(f.DataType), GetType(String)))
+                Next
+            End If
             ds.ReadXml(New MemoryStream(file.FileBytes))
             Return ds
         End Function
@@ -242,10 +252,17 @@ Namespace BeltadorNeighborhood
             PercentCached = 0
             Directory.CreateDirectory(CacheFolder)
             For i = 0 To Tables.Count - 1
-                FetchTable(Tables(i).Name)?.WriteXml(CacheFolder & Tables(i).Name & ".xml")
+                FetchTable(Tables(i).Name)?.WriteXml(CacheFolder & Tables(i).Name & ".xml", XmlWriteMode.WriteSchema)
                 PercentCached = (i + 1) * 100 \ Tables.Count
             Next
             isCaching = False
+            If Tables.Count > 0 Then SetTablesReady()
+        End Sub
+
+        ''' <summary>The tables are known and their data is in the cache.</summary>
+        Private Sub SetTablesReady()
+            _TablesReady = True
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("TablesReady"))
         End Sub
 
         ''' <summary>Reads the station's table definitions (its Table.xml) into Tables.</summary>
@@ -254,7 +271,7 @@ Namespace BeltadorNeighborhood
             Dim definitions As New DataSet
             definitions.ReadBeltadorEngineXML("http://" & HostToRead & ":" & ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
             Dim text = Function(r As DataRow, c As String) If(r.Table.Columns.Contains(c) AndAlso Not IsDBNull(r(c)), CStr(r(c)), "")
-            Tables.Clear()
+            Dim loaded As New List(Of Table)
             For Each t As DataRow In definitions.Tables("Table").Rows
                 Dim table As New Table With {.Name = text(t, "Name"), .DatabaseName = text(t, "DatabaseName"), .Display = text(t, "Display"),
                     .CodeField = text(t, "CodeField"), .SerialField = text(t, "SerialField"), .ModelField = text(t, "ModelField"), .DateField = text(t, "DateField")}
@@ -262,8 +279,9 @@ Namespace BeltadorNeighborhood
                 For Each f In t.GetChildRows("Table_Field")
                     table.Fields.Add(New Field(f))
                 Next
-                Tables.Add(table)
+                loaded.Add(table)
             Next
+            Tables.AddRange(loaded)
         End Sub
     End Class
 

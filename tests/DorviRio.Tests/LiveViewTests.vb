@@ -45,12 +45,27 @@ Public Class LiveViewTests
     End Sub
 
     <Test>
-    Public Sub ATilesPerformanceClientCollectsItsStationsCpuAndMemory()
-        Dim form = Start()
-        Dim tile = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Single
-        Assert.That(WaitFor(Function() tile.PerformanceClient.MemoryData.Count >= 2))
-        Assert.That(CDbl(tile.PerformanceClient.MemoryData.Last.MemoryValue), [Is].GreaterThan(0))
-        Assert.That(CDbl(tile.PerformanceClient.CpuData.Last.Value), [Is].GreaterThanOrEqualTo(0))
+    Public Sub ATilesPerformanceClientCollectsItsStationsCpuAndMemoryForTheCentrePanelOfVersion308AndLater()
+        Dim oldPort As Integer
+        Dim old = StartStation(oldPort, StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Old</Name><Version>3.0.7</Version></STATION>")))
+        Try
+            Dim form = Start(Tuple.Create("Old", oldPort))
+            Dim tiles = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form)
+            Dim tile = tiles.Single(Function(t) t.system.Display = "Charger 1")
+            Assert.That(WaitFor(Function() tile.PerformanceClient.MemoryData.Count >= 2 AndAlso tiles.All(Function(t) t.system.Online)))
+            Assert.That(CDbl(tile.PerformanceClient.MemoryData.Last.MemoryValue), [Is].GreaterThan(0))
+            Assert.That(CDbl(tile.PerformanceClient.CpuData.Last.Value), [Is].GreaterThanOrEqualTo(0))
+
+            Global.DorviRio.DorviRio.DisableCenterPanel = False
+            Dim centre = Global.DorviRio.DorviRio.CenterPanel
+            Mouse(tile, "Down", MouseButtons.Left, 20, 40)
+            Assert.That(centre.Visible AndAlso centre.SelectedDock Is tile)
+            Threading.Thread.Sleep(1100)
+            Mouse(tiles.Single(Function(t) t.system.Display = "Old"), "Down", MouseButtons.Left, 20, 40)
+            Assert.That(WaitFor(Function() Not centre.Visible), "a station before 3.0.8 has no performance figures")
+        Finally
+            old.Kill()
+        End Try
     End Sub
 
     <Test>

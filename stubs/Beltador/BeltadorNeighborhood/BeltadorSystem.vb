@@ -294,22 +294,24 @@ Namespace BeltadorNeighborhood
         End Sub
     End Class
 
+    ''' <summary>A group of systems; a change of its name or members is told through Changed.</summary>
     Public Class BeltadorSystemGroup
-        Implements IKeyed
+        Implements IKeyed, IChanging
         Private _groupName As String
-        Friend Event NameChanged()
+        Friend Event Changed() Implements IChanging.Changed
         Public Property GroupName As String
             Get
                 Return _groupName
             End Get
             Set(value As String)
                 _groupName = value
-                RaiseEvent NameChanged()
+                RaiseEvent Changed()
             End Set
         End Property
         Public ReadOnly Property Systems As New NotifiableCollection(Of BeltadorSystem)
         Public Sub New(name As String)
             GroupName = name
+            Systems.OnAnyChange(Sub() RaiseEvent Changed())
         End Sub
         Private ReadOnly Property Key As String Implements IKeyed.Key
             Get

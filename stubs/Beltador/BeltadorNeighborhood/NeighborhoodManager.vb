@@ -54,52 +54,38 @@ Namespace BeltadorNeighborhood
             End If
             _Systems = LoadSystems()
             AddHandler _Systems.CollectionChanged, Sub() WriteSystemXml()
-            _SystemGroups = LoadGroups()
-            WatchGroups()
-            AddHandler _SystemGroups.CollectionChanged, Sub()
-                                                            WatchGroups()
-                                                            WriteGroupXml()
-                                                        End Sub
+            _SystemGroups = LoadItems(GROUP_FILE, "GROUP", AddressOf GroupOf)
+            SystemGroups.OnAnyChange(AddressOf WriteGroupXml)
             _EnvironmentItems = LoadEnvironment()
-            _Lines = LoadLines()
-            Watch(Lines, AddressOf WriteLineXml)
-            _Processes = LoadProcesses()
-            _RecipeToOutputSystems = LoadMappings()
-            Watch(RecipeToOutputSystems, AddressOf WriteMappingXml)
-            _RecipeGroups = LoadRecipeGroups()
-            Watch(RecipeGroups, AddressOf WriteRecipeGroupXml)
+            _Lines = LoadItems(LINE_FILE, "LINE", AddressOf LineOf)
+            Lines.OnAnyChange(AddressOf WriteLineXml)
+            _Processes = LoadItems(PROCESS_FILE, "PROCESS", AddressOf ProcessOf)
+            _RecipeToOutputSystems = LoadItems(MAPPING_FILE, "SYSTEM", AddressOf MappingOf)
+            RecipeToOutputSystems.OnAnyChange(AddressOf WriteMappingXml)
+            _RecipeGroups = LoadItems(RECIPE_GROUP_FILE, "GROUP", AddressOf RecipeGroupOf)
+            RecipeGroups.OnAnyChange(AddressOf WriteRecipeGroupXml)
             ' Unit Trace reads the processes and mappings files itself, so they are there from the start.
             If Not File.Exists(BasePath & PROCESS_FILE) Then WriteProcessXml()
             If Not File.Exists(BasePath & MAPPING_FILE) Then WriteMappingXml()
         End Sub
 
-        ''' <summary>Writes a file again whenever the collection or one of its items changes.</summary>
-        Private Sub Watch(Of T As IChanging)(items As NotifiableCollection(Of T), write As IChanging.ChangedEventHandler)
-            Dim hook = Sub()
-                           For Each item As IChanging In items
-                               RemoveHandler item.Changed, write
-                               AddHandler item.Changed, write
-                           Next
-                       End Sub
-            hook()
-            AddHandler items.CollectionChanged, Sub()
-                                                    hook()
-                                                    write.Invoke()
-                                                End Sub
-        End Sub
-
-        Private Function LoadProcesses() As NotifiableCollection(Of Process)
-            Dim result As New NotifiableCollection(Of Process)
-            If Not File.Exists(BasePath & PROCESS_FILE) Then Return result
-            For Each p In XDocument.Load(BasePath & PROCESS_FILE).Root.Elements("PROCESS")
-                Dim process As New Process(p.Element("NAME").Value, CInt(p.Element("POSITION").Value))
-                If p.Element("GUID") IsNot Nothing Then process.GUID = p.Element("GUID").Value
-                For Each ps In p.Elements("SYSTEM")
-                    process.ProcessSystems.Add(New ProcessSystem(ps.Element("RECIPETABLE").Value, ps.Element("RECIPEMODELFIELD").Value, ps.Element("OUTPUTTABLE").Value, ps.Element("GUID").Value))
-                Next
-                result.Add(process)
+        ''' <summary>The items made from each element of that name in a file of the data folder; none when there is no file.</summary>
+        Private Function LoadItems(Of T)(file As String, element As String, make As Func(Of XElement, T)) As NotifiableCollection(Of T)
+            Dim result As New NotifiableCollection(Of T)
+            If Not IO.File.Exists(BasePath & file) Then Return result
+            For Each e In XDocument.Load(BasePath & file).Root.Elements(element)
+                result.Add(make(e))
             Next
             Return result
+        End Function
+
+        Private Shared Function ProcessOf(p As XElement) As Process
+            Dim process As New Process(p.Element("NAME").Value, CInt(p.Element("POSITION").Value))
+            If p.Element("GUID") IsNot Nothing Then process.GUID = p.Element("GUID").Value
+            For Each ps In p.Elements("SYSTEM")
+                process.ProcessSystems.Add(New ProcessSystem(ps.Element("RECIPETABLE").Value, ps.Element("RECIPEMODELFIELD").Value, ps.Element("OUTPUTTABLE").Value, ps.Element("GUID").Value))
+            Next
+            Return process
         End Function
 
         ''' <summary>Writes the processes and their member systems to Process.xml.</summary>
@@ -110,18 +96,13 @@ Namespace BeltadorNeighborhood
             root.Save(BasePath & PROCESS_FILE)
         End Sub
 
-        Private Function LoadMappings() As NotifiableCollection(Of RecipeToOutputMappingSystem)
-            Dim result As New NotifiableCollection(Of RecipeToOutputMappingSystem)
-            If Not File.Exists(BasePath & MAPPING_FILE) Then Return result
-            For Each s In XDocument.Load(BasePath & MAPPING_FILE).Root.Elements("SYSTEM")
-                Dim mapping As New RecipeToOutputMappingSystem(s.Element("GUID").Value)
-                For Each f In s.Elements("FIELD")
-                    mapping.Fields.Add(New RecipeToOutputField(f.Element("TYPE").Value, f.Element("MAXRECIPE").Value, If(f.Element("MINRECIPE")?.Value, ""),
-                        f.Element("RECIPETABLE").Value, f.Element("OUTPUT").Value, f.Element("OUTPUTTABLE").Value))
-                Next
-                result.Add(mapping)
+        Private Shared Function MappingOf(s As XElement) As RecipeToOutputMappingSystem
+            Dim mapping As New RecipeToOutputMappingSystem(s.Element("GUID").Value)
+            For Each f In s.Elements("FIELD")
+                mapping.Fields.Add(New RecipeToOutputField(f.Element("TYPE").Value, f.Element("MAXRECIPE").Value, If(f.Element("MINRECIPE")?.Value, ""),
+                    f.Element("RECIPETABLE").Value, f.Element("OUTPUT").Value, f.Element("OUTPUTTABLE").Value))
             Next
-            Return result
+            Return mapping
         End Function
 
         ''' <summary>Writes the recipe-to-output mappings to RecipeToOutputMappings.xml.</summary>
@@ -132,17 +113,12 @@ Namespace BeltadorNeighborhood
             root.Save(BasePath & MAPPING_FILE)
         End Sub
 
-        Private Function LoadRecipeGroups() As NotifiableCollection(Of RecipeGroup)
-            Dim result As New NotifiableCollection(Of RecipeGroup)
-            If Not File.Exists(BasePath & RECIPE_GROUP_FILE) Then Return result
-            For Each g In XDocument.Load(BasePath & RECIPE_GROUP_FILE).Root.Elements("GROUP")
-                Dim group As New RecipeGroup(g.Element("NAME").Value) With {.MasterSystem = g.Element("MASTER")?.Value}
-                For Each m In g.Elements("MEMBER")
-                    group.Members.Add(New RecipeGroupMember(m.Element("SYSTEM").Value, m.Element("PROCESS").Value))
-                Next
-                result.Add(group)
+        Private Shared Function RecipeGroupOf(g As XElement) As RecipeGroup
+            Dim group As New RecipeGroup(g.Element("NAME").Value) With {.MasterSystem = g.Element("MASTER")?.Value}
+            For Each m In g.Elements("MEMBER")
+                group.Members.Add(New RecipeGroupMember(m.Element("SYSTEM").Value, m.Element("PROCESS").Value))
             Next
-            Return result
+            Return group
         End Function
 
         ''' <summary>Writes the recipe groups, their masters and members to RecipeGroups.xml.</summary>
@@ -152,17 +128,12 @@ Namespace BeltadorNeighborhood
             root.Save(BasePath & RECIPE_GROUP_FILE)
         End Sub
 
-        Private Function LoadLines() As NotifiableCollection(Of Line)
-            Dim result As New NotifiableCollection(Of Line)
-            If Not File.Exists(BasePath & LINE_FILE) Then Return result
-            For Each l In XDocument.Load(BasePath & LINE_FILE).Root.Elements("LINE")
-                Dim line As New Line(l.Element("NAME").Value)
-                For Each sh In l.Elements("SHIFT")
-                    line.Shifts.Add(New Shift(sh.Element("NAME").Value, sh.Element("START").Value, sh.Element("END").Value))
-                Next
-                result.Add(line)
+        Private Shared Function LineOf(l As XElement) As Line
+            Dim line As New Line(l.Element("NAME").Value)
+            For Each sh In l.Elements("SHIFT")
+                line.Shifts.Add(New Shift(sh.Element("NAME").Value, sh.Element("START").Value, sh.Element("END").Value))
             Next
-            Return result
+            Return line
         End Function
 
         ''' <summary>Writes the lines and their shifts to Lines.xml.</summary>
@@ -225,34 +196,15 @@ Namespace BeltadorNeighborhood
             t.DataSet.WriteXml(BasePath & SYSTEM_FILE)
         End Sub
 
-        Private Function LoadGroups() As NotifiableCollection(Of BeltadorSystemGroup)
-            Dim result As New NotifiableCollection(Of BeltadorSystemGroup)
-            If File.Exists(BasePath & GROUP_FILE) Then
-                Dim doc = XDocument.Load(BasePath & GROUP_FILE)
-                For Each g In doc.Root.Elements("GROUP")
-                    Dim grp As New BeltadorSystemGroup(g.Element("NAME").Value)
-                    For Each guid In g.Elements("SYSTEM")
-                        Dim sys = Systems(guid.Value)
-                        If sys IsNot Nothing Then grp.Systems.Add(sys)
-                    Next
-                    result.Add(grp)
-                Next
-            End If
-            Return result
-        End Function
-
-        Private Sub WatchGroups()
-            For Each grp In SystemGroups
-                RemoveHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
-                AddHandler grp.Systems.CollectionChanged, AddressOf GroupMembersChanged
-                RemoveHandler grp.NameChanged, AddressOf WriteGroupXml
-                AddHandler grp.NameChanged, AddressOf WriteGroupXml
+        ''' <summary>A group of the systems the element names (by GUID) that the neighbourhood has.</summary>
+        Private Function GroupOf(g As XElement) As BeltadorSystemGroup
+            Dim grp As New BeltadorSystemGroup(g.Element("NAME").Value)
+            For Each guid In g.Elements("SYSTEM")
+                Dim sys = Systems(guid.Value)
+                If sys IsNot Nothing Then grp.Systems.Add(sys)
             Next
-        End Sub
-
-        Private Sub GroupMembersChanged(sender As Object, e As CollectionChangedEventArgs)
-            WriteGroupXml()
-        End Sub
+            Return grp
+        End Function
 
         ''' <summary>Writes the groups and the GUIDs of their members to SystemGroups.xml.</summary>
         Friend Sub WriteGroupXml()

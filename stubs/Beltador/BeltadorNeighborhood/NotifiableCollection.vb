@@ -33,6 +33,21 @@ Namespace BeltadorNeighborhood
             End Get
         End Property
 
+        ''' <summary>Calls the handler whenever an item is added, removed or replaced, or an item that tells its changes changes.</summary>
+        Friend Sub OnAnyChange(handler As IChanging.ChangedEventHandler)
+            Dim hook = Sub()
+                           For Each changing In Me.OfType(Of IChanging)
+                               RemoveHandler changing.Changed, handler
+                               AddHandler changing.Changed, handler
+                           Next
+                       End Sub
+            hook()
+            AddHandler CollectionChanged, Sub()
+                                              hook()
+                                              handler.Invoke()
+                                          End Sub
+        End Sub
+
         Protected Overrides Sub InsertItem(index As Integer, item As T)
             MyBase.InsertItem(index, item)
             RaiseEvent CollectionChanged(Me, New CollectionChangedEventArgs)

@@ -52,7 +52,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property Members As New NotifiableCollection(Of RecipeGroupMember)
         Public Sub New(name As String)
             _name = name
-            AddHandler Members.CollectionChanged, Sub() RaiseEvent Changed()
+            Members.OnAnyChange(Sub() RaiseEvent Changed())
         End Sub
         Public Property Name As String
             Get
@@ -96,8 +96,9 @@ Namespace BeltadorNeighborhood
 
     ''' <summary>A recipe field (or a MIN/MAX pair) that an output field is checked against; a change is told through Changed.</summary>
     Public Class RecipeToOutputField
+        Implements IChanging
         Private _maxRecipeField, _minRecipeField, _outputField As String
-        Friend Event Changed()
+        Friend Event Changed() Implements IChanging.Changed
         Public ReadOnly Property Type As String
         Public ReadOnly Property RecipeTable As String
         Public ReadOnly Property OutputTable As String
@@ -146,16 +147,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property Fields As New NotifiableCollection(Of RecipeToOutputField)
         Public Sub New(systemGUID As String)
             Me.SystemGUID = systemGUID
-            AddHandler Fields.CollectionChanged, Sub()
-                                                     For Each f In Fields
-                                                         RemoveHandler f.Changed, AddressOf OnChanged
-                                                         AddHandler f.Changed, AddressOf OnChanged
-                                                     Next
-                                                     OnChanged()
-                                                 End Sub
-        End Sub
-        Private Sub OnChanged()
-            RaiseEvent Changed()
+            Fields.OnAnyChange(Sub() RaiseEvent Changed())
         End Sub
         Private ReadOnly Property Key As String Implements IKeyed.Key
             Get
@@ -172,13 +164,7 @@ Namespace BeltadorNeighborhood
         Public ReadOnly Property Shifts As New NotifiableCollection(Of Shift)
         Public Sub New(name As String)
             _name = name
-            AddHandler Shifts.CollectionChanged, Sub()
-                                                     For Each s In Shifts
-                                                         RemoveHandler s.Changed, AddressOf OnChanged
-                                                         AddHandler s.Changed, AddressOf OnChanged
-                                                     Next
-                                                     OnChanged()
-                                                 End Sub
+            Shifts.OnAnyChange(Sub() RaiseEvent Changed())
         End Sub
         Public Property Name As String
             Get
@@ -186,17 +172,15 @@ Namespace BeltadorNeighborhood
             End Get
             Set(value As String)
                 _name = value
-                OnChanged()
+                RaiseEvent Changed()
             End Set
         End Property
-        Private Sub OnChanged()
-            RaiseEvent Changed()
-        End Sub
     End Class
 
     Public Class Shift
+        Implements IChanging
         Private _name, _startTime, _endTime As String
-        Friend Event Changed()
+        Friend Event Changed() Implements IChanging.Changed
         Public Sub New(name As String, startTime As String, endTime As String)
             _name = name
             _startTime = startTime

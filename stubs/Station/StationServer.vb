@@ -33,9 +33,18 @@ Public Class StationServer
                     Dim parts = line.Split(" "c)
                     Dim target = If(parts.Length > 1, parts(1), "")
                     If parts.Length > 2 AndAlso parts(2).StartsWith("HTTP/") Then
-                        While ReadLine(stream) <> ""
+                        Dim length = 0
+                        Dim header = ReadLine(stream)
+                        While header <> ""
+                            If header.ToLower.StartsWith("content-length:") Then length = CInt(header.Substring(15).Trim)
+                            header = ReadLine(stream)
                         End While
-                        AnswerHttp(stream, target)
+                        Dim sent(length - 1) As Byte
+                        Dim read = 0
+                        While read < length
+                            read += stream.Read(sent, read, length - read)
+                        End While
+                        AnswerHttp(stream, target, Encoding.UTF8.GetString(sent))
                         Return
                     End If
                     AnswerRaw(stream, target)
@@ -56,9 +65,9 @@ Public Class StationServer
         Return Encoding.ASCII.GetString(bytes.ToArray)
     End Function
 
-    ''' <summary>The request's path with the configuration token made plain; "+" is left as it is.</summary>
+    ''' <summary>The request's path with the configuration token made plain, however its % signs and colons arrive escaped; "+" is left as it is.</summary>
     Private Shared Function Normalize(target As String) As String
-        Return target.Replace("%25%25SPECIAL::CONFIGURATIONDATAPATH%25%25", CONFIG_TOKEN).Replace("%25%25SPECIAL%3A%3ACONFIGURATIONDATAPATH%25%25", CONFIG_TOKEN).TrimStart("/"c)
+        Return RegularExpressions.Regex.Replace(target, "(%25|%){2}SPECIAL(:|%3A){2}CONFIGURATIONDATAPATH(%25|%){2}", CONFIG_TOKEN, RegularExpressions.RegexOptions.IgnoreCase).TrimStart("/"c)
     End Function
 
     Private Shared Function Query(target As String) As Dictionary(Of String, String)
@@ -81,12 +90,18 @@ Public Class StationServer
         Return Directory.GetFiles(dir).FirstOrDefault(Function(f) String.Equals(Path.GetFileName(f), Path.GetFileName(full), StringComparison.OrdinalIgnoreCase))
     End Function
 
-    Private Sub AnswerHttp(stream As NetworkStream, target As String)
+    ''' <summary>Answers a request; what a request sends (a configuration file sent back, rows to keep) is handed on.</summary>
+    Private Sub AnswerHttp(stream As NetworkStream, target As String, sent As String)
         Dim request = Normalize(target)
         Dim command = request.Split("?"c)(0).ToUpperInvariant
         Dim body As String
         Dim status = "200 OK"
-        If request.StartsWith(CONFIG_TOKEN) Then
+        If request.StartsWith(CONFIG_TOKEN) AndAlso sent <> "" Then
+            Dim name = Path.GetFileName(Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
+            IO.File.WriteAllText(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
+            Record("Save " & name)
+            body = Envelope(target, 1, "System.String", name & " saved.")
+        ElseIf request.StartsWith(CONFIG_TOKEN) Then
             Dim file = DataFile("Configuration\" & Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
             If file Is Nothing Then
                 status = "404 Not Found"
@@ -96,7 +111,7 @@ Public Class StationServer
             End If
         Else
             Try
-                body = Answer(target, command)
+                body = Answer(target, command, sent)
             Catch ex As Exception
                 body = Envelope(target, 0, "System.String", ex.Message)
             End Try
@@ -108,7 +123,7 @@ Public Class StationServer
     End Sub
 
     ''' <summary>The envelope answering a request; one the station cannot serve has a ResponseStatus other than 1 and says why.</summary>
-    Private Function Answer(target As String, command As String) As String
+    Private Function Answer(target As String, command As String, sent As String) As String
         Dim body As String
         Select Case command
             Case "GETVERSION"
@@ -152,6 +167,21 @@ Public Class StationServer
                 body = Envelope(target, 1, "System.String", "Update " & zip.Name & " staged.")
             Case "GETDATA"
                 body = GetData(target, Query(target))
+            Case "SETDATA"
+                body = SetData(target, Query(target), sent)
+            Case "SETENVIRONMENTITEM"
+                Dim q = Query(target)
+                Dim doc = XDocument.Load(DataFolder & "Environment.xml")
+                doc.Root.Elements("ITEM").First(Function(i) i.Element("Name").Value = q("NAME")).Element("Value").Value = q("VALUE")
+                doc.Save(DataFolder & "Environment.xml")
+                Record("SetEnvironmentItem " & q("NAME") & "=" & q("VALUE"))
+                body = Envelope(target, 1, "System.String", q("NAME") & " set.")
+            Case "REPRINT"
+                Dim q = Query(target)
+                Dim link = XDocument.Load(ConfigFolder & "PrintLink.xml").Root.Elements("PRINTLINK").FirstOrDefault(Function(l) l.Element("NAME").Value = q("LABEL"))
+                If link Is Nothing Then Return Envelope(target, 0, "System.String", "The station has no label '" & q("LABEL") & "'.")
+                Record("Reprint " & q("LABEL") & " " & q("SERIAL"))
+                body = Envelope(target, 1, "System.String", "Label " & q("LABEL") & " of unit " & q("SERIAL") & " sent to " & link.Element("PRINTER").Value & ".")
             Case "COMMAND"
                 body = Envelope(target, 1, "System.String", RunCommand(Query(target)("TEXT")))
             Case Else
@@ -226,6 +256,26 @@ Public Class StationServer
         End If
         Dim export As New BeltadorEngine3.BeltaDorFile(table & If(csv, ".csv", ".xml"), Encoding.UTF8.GetBytes(text))
         Return Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeCompressedObjectToBase64(export), True)
+    End Function
+
+    ''' <summary>Keeps the rows sent in a table of the station: each sets the values of the rows with the same key.</summary>
+    Private Function SetData(target As String, q As Dictionary(Of String, String), sent As String) As String
+        Dim file = DataFile("Tables\" & q("TABLE") & ".xml")
+        If file Is Nothing Then Return Envelope(target, 0, "System.String", "The station has no table '" & q("TABLE") & "'.")
+        Dim data As New DataSet
+        data.ReadXml(file)
+        Dim changes As New DataSet
+        changes.ReadXml(New StringReader(sent))
+        For Each changed As DataRow In changes.Tables(0).Rows
+            For Each row In data.Tables(0).Rows.Cast(Of DataRow).Where(Function(r) Convert.ToString(r(q("KEY"))) = Convert.ToString(changed(q("KEY"))))
+                For Each c As DataColumn In changes.Tables(0).Columns
+                    row(c.ColumnName) = changed(c)
+                Next
+            Next
+        Next
+        data.WriteXml(file)
+        Record("SetData " & q("TABLE"))
+        Return Envelope(target, 1, "System.String", changes.Tables(0).Rows.Count & " rows kept.")
     End Function
 
     ''' <summary>The rows of the table that meet the serialized criteria (Equal, Between), ordered by the sort field.</summary>

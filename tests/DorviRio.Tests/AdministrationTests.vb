@@ -45,8 +45,9 @@ Public Class AdministrationTests
     End Sub
 
     <Test>
-    Public Sub EveryAdministrationItemOpensItsStationFile()
-        Dim form = Start()
+    Public Sub EveryAdministrationItemOpensItsStationFileAndSavesIt()
+        Dim data = StationData()
+        Dim form = StartOn(data)
         SignIn("admin")
         Dim forms As New Dictionary(Of String, Type) From {
             {"PLC Administration", GetType(AdministrationPLC)}, {"Tag Administration", GetType(AdministrationTag)},
@@ -65,7 +66,20 @@ Public Class AdministrationTests
             Dim child = form.MdiChildren.SingleOrDefault(Function(f) f.GetType Is item.Value)
             Assert.That(child, [Is].Not.Null, item.Key & ": " & String.Join(" ", messages))
             Assert.That(ShownRows(child), [Is].GreaterThan(0), item.Key & " shows the station's file")
+            If item.Key = "PLC Administration" Then
+                Dim grid = Descendants(Of DataGridView)(child).Single
+                grid.CurrentCell = grid.Rows(0).Cells("IP")
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "10.0.0.9"
+            End If
+            If TypeOf child Is AdministrationForm Then Click(child, "Save")
         Next
+        Assert.That(Descendants(Of TabControl)(form.MdiChildren.OfType(Of AdministrationPeriodicBackups).Single).Single.TabPages(0).Text, [Is].EqualTo("BACKUP"))
+        Dim saved = File.ReadAllLines(Path.Combine(data, "Requests.log")).Where(Function(l) l.Contains(" Save ")).ToList
+        Assert.That(saved.Count, [Is].EqualTo(forms.Count), "each file once, Tag's two and Modbus's none")
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "PLC.xml")), Does.Contain("<IP>10.0.0.9</IP>"))
+        StationMenu(form, "Admin Tools", "Administration", "PLC Administration").PerformClick()
+        Assert.That(CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of AdministrationPLC).Last).Single.DataSource, DataTable).Rows(0)("IP"), [Is].EqualTo("10.0.0.9"))
         StationMenu(form, "Admin Tools", "Mail").PerformClick()
         Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorNotification.MailConfigForm).Single), [Is].GreaterThan(0))
     End Sub
@@ -90,24 +104,36 @@ Public Class StationToolsTests
     End Function
 
     <Test>
-    Public Sub EnvironmentSettingsAreFetchedKeptAndShown()
-        Dim form = Start()
+    Public Sub EnvironmentSettingsAreFetchedKeptShownAndEdited()
+        Dim form = StartOn(StationData())
         SignIn("admin")
         StationMenu(form, "Environment Settings").PerformClick()
-        Dim shown = form.MdiChildren.OfType(Of BeltadorHybridUI.Environment).Single
-        Assert.That(Descendants(Of ListView)(shown).Single.Items.Cast(Of ListViewItem).Select(Function(i) i.Text), Has.Member("LineName"))
+        Dim items = Function() CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of BeltadorHybridUI.Environment).Last).Single.DataSource, DataTable)
+        Dim line = items().Rows.Cast(Of DataRow).Single(Function(r) CStr(r("Name")) = "LineName")
+        Assert.That(line("Value"), [Is].EqualTo("Line 1"))
         Dim kept = Path.Combine(folder, "localhost_" & port, "ENVIRONMENT_INFO.XML")
         Assert.That(File.ReadAllText(kept), Does.Contain("<ResponseStatus>1</ResponseStatus>"))
+
+        line("Value") = "Line 2"
+        StationMenu(form, "Environment Settings").PerformClick()
+        Assert.That(items().Select("Name = 'LineName'")(0)("Value"), [Is].EqualTo("Line 2"), "kept by the station")
     End Sub
 
     <Test>
     Public Sub RecipesAreEditedAndTheirRevisionsAndFixturesShownForOnlineSystems()
-        Dim form = Start(Tuple.Create("Dead Station", FreePort()))
+        Dim form = StartOn(StationData(), Tuple.Create("Dead Station", FreePort()))
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         SignIn("operator")
         StationMenu(form, "Recipes", "Edit Recipes").PerformClick()
         Dim recipe = form.MdiChildren.OfType(Of BeltadorHybridUI.Recipe).Single
         Assert.That(recipe.Text, Does.Contain("R100").And.Contain("operator"))
+        Dim values = CType(Descendants(Of DataGridView)(recipe).Single.DataSource, DataTable)
+        Assert.That(values.Rows(0).ItemArray, [Is].EqualTo({"AC-100", "1.25", "1.20", "1.30"}))
+        values.Rows(1)("MaxWeight") = "2.10"
+        Click(recipe, "Save")
+        StationMenu(form, "Recipes", "Edit Recipes").PerformClick()
+        values = CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of BeltadorHybridUI.Recipe).Last).Single.DataSource, DataTable)
+        Assert.That(values.Rows(1).ItemArray, [Is].EqualTo({"AC-200", "1.95", "1.85", "2.10"}), "kept by the station")
         StationMenu(form, "Recipes", "View Revisions").PerformClick()
         Assert.That(ShownRows(Application.OpenForms.OfType(Of BeltadorHybridUI.RecipeRevisionViewer).Single), [Is].EqualTo(2))
         StationMenu(form, "Recipes", "Northwind Fixture Creator").PerformClick()
@@ -120,8 +146,9 @@ Public Class StationToolsTests
     End Sub
 
     <Test>
-    Public Sub SecurityOpensOnceDocumentationAndReprintsOpen()
-        Dim form = Start()
+    Public Sub SecurityOpensOnceAndAgainDocumentationOpensAndLabelsAreReprinted()
+        Dim data = StationData()
+        Dim form = StartOn(data)
         SignIn("admin")
         StationMenu(form, "Open Security").PerformClick()
         Dim security = form.MdiChildren.OfType(Of BeltadorSecurity.SecurityConfigForm).Single
@@ -129,15 +156,26 @@ Public Class StationToolsTests
         Dim told = AnswerMessage()
         StationMenu(form, "Open Security").PerformClick()
         Assert.That(told(), Does.StartWith("You can not have multiple security config forms open"))
+        security.Close()
+        StationMenu(form, "Open Security").PerformClick()
+        Assert.That(security.Visible, "shown again once closed")
 
         StationMenu(form, "Open Documentation").PerformClick()
         Assert.That(Descendants(Of TextBox)(form.MdiChildren.OfType(Of BeltadorHybridUI.Documentation).Single).Single.Text, Does.Contain("Charger 1"))
 
+        Dim printed As String = Nothing
         Dim reprints = WhenShown(Function(f) TypeOf f Is BeltadorHybridUI.frmReprints, Sub(f)
-                                                                                           Assert.That(ShownRows(f), [Is].GreaterThan(0))
+                                                                                           Dim lists = Descendants(Of ListBox)(f)
+                                                                                           lists(0).SelectedItem = "1000000042"
+                                                                                           lists(1).SelectedItem = "Label"
+                                                                                           told = AnswerMessage()
+                                                                                           Click(f, "Reprint")
+                                                                                           printed = told()
                                                                                            f.Close()
                                                                                        End Sub)
         StationMenu(form, "Output Data", "Reprint Labels").PerformClick()
         Assert.That(reprints())
+        Assert.That(printed, Does.Contain("sent to Label Printer"))
+        Assert.That(File.ReadAllText(Path.Combine(data, "Requests.log")), Does.Contain("Reprint Label 1000000042"))
     End Sub
 End Class

@@ -1,209 +1,208 @@
 ' Stand-in for the maker's BeltadorEngine3 library, which can't be had: the station administration forms,
-' each showing the station configuration it is handed.
+' each an editor of the station configuration it is handed, which Save sends back to the station.
 Imports BeltadorEngine3.Components.Tags
 
 Namespace BeltadorEngine3
 
-    Public Class AdministrationAnalogCalibration
+    ''' <summary>The shared base of the administration forms: an editor of the station files it shows, which Save sends back to DataPath.</summary>
+    Public MustInherit Class AdministrationForm
         Inherits Form
         Public Property DataPath As String
-        Public Sub New()
-            Text = "AnalogCalibration"
-        End Sub
-        ''' <summary>Loads AnalogCalibration.xml from DataPath and shows it.</summary>
+        ''' <summary>Each station file the form edits, by its name in the configuration folder, with the data set that holds it.</summary>
+        Protected MustOverride Function Files() As Dictionary(Of String, DataSet)
+        ''' <summary>The data sets the form shows: its files.</summary>
+        Protected Overridable Function Shown() As DataSet()
+            Return Files.Values.ToArray
+        End Function
         Protected Overrides Sub OnLoad(e As EventArgs)
-            Dim data As New DataSet
-            data.ReadBeltadorEngineXML(DataPath & "AnalogCalibration.xml")
-            ShowDataSets(Me, data)
+            ShowDataSets(Me, Shown)
+            Dim button As New Button With {.Text = "Save", .Name = "save", .Dock = DockStyle.Bottom}
+            AddHandler button.Click, Sub() Save()
+            Controls.Add(button)
             MyBase.OnLoad(e)
+        End Sub
+        ''' <summary>Ends the edit under way and sends each file to DataPath, where the station keeps it.</summary>
+        Public Sub Save()
+            EndEdits(Me)
+            For Each file In Files()
+                StationClient.Send(DataPath & file.Key, file.Value.GetXml)
+            Next
         End Sub
     End Class
 
+    Public Class AdministrationAnalogCalibration
+        Inherits AdministrationForm
+        Private data As DataSet
+        Public Sub New()
+            Text = "AnalogCalibration"
+        End Sub
+        ''' <summary>AnalogCalibration.xml, loaded from DataPath when first asked for.</summary>
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            If data Is Nothing Then
+                data = New DataSet
+                data.ReadBeltadorEngineXML(DataPath & "AnalogCalibration.xml")
+            End If
+            Return New Dictionary(Of String, DataSet) From {{"AnalogCalibration.xml", data}}
+        End Function
+    End Class
+
     Public Class AdministrationCircuit
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property CircuitDataset As DataSet
         Public Sub New(path As String)
             DataPath = path
             Text = "Circuit"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, CircuitDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"Circuit.xml", CircuitDataset}}
+        End Function
     End Class
 
     Public Class AdministrationCycle
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property CycleDataset As DataSet
         Public Sub New(path As String)
             DataPath = path
             Text = "Cycle"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, CycleDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"Cycle.xml", CycleDataset}}
+        End Function
     End Class
 
     Public Class AdministrationIDLookups
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property IDLookupDataset As DataSet
         Public Shared Property BeltadorTagList As TagList
         Public Sub New()
             Text = "IDLookups"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, IDLookupDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"IDLookups.xml", IDLookupDataset}}
+        End Function
     End Class
 
     Public Class AdministrationManualOperation
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property ManualOperationDataset As DataSet
         Public Sub New()
             Text = "ManualOperation"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, ManualOperationDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"ManualOperation.xml", ManualOperationDataset}}
+        End Function
     End Class
 
     Public Class AdministrationOutputMapping
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property OutputMappingDataset As DataSet
         Public Sub New(path As String)
             DataPath = path
             Text = "OutputMapping"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, OutputMappingDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"OutputMapping.xml", OutputMappingDataset}}
+        End Function
     End Class
 
     Public Class AdministrationPLC
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property PLCDataset As DataSet
         Public Sub New()
             Text = "PLC"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, PLCDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"PLC.xml", PLCDataset}}
+        End Function
     End Class
 
     Public Class AdministrationPrintLayout
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property LayoutDataset As DataSet
         Public Sub New()
             Text = "PrintLayout"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, LayoutDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"PrintLayout.xml", LayoutDataset}}
+        End Function
     End Class
 
     Public Class AdministrationPrintLink
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property PrintLinkDataset As DataSet
         Public Sub New()
             Text = "PrintLink"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, PrintLinkDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"PrintLink.xml", PrintLinkDataset}}
+        End Function
     End Class
 
     Public Class AdministrationPrintMapping
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property PrintMappingDataset As DataSet
         Public Sub New()
             Text = "PrintMapping"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, PrintMappingDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"PrintMapping.xml", PrintMappingDataset}}
+        End Function
     End Class
 
     Public Class AdministrationRecipe
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property RecipeDataset As DataSet
         Public Sub New()
             Text = "Recipe"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, RecipeDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"Recipe.xml", RecipeDataset}}
+        End Function
     End Class
 
     Public Class AdministrationScannerConfiguration
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property ScannerDataset As DataSet
         Public Sub New()
             Text = "ScannerConfiguration"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, ScannerDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"ScannerConfig.xml", ScannerDataset}}
+        End Function
     End Class
 
     Public Class AdministrationStreamSample
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property StreamSampleDataset As DataSet
         Public Sub New()
             Text = "StreamSample"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, StreamSampleDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"StreamSampling.xml", StreamSampleDataset}}
+        End Function
     End Class
 
     Public Class AdministrationTable
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property TableDataset As DataSet
         Public Sub New()
             Text = "Table"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, TableDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"Table.xml", TableDataset}}
+        End Function
     End Class
 
     Public Class AdministrationTag
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Public Property TagGroupDataset As DataSet
         Public Property TaglistDataset As DataSet
         Public Sub New()
             Text = "Tag"
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, TagGroupDataset, TaglistDataset)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"TagGroup.xml", TagGroupDataset}, {"Tag.xml", TaglistDataset}}
+        End Function
     End Class
 
 End Namespace
@@ -212,17 +211,17 @@ Namespace BeltadorEngine3
 
     ''' <summary>A form that loads one of the station's files itself, from the configuration path it is made with, and shows it.</summary>
     Public MustInherit Class StationFileForm
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Private ReadOnly data As New DataSet
+        Private ReadOnly file As String
         Protected Sub New(title As String, path As String, file As String)
             Text = title
+            Me.file = file
             data.ReadXml(path & file)
         End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, data)
-            MyBase.OnLoad(e)
-        End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{file, data}}
+        End Function
     End Class
 
     Public Class AdministrationLeakPrompts
@@ -261,15 +260,22 @@ Namespace BeltadorEngine3
     End Class
 
     Public Class AdministrationWatchdog
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
+        Private sets As DataSet()
         Public Sub New()
             Text = "Watchdog"
         End Sub
+        ''' <summary>Shows the rules (Watchdog.xml, which it edits) beside the scan items and tables they name.</summary>
         Public Sub DisplayForm(rules As DataSet, scanItems As DataSet, tables As DataSet)
-            ShowDataSets(Me, rules, scanItems, tables)
+            sets = {rules, scanItems, tables}
             Show()
         End Sub
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            Return New Dictionary(Of String, DataSet) From {{"Watchdog.xml", sets(0)}}
+        End Function
+        Protected Overrides Function Shown() As DataSet()
+            Return sets
+        End Function
     End Class
 
 End Namespace

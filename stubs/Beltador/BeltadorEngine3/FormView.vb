@@ -17,6 +17,18 @@ Namespace BeltadorEngine3
             form.Controls.Add(tabs)
         End Sub
 
+        ''' <summary>Ends the edit under way in each grid of the form, so that its table holds what the user typed.</summary>
+        Sub EndEdits(form As Control)
+            For Each c As Control In form.Controls
+                Dim grid = TryCast(c, DataGridView)
+                If grid IsNot Nothing Then
+                    grid.EndEdit()
+                    grid.BindingContext(grid.DataSource).EndCurrentEdit()
+                End If
+                EndEdits(c)
+            Next
+        End Sub
+
         ''' <summary>Shows a text in the form, read-only.</summary>
         Sub ShowText(form As Form, text As String)
             form.Controls.Add(New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Text = text, .Name = "text"})

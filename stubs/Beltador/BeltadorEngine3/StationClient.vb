@@ -17,10 +17,29 @@ Namespace BeltadorEngine3
             End Using
         End Function
 
+        ''' <summary>Sends a text (a file, rows) to a station's URL; a failed answer throws with the station's message.</summary>
+        Sub Send(url As String, data As String)
+            Using client As New WebClient With {.Encoding = Text.Encoding.UTF8}
+                Dim ds As New DataSet
+                ds.ReadXml(New IO.StringReader(client.UploadString(url, "PUT", data)))
+                Checked(ds.Tables("Response").Rows(0))
+            End Using
+        End Sub
+
+        ''' <summary>The answer's row if it succeeded; a failed one throws with the station's message.</summary>
+        Private Function Checked(row As DataRow) As DataRow
+            If CInt(row("ResponseStatus")) <> 1 Then Throw New IOException(CStr(row("ObjectData")))
+            Return row
+        End Function
+
+        ''' <summary>The text a successful answer carries; a failed one throws with the station's message.</summary>
+        Function RequestText(host As String, port As String, path As String) As String
+            Return CStr(Checked(Request(host, port, path))("ObjectData"))
+        End Function
+
         ''' <summary>The object a successful answer carries; a failed one throws with the station's message.</summary>
         Function RequestObject(host As String, port As String, path As String) As Object
-            Dim row = Request(host, port, path)
-            If CInt(row("ResponseStatus")) <> 1 Then Throw New IOException(CStr(row("ObjectData")))
+            Dim row = Checked(Request(host, port, path))
             If row.Table.Columns.Contains("ObjectCompressed") AndAlso CBool(row("ObjectCompressed")) Then
                 Return [Global].Functions.DeserializeCompressedObjectFromBase64(CStr(row("ObjectData")))
             End If

@@ -1,5 +1,5 @@
 ' Stand-in for the maker's BeltadorHybridUI library, which can't be had: the forms DorviRio opens,
-' each showing what it is handed.
+' each showing what it is handed; the recipe, environment and reprint forms send the user's changes to the station.
 Imports BeltadorNeighborhood
 Imports BeltadorEngine3
 Imports BeltadorEngine3.FormView
@@ -88,7 +88,7 @@ Namespace BeltadorHybridUI
         End Sub
     End Class
 
-    ''' <summary>Shows a station's environment items.</summary>
+    ''' <summary>Shows a station's environment items; an edited value is sent to the station, which keeps it.</summary>
     Public Class Environment
         Inherits Form
         Public Sub New()
@@ -98,13 +98,16 @@ Namespace BeltadorHybridUI
         Public Sub DisplayForm(sys As BeltadorSystem, answer As DataSet)
             Text = "Environment - " & sys.Display
             Dim items = CType(BeltadorEngine3.Global.Functions.DeserializeFromBase64(CStr(answer.Tables("Response").Rows(0)("ObjectData"))), Dictionary(Of String, String))
-            Dim grid As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .Name = "items"}
-            grid.Columns.Add("Name", 220)
-            grid.Columns.Add("Value", 220)
+            Dim table As New DataTable("ITEMS")
+            table.Columns.Add("Name").ReadOnly = True
+            table.Columns.Add("Value")
             For Each item In items
-                grid.Items.Add(New ListViewItem({item.Key, item.Value}))
+                table.Rows.Add(item.Key, item.Value)
             Next
-            Controls.Add(grid)
+            AddHandler table.ColumnChanged, Sub(sender, e) StationClient.RequestText(sys.HostToRead, sys.ListenPort, "/SetEnvironmentItem?Name=" & Uri.EscapeDataString(CStr(e.Row("Name"))) & "&Value=" & Uri.EscapeDataString(CStr(e.ProposedValue)))
+            Dim data As New DataSet
+            data.Tables.Add(table)
+            ShowDataSets(Me, data)
             Show()
         End Sub
     End Class
@@ -163,12 +166,26 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Recipes"
         End Sub
-        ''' <summary>Shows the recipe's definition from the station's Recipe.xml, for the user signed in.</summary>
+        ''' <summary>Shows the recipe's values per model (its fields in the station's recipe table, as Recipe.xml defines them), for the
+        ''' user signed in; Save sends the edited values to the station.</summary>
         Public Sub DisplayForm(host As String, port As String, recipeName As String, userName As String)
             Text = "Recipes - " & recipeName & " (" & userName & ")"
             Dim recipes As New DataSet
             recipes.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Recipe.xml")
-            ShowDataSets(Me, recipes)
+            Dim recipe = recipes.Tables("RECIPE").Rows.Cast(Of DataRow).First(Function(r) CStr(r("Name")) = recipeName)
+            Dim source = CStr(recipe("SourceTable"))
+            Dim key = CStr(recipe("LookupField"))
+            Dim fields = recipe.GetChildRows("RECIPE_RecipeField").Select(Function(f) CStr(f("Source")))
+            Dim table = CType(StationClient.RequestObject(host, port, "/GetData?Table=" & Uri.EscapeDataString(source)), DataSet).Tables(0)
+            Dim values As New DataSet
+            values.Tables.Add(table.DefaultView.ToTable(source, False, {key}.Concat(fields).ToArray))
+            ShowDataSets(Me, values)
+            Dim save As New Button With {.Text = "Save", .Name = "save", .Dock = DockStyle.Bottom}
+            AddHandler save.Click, Sub()
+                                       EndEdits(Me)
+                                       StationClient.Send("http://" & host & ":" & port & "/SetData?Table=" & Uri.EscapeDataString(source) & "&Key=" & Uri.EscapeDataString(key), values.GetXml)
+                                   End Sub
+            Controls.Add(save)
             Show()
         End Sub
     End Class
@@ -206,12 +223,27 @@ Namespace BeltadorHybridUI
         Public Sub New()
             Text = "Reprint Labels"
         End Sub
-        ''' <summary>Shows the labels the station can print again (its PrintLink.xml).</summary>
+        ''' <summary>Lists the station's units (the serials of its output tables) and the labels it can print (its PrintLink.xml);
+        ''' Reprint asks the station to print the chosen label of the chosen unit again.</summary>
         Public Sub DisplayDialog(host As String, port As String)
             Text = "Reprint Labels - " & host & ":" & port
             Dim links As New DataSet
             links.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%PrintLink.xml")
-            ShowDataSets(Me, links)
+            Dim definitions As New DataSet
+            definitions.ReadBeltadorEngineXML("http://" & host & ":" & port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%Table.xml")
+            Dim units As New ListBox With {.Dock = DockStyle.Fill, .Name = "units"}
+            For Each table In definitions.Tables("Table").Rows.Cast(Of DataRow).Where(Function(t) t.Table.Columns.Contains("SerialField") AndAlso Not IsDBNull(t("SerialField")))
+                Dim rows = CType(StationClient.RequestObject(host, port, "/GetData?Table=" & Uri.EscapeDataString(CStr(table("Name")))), DataSet).Tables(0)
+                units.Items.AddRange(rows.Rows.Cast(Of DataRow).Select(Function(r) r(CStr(table("SerialField")))).ToArray)
+            Next
+            Dim labels As New ListBox With {.Dock = DockStyle.Right, .Name = "labels"}
+            labels.Items.AddRange(links.Tables("PRINTLINK").Rows.Cast(Of DataRow).Select(Function(r) r("NAME")).ToArray)
+            Dim reprint As New Button With {.Text = "Reprint", .Name = "reprint", .Dock = DockStyle.Bottom}
+            AddHandler reprint.Click, Sub()
+                                          If units.SelectedItem Is Nothing OrElse labels.SelectedItem Is Nothing Then Return
+                                          MsgBox(StationClient.RequestText(host, port, "/Reprint?Serial=" & Uri.EscapeDataString(CStr(units.SelectedItem)) & "&Label=" & Uri.EscapeDataString(CStr(labels.SelectedItem))), MsgBoxStyle.Information, "Reprint Labels")
+                                      End Sub
+            Controls.AddRange({units, labels, reprint})
             ShowDialog()
         End Sub
     End Class

@@ -110,6 +110,15 @@ Namespace BeltadorSecurity
             Controls.Clear()
             BeltadorEngine3.FormView.ShowText(Me, "Station: " & manager.RemoteHost & ":" & manager.RemotePort & vbCrLf & "Signed in: " & manager.LoggedInUserName)
             MyBase.OnVisibleChanged(e)
+            If Visible Then BeginInvoke(Sub() Activate())
+        End Sub
+        ''' <summary>The dashboard keeps one form and shows it again: closed by the user, it hides.</summary>
+        Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+            If e.CloseReason = CloseReason.UserClosing OrElse e.CloseReason = CloseReason.None Then
+                e.Cancel = True
+                Hide()
+            End If
+            MyBase.OnFormClosing(e)
         End Sub
     End Class
 

@@ -14,25 +14,19 @@ Namespace LiveCharts
         Inherits List(Of Object)
     End Class
 
-    ''' <summary>The mappers that say how a type of value is charted.</summary>
+    ''' <summary>Told the mappers that say how a type of value is charted; the stand-in draws nothing.</summary>
     Public Class Charting
-        Friend Shared ReadOnly Configurations As New Dictionary(Of Type, Object)
         Public Shared Sub [For](Of T)(config As Object, Optional orientation As SeriesOrientation = SeriesOrientation.All)
-            Configurations(GetType(T)) = config
         End Sub
     End Class
 End Namespace
 
 Namespace LiveCharts.Configurations
     Public Class CartesianMapper(Of T)
-        Friend XOf As Func(Of T, Double)
-        Friend YOf As Func(Of T, Double)
         Public Function X(f As Func(Of T, Double)) As CartesianMapper(Of T)
-            XOf = f
             Return Me
         End Function
         Public Function Y(f As Func(Of T, Double)) As CartesianMapper(Of T)
-            YOf = f
             Return Me
         End Function
     End Class

@@ -44,7 +44,7 @@ Public Class StationServer
                         While read < length
                             read += stream.Read(sent, read, length - read)
                         End While
-                        AnswerHttp(stream, target, Encoding.UTF8.GetString(sent))
+                        AnswerHttp(stream, target, sent)
                         Return
                     End If
                     AnswerRaw(stream, target)
@@ -91,14 +91,14 @@ Public Class StationServer
     End Function
 
     ''' <summary>Answers a request; what a request sends (a configuration file sent back, rows to keep) is handed on.</summary>
-    Private Sub AnswerHttp(stream As NetworkStream, target As String, sent As String)
+    Private Sub AnswerHttp(stream As NetworkStream, target As String, sent As Byte())
         Dim request = Normalize(target)
         Dim command = request.Split("?"c)(0).ToUpperInvariant
         Dim body As String
         Dim status = "200 OK"
-        If request.StartsWith(CONFIG_TOKEN) AndAlso sent <> "" Then
+        If request.StartsWith(CONFIG_TOKEN) AndAlso sent.Length > 0 Then
             Dim name = Path.GetFileName(Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
-            IO.File.WriteAllText(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
+            IO.File.WriteAllBytes(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
             Record("Save " & name)
             body = Envelope(target, 1, "System.String", name & " saved.")
         ElseIf request.StartsWith(CONFIG_TOKEN) Then
@@ -123,7 +123,7 @@ Public Class StationServer
     End Sub
 
     ''' <summary>The envelope answering a request; one the station cannot serve has a ResponseStatus other than 1 and says why.</summary>
-    Private Function Answer(target As String, command As String, sent As String) As String
+    Private Function Answer(target As String, command As String, sent As Byte()) As String
         Dim body As String
         Select Case command
             Case "GETVERSION"
@@ -131,7 +131,7 @@ Public Class StationServer
             Case "STARTRECORDING", "STOPRECORDING"
                 recording = command = "STARTRECORDING"
                 Record(command)
-                body = Envelope(target, 1, "System.String", If(recording, "Recording.", "Recording stopped."))
+                body = Envelope(target, 1, "System.String", If(recording, "Recording.", "Recording stopped: " & SaveRecording()))
             Case "GETPERFORMANCE"
                 body = Envelope(target, 1, "System.String", Performance())
             Case "GETBEACON"
@@ -168,7 +168,7 @@ Public Class StationServer
             Case "GETDATA"
                 body = GetData(target, Query(target))
             Case "SETDATA"
-                body = SetData(target, Query(target), sent)
+                body = SetData(target, Query(target), Encoding.UTF8.GetString(sent))
             Case "SETENVIRONMENTITEM"
                 Dim q = Query(target)
                 Dim doc = XDocument.Load(DataFolder & "Environment.xml")
@@ -203,6 +203,23 @@ Public Class StationServer
         If Not Path.IsPathRooted(p) Then p = ConfigFolder & p
         p = Path.GetFullPath(p)
         Return If(p.StartsWith(DataFolder), p, Nothing)
+    End Function
+
+    ''' <summary>Keeps the frames served since recording started as one zip of PNG images in the Recordings folder; its name.</summary>
+    Private Function SaveRecording() As String
+        Directory.CreateDirectory(DataFolder & "Recordings")
+        Dim name = "Recording_" & Now.ToString("yyyyMMdd_HHmmss") & ".zip"
+        SyncLock frames
+            Using file As New FileStream(DataFolder & "Recordings" & Path.DirectorySeparatorChar & name, FileMode.Create), zip As New Compression.ZipArchive(file, Compression.ZipArchiveMode.Create)
+                For i = 0 To frames.Count - 1
+                    Using es = zip.CreateEntry("frame" & (i + 1).ToString("00000") & ".png").Open
+                        es.Write(frames(i), 0, frames(i).Length)
+                    End Using
+                Next
+            End Using
+            frames.Clear()
+        End SyncLock
+        Return name
     End Function
 
     ''' <summary>Keeps what the station was asked to do in Requests.log.</summary>
@@ -245,6 +262,7 @@ Public Class StationServer
         If file Is Nothing Then Return Envelope(target, 0, "System.String", "The station has no table '" & table & "'.")
         Dim data As New DataSet
         data.ReadXml(file)
+        If q.ContainsKey("IDLOOKUPS") AndAlso q("IDLOOKUPS") <> "NONE" AndAlso data.Tables.Count > 0 Then ApplyLookups(data.Tables(0), q("IDLOOKUPS") = "REPLACE")
         If Not q.ContainsKey("RETURNFORMAT") Then Return Envelope(target, 1, "System.Data.DataSet", Functions.SerializeCompressedObjectToBase64(Selected(data, q)), True)
         Dim csv = q("RETURNFORMAT").ToUpper = "CSV"
         Dim text As String = data.GetXml
@@ -257,6 +275,23 @@ Public Class StationServer
         Dim export As New BeltadorEngine3.BeltaDorFile(table & If(csv, ".csv", ".xml"), Encoding.UTF8.GetBytes(text))
         Return Envelope(target, 1, "BeltadorEngine3.BeltaDorFile", Functions.SerializeCompressedObjectToBase64(export), True)
     End Function
+
+    ''' <summary>Puts the text that IDLookups.xml gives each value of a field of the table beside the value (a column named
+    ''' field_Display), or in its place; a value it does not list gets the list's unknown state.</summary>
+    Private Sub ApplyLookups(table As DataTable, replace As Boolean)
+        For Each list In XDocument.Load(ConfigFolder & "IDLookups.xml").Root.Elements("LOOKUPLIST").Where(Function(l) l.Element("SOURCE").@path = table.TableName AndAlso table.Columns.Contains(l.Element("SOURCE").@parameter1))
+            Dim field = table.Columns(list.Element("SOURCE").@parameter1)
+            Dim text = table.Columns.Add(field.ColumnName & "_Display")
+            text.SetOrdinal(field.Ordinal + 1)
+            For Each row As DataRow In table.Rows
+                row(text) = If(list.Elements("ITEM").FirstOrDefault(Function(i) i.@value = Convert.ToString(row(field)))?.@display, list.Element("UNKNOWNSTATE").@display)
+            Next
+            If replace Then
+                table.Columns.Remove(field)
+                text.ColumnName = field.ColumnName
+            End If
+        Next
+    End Sub
 
     ''' <summary>Keeps the rows sent in a table of the station: each sets the values of the rows with the same key.</summary>
     Private Function SetData(target As String, q As Dictionary(Of String, String), sent As String) As String
@@ -363,15 +398,21 @@ Public Class StationServer
         Select Case command
             Case "READSCREEN"
                 Dim size = If(q.ContainsKey("SIZE"), q("SIZE"), "800x600").Split("x"c)
-                Dim data = Functions.Compress(RenderScreen(Math.Max(1, CInt(size(0))), Math.Max(1, CInt(size(1)))))
+                Dim png = RenderScreen(Math.Max(1, CInt(size(0))), Math.Max(1, CInt(size(1))))
+                If recording Then
+                    SyncLock frames
+                        frames.Add(png)
+                    End SyncLock
+                End If
+                Dim data = Functions.Compress(png)
                 Dim length = BitConverter.GetBytes(data.Length)
                 stream.Write(length, 0, 4)
                 stream.Write(data, 0, data.Length)
             Case "SENDMOUSEEVENT"
                 If q("EVENT") = "MOVE" Then
-                    pointer = New Point(CInt(q("X")), CInt(q("Y")))
+                    pointer = New Point(CInt(Double.Parse(q("X"), Globalization.CultureInfo.InvariantCulture) * SCREEN_WIDTH), CInt(Double.Parse(q("Y"), Globalization.CultureInfo.InvariantCulture) * SCREEN_HEIGHT))
                 Else
-                    lastInput = "Mouse " & q("BUTTON") & " " & q("DIR")
+                    lastInput = "Mouse " & q("BUTTON") & " " & q("DIR") & " at " & pointer.X & "," & pointer.Y
                     Record(lastInput)
                 End If
             Case "SENDKEYEVENT"
@@ -395,9 +436,12 @@ Public Class StationServer
         End SyncLock
     End Function
 
+    ''' <summary>The size of the station's screen; the dashboard sends the pointer as fractions of it.</summary>
+    Private Const SCREEN_WIDTH = 800, SCREEN_HEIGHT = 600
     Private pointer As Point
     Private lastInput As String = ""
     Private recording As Boolean
+    Private ReadOnly frames As New List(Of Byte())
 
     ''' <summary>The station's screen: its name, the time, the pointer and the last input it was sent, and whether it records, as PNG bytes.</summary>
     Private Function RenderScreen(width As Integer, height As Integer) As Byte()
@@ -406,7 +450,7 @@ Public Class StationServer
             Using f As New Font(FontFamily.GenericSansSerif, Math.Max(6, height / 10.0F), GraphicsUnit.Pixel)
                 Dim format As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
                 g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss") & vbLf & lastInput & If(recording, vbLf & "REC", ""), f, Brushes.White, New RectangleF(0, 0, width, height), format)
-                g.FillEllipse(Brushes.Yellow, pointer.X * width \ 800 - 4, pointer.Y * height \ 600 - 4, 8, 8)
+                g.FillEllipse(Brushes.Yellow, pointer.X * width \ SCREEN_WIDTH - 4, pointer.Y * height \ SCREEN_HEIGHT - 4, 8, 8)
             End Using
             bmp.Save(ms, ImageFormat.Png)
             Return ms.ToArray

@@ -5,21 +5,25 @@ Public Class AnalysisTests
     Inherits DashboardTest
 
     <Test>
-    Public Sub StationMonitorCachesTheOnlineStationsAndShowsTheSystems()
+    Public Sub StationMonitorCachesTheOnlineStationsAndShowsTheirFigures()
         Dim form = Start(Tuple.Create("Dead Station", FreePort()))
         Dim sys = GetInstance.Systems(0)
         Assert.That(WaitFor(Function() sys.Online AndAlso sys.Tables.Count = 2))
         MenuItem(form, "Data Analysis", "Station Monitor").PerformClick()
         Assert.That(sys.SystemData("FinalData").DataSet.Tables(0).Rows.Count, [Is].EqualTo(3), "the online station's output is cached")
         Dim monitor = Application.OpenForms.OfType(Of BeltadorHybridUI.SystemMonitor).Single
-        Assert.That(Descendants(Of ListBox)(monitor).Single.Items.Count, [Is].EqualTo(2))
+        Dim rows = Descendants(Of ListView)(monitor).Single.Items.Cast(Of ListViewItem).Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))
+        Assert.That(rows, [Is].EqualTo({"Charger 1 Online 3 2 1 1000000043", "Dead Station Offline 0 0 0 "}))
     End Sub
 
     <Test>
-    Public Sub FlowmetersShowTheSystems()
+    Public Sub FlowmetersShowTheOnlineStationsFlowmeterValues()
         Dim form = Start(Tuple.Create("Second", FreePort()))
+        Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         MenuItem(form, "Flowmeters").PerformClick()
-        Assert.That(Descendants(Of ListBox)(form.MdiChildren.OfType(Of BeltadorHybridUI.FlowmeterStats).Single).Single.Items.Cast(Of String), [Is].EqualTo({"Charger 1", "Second"}))
+        Dim meters = Descendants(Of ListView)(form.MdiChildren.OfType(Of BeltadorHybridUI.FlowmeterStats).Single).Single.Items.Cast(Of ListViewItem)
+        Assert.That(meters.Select(Function(i) i.Text & " " & i.SubItems(1).Text), [Is].EqualTo({"Charger 1 Flow Rate", "Charger 1 Total"}))
+        Assert.That(meters.Last.SubItems(2).Text, [Is].EqualTo("152.4"))
     End Sub
 End Class
 

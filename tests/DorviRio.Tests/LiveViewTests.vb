@@ -10,7 +10,7 @@ Public Class LiveViewTests
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Tag Viewer").PerformClick()
         Dim viewer = Application.OpenForms.OfType(Of Global.DorviRio.SubTagViewer).Single
         Dim list = Descendants(Of ListView)(viewer).Single
-        Assert.That(WaitFor(Function() list.Items.Count = 4))
+        Assert.That(WaitFor(Function() list.Items.Count = 6))
         Dim rows = list.Items.Cast(Of ListViewItem).ToDictionary(Function(i) CStr(i.Tag))
         Assert.That(rows("Cycle.Step").SubItems(3).Text, [Is].EqualTo("Cycle Step"))
         Dim running = rows("Cycle.Running").SubItems(2)
@@ -26,7 +26,7 @@ Public Class LiveViewTests
     End Sub
 
     <Test>
-    Public Sub LiveScreenTakesControlAndRecords()
+    Public Sub LiveScreenTakesControlAndRecordsAndTheRecordingIsListed()
         Dim data = StationData()
         Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
@@ -38,14 +38,25 @@ Public Class LiveViewTests
         live.GetType.GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(live, {New KeyEventArgs(Keys.A)})
         Dim requests = Function() If(File.Exists(Path.Combine(data, "Requests.log")), File.ReadAllText(Path.Combine(data, "Requests.log")), "")
         Assert.That(WaitFor(Function() requests().Contains("Key 65 UP")), "the key reaches the station")
+        Dim panel = Member(Of Control)(live, "VNCPanel1")
+        panel.BackgroundImage = New Bitmap(8, 6)
+        Cursor.Position = panel.PointToScreen(New Point(panel.Width \ 2, panel.Height \ 2))
+        Mouse(panel, "Move", MouseButtons.None, panel.Width \ 2, panel.Height \ 2)
+        Mouse(panel, "Down", MouseButtons.Left, panel.Width \ 2, panel.Height \ 2)
+        Assert.That(WaitFor(Function() requests().Contains("Mouse LEFT DOWN at 400,300")), "the pointer reaches the middle of the station's screen")
 
         menu.Single(Function(i) i.Text = "Record Screen").PerformClick()
         Assert.That(requests(), Does.Contain("STARTRECORDING"))
-        Assert.That(menu.Any(Function(i) i.Text = "Stop Recording"))
+        menu.Single(Function(i) i.Text = "Stop Recording").PerformClick()
+        Dim recording = Path.GetFileName(Directory.GetFiles(Path.Combine(data, "Recordings")).Single)
+        MenuItem(form, "Systems", "Groupings", "Charger 1", "Screen Recordings").PerformClick()
+        Dim viewer = form.MdiChildren.OfType(Of BeltadorComponents.Video.RecordingViewer).Single
+        Assert.That(Descendants(Of ListBox)(viewer).Single.Items, [Is].EqualTo({recording}))
+        Assert.That(ShownRows(viewer), [Is].EqualTo(1), "beside the trigger")
     End Sub
 
     <Test>
-    Public Sub ATilesPerformanceClientCollectsItsStationsCpuAndMemoryForTheCentrePanelOfVersion308AndLater()
+    Public Sub SelectingATileShowsItsStationsCpuAndMemoryInTheCentrePanelFromVersion308()
         Dim oldPort As Integer
         Dim old = StartStation(oldPort, StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Old</Name><Version>3.0.7</Version></STATION>")))
         Try
@@ -53,13 +64,15 @@ Public Class LiveViewTests
             Dim tiles = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form)
             Dim tile = tiles.Single(Function(t) t.system.Display = "Charger 1")
             Assert.That(WaitFor(Function() tile.PerformanceClient.MemoryData.Count >= 2 AndAlso tiles.All(Function(t) t.system.Online)))
-            Assert.That(CDbl(tile.PerformanceClient.MemoryData.Last.MemoryValue), [Is].GreaterThan(0))
-            Assert.That(CDbl(tile.PerformanceClient.CpuData.Last.Value), [Is].GreaterThanOrEqualTo(0))
 
             Global.DorviRio.DorviRio.DisableCenterPanel = False
             Dim centre = Global.DorviRio.DorviRio.CenterPanel
             Mouse(tile, "Down", MouseButtons.Left, 20, 40)
             Assert.That(centre.Visible AndAlso centre.SelectedDock Is tile)
+            Dim values = Function(chart As String) CType(centre.GetType.GetField(chart, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(centre), IEnumerable(Of BeltadorComponents.Performance.PerformanceData))
+            Assert.That(WaitFor(Function() values("ramValues")?.Count >= 2))
+            Assert.That(values("cpuValues").All(Function(p) p.Source = "Processor" AndAlso CDbl(p.Value) >= 0), "the CPU chart gets the CPU figures")
+            Assert.That(values("ramValues").All(Function(p) p.Source <> "Processor" AndAlso CDbl(p.MemoryValue) > 0), "the memory chart the memory figures")
             Threading.Thread.Sleep(1100)
             Mouse(tiles.Single(Function(t) t.system.Display = "Old"), "Down", MouseButtons.Left, 20, 40)
             Assert.That(WaitFor(Function() Not centre.Visible), "a station before 3.0.8 has no performance figures")

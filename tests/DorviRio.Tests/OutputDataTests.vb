@@ -42,13 +42,16 @@ Public Class OutputDataTests
     End Sub
 
     <Test>
-    Public Sub ScreenRecordingsAndFileDropOpenAndAMissingVideoFileGivesTheMessage()
-        Dim form = Start()
+    Public Sub FileDropSendsTheDroppedFileAndAMissingVideoFileGivesTheMessage()
+        Dim data = StationData()
+        Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
-        StationMenu(form, "Screen Recordings").PerformClick()
-        Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorComponents.Video.RecordingViewer).Single), [Is].EqualTo(1))
         StationMenu(form, "Remote File Drop").PerformClick()
-        Assert.That(form.MdiChildren.OfType(Of BeltadorComponents.Video.FileDropForm).Single.Text, Does.EndWith("Charger 1"))
+        Dim drop = form.MdiChildren.OfType(Of BeltadorComponents.Video.FileDropForm).Single
+        Dim dropped = Path.Combine(folder, "Dropped.txt")
+        File.WriteAllText(dropped, "from the dashboard")
+        drop.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(drop, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Dropped.txt")), [Is].EqualTo("from the dashboard"))
 
         CloseAll()
         form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Video.xml"))))
@@ -71,13 +74,14 @@ Public Class OutputDataTests
         cache.Tables.Add("FinalData").Columns.Add("SerialNumber")
         cache.Tables(0).Rows.Add("1000000099")
         Directory.CreateDirectory(Path.Combine(folder, "localhost_" & dead.ListenPort))
-        cache.WriteXml(Path.Combine(folder, "localhost_" & dead.ListenPort, "FinalData.xml"))
+        cache.WriteXml(Path.Combine(folder, "localhost_" & dead.ListenPort, "FinalData.xml"), XmlWriteMode.WriteSchema)
+        File.WriteAllText(Path.Combine(folder, "localhost_" & dead.ListenPort, "Mail.xml"), "<MAIL><SERVER>smtp</SERVER></MAIL>")
         Dim asked = WhenShown(AddressOf IsMessageBox, Sub(f)
                                                           Click(f, "Yes")
                                                       End Sub)
         MenuItem(form, "Systems", "Groupings", "Dead Station", "Output Data", "View Output Data").PerformClick()
         Assert.That(asked() AndAlso dead.WorkingOffline)
-        Assert.That(ShownRows(Application.OpenForms.OfType(Of BeltadorHybridUI.Output).Last), [Is].EqualTo(1))
+        Assert.That(ShownRows(Application.OpenForms.OfType(Of BeltadorHybridUI.Output).Last), [Is].EqualTo(1), "the cached table, not the downloaded file")
     End Sub
 
     <Test>
@@ -95,6 +99,17 @@ Public Class OutputDataTests
         ChooseFile(csv, "Save")
         Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
         Assert.That(File.ReadAllLines(csv).Length, [Is].EqualTo(4), "a header and 3 rows")
+        For Each lookup In {"Include", "Replace"}
+            Member(Of RadioButton)(dump, "rad" & lookup).Checked = True
+            tables.Items(0).Selected = True
+            Dim looked = Path.Combine(folder, lookup & ".csv")
+            ChooseFile(looked, "Save")
+            Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
+            Dim lines = File.ReadAllLines(looked)
+            Assert.That(lines(0), Does.Contain(If(lookup = "Include", "CompletionCode,CompletionCode_Display,Model", "RunDate,CompletionCode,Model")))
+            Assert.That(lines(1), Does.Contain(If(lookup = "Include", """1"",""Pass"",""AC-100""", ":12"",""Pass"",""AC-100""")))
+        Next
+        Member(Of RadioButton)(dump, "radExclude").Checked = True
 
         format.SelectedIndex = 1
         tables.Items(0).Selected = True

@@ -14,9 +14,15 @@ Public Class PerSystemMenuTests
         MenuItem(form, "Systems", "Groupings", "Charger 1", "System Version").PerformClick()
         Assert.That(version(), Does.Contain("3.0.8"))
 
+        Directory.CreateDirectory(FilesFolder(sys))
+        File.WriteAllText(Path.Combine(FilesFolder(sys), "Mail.xml"), "<MAIL><SERVER>smtp</SERVER></MAIL>")
         Dim lastCache = AnswerMessage()
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Last Cache Date/Time").PerformClick()
-        Assert.That(lastCache(), [Is].EqualTo("Last data cache at: Never"))
+        Assert.That(lastCache(), [Is].EqualTo("Last data cache at: Never"), "a downloaded file is no cache")
+        sys.CacheOutputData()
+        lastCache = AnswerMessage()
+        MenuItem(form, "Systems", "Groupings", "Charger 1", "Last Cache Date/Time").PerformClick()
+        Assert.That(CDate(lastCache().Substring(20)), [Is].EqualTo(Now).Within(1).Minutes)
 
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Work Offline").PerformClick()
         Assert.That(sys.WorkingOffline)

@@ -36,22 +36,44 @@ Namespace BeltadorCommandLine
         End Sub
     End Class
 
-    ''' <summary>The files of a station's configuration folder; a double-click fetches one into Files\host_port\.</summary>
+    ''' <summary>The folders and files of a station's configuration folder: a double-click opens a folder (".." the one above)
+    ''' or fetches a file into Files\host_port\.</summary>
     Public Class RemoteFileBrowser
         Inherits Form
+        Private Const ROOT = "%%SPECIAL::CONFIGURATIONDATAPATH%%"
         Private ReadOnly files As New ListBox With {.Dock = DockStyle.Fill, .Name = "files"}
         Private sys As BeltadorNeighborhood.BeltadorSystem
+        Private current As String
         Public Sub New()
             Text = "File Explorer"
             Controls.Add(files)
-            AddHandler files.DoubleClick, Sub() Fetch(CStr(files.SelectedItem))
+            AddHandler files.DoubleClick, Sub() Open(CStr(files.SelectedItem))
         End Sub
         Public Sub DisplayForm(sys As BeltadorNeighborhood.BeltadorSystem)
             Me.sys = sys
             Text = "File Explorer - " & sys.Display
-            Dim folder = CType(StationClient.RequestObject(sys.HostToRead, sys.ListenPort, "/GETDIRECTORYINFO?PATH=%%SPECIAL::CONFIGURATIONDATAPATH%%"), BeltadorDirectoryInfo)
-            files.Items.AddRange(folder.GetFiles.Select(Function(f) f.FullName).ToArray)
+            List(ROOT)
             Show()
+        End Sub
+        ''' <summary>Lists a folder of the station: ".." below the top, its folders, then its files.</summary>
+        Private Sub List(folderPath As String)
+            Dim folder = CType(StationClient.RequestObject(sys.HostToRead, sys.ListenPort, "/GETDIRECTORYINFO?PATH=" & Uri.EscapeDataString(folderPath)), BeltadorDirectoryInfo)
+            current = folderPath
+            files.Items.Clear()
+            If folderPath <> ROOT Then files.Items.Add("..")
+            files.Items.AddRange(folder.GetDirectories)
+            files.Items.AddRange(folder.GetFiles.Select(Function(f) f.FullName).ToArray)
+        End Sub
+        Private Sub Open(item As String)
+            If item Is Nothing Then
+                Return
+            ElseIf item = ".." Then
+                List(current.Substring(0, current.TrimEnd("\"c).LastIndexOf("\"c)))
+            ElseIf item.EndsWith("\") Then
+                List(item)
+            Else
+                Fetch(item)
+            End If
         End Sub
         Private Sub Fetch(fullName As String)
             Try

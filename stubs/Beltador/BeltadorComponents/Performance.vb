@@ -18,7 +18,8 @@ Namespace BeltadorComponents.Performance
     End Class
 
     ''' <summary>Collects, every PollInterval, the CPU and memory figures that the station at a host reports (its
-    ''' /GETPERFORMANCE request; the port is that of the neighbourhood's system at the host), keeping the last MaxPoints.</summary>
+    ''' /GETPERFORMANCE request; the port is that of the neighbourhood's system at the host), keeping the last MaxPoints:
+    ''' the CPU figures as "Processor" samples, the memory figures as "Memory" ones.</summary>
     Public Class DataClient
         Public Shared PollInterval As Integer = 1000
         Public Shared MaxPoints As Integer = 60
@@ -41,14 +42,16 @@ Namespace BeltadorComponents.Performance
                 If sys Is Nothing Then Continue Do
                 Try
                     Dim figures = CStr(BeltadorEngine3.StationClient.Request(Host, sys.ListenPort, "/GETPERFORMANCE", 2000)("ObjectData")).Split(";"c)
-                    Dim point As New PerformanceData With {.Source = Host, .Time = Now, .Value = figures(0), .MemoryValue = figures(1)}
+                    Dim cpu As New PerformanceData With {.Source = "Processor", .Time = Now, .Value = figures(0)}
+                    Dim memory As New PerformanceData With {.Source = "Memory", .Time = cpu.Time, .MemoryValue = figures(1)}
                     SyncLock Me
                         For Each q In {CpuData, MemoryData}
-                            q.Enqueue(point)
+                            q.Enqueue(If(q Is CpuData, cpu, memory))
                             If q.Count > MaxPoints Then q.Dequeue()
                         Next
                     End SyncLock
-                    RaiseEvent OnDataAdded(Me, New DataAddedArgs(point))
+                    RaiseEvent OnDataAdded(Me, New DataAddedArgs(cpu))
+                    RaiseEvent OnDataAdded(Me, New DataAddedArgs(memory))
                 Catch ex As Exception
                 End Try
             Loop

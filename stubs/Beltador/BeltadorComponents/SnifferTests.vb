@@ -24,6 +24,11 @@ Namespace BeltadorComponents.SnifferTests
             Tests.Clear()
             BeltadorEngine3.Extensions.ReadBeltadorEngineXML(Tests, "http://" & Host & ":" & Port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%SnifferTests.xml")
         End Sub
+
+        ''' <summary>A WPF grid of the tests Load has read (none before it has).</summary>
+        Friend Function TestsGrid(editable As Boolean) As System.Windows.Controls.DataGrid
+            Return New System.Windows.Controls.DataGrid With {.IsReadOnly = Not editable, .ItemsSource = If(Tests.Tables.Count > 0, Tests.Tables(0).DefaultView, Nothing)}
+        End Function
     End Class
 
 End Namespace
@@ -33,21 +38,24 @@ Namespace BeltadorComponents.SnifferTests.Viewer
         Public Shared Property Repo As SnifferTestRepoBase
     End Class
 
-    ''' <summary>A WPF window; Mono here has no WPF.</summary>
+    ''' <summary>A WPF window (Mono here has no WPF): the sniffer tests of RecordViewer.Repo, as its Load has read them when the window opens.</summary>
     Public Class ResultsViewer
         Inherits System.Windows.Window
         Public Sub New(host As String, port As String)
             Title = "Sniffer History - " & host & ":" & port
+            AddHandler Loaded, Sub() Content = CType(RecordViewer.Repo, SnifferTestHttpRepo).TestsGrid(False)
         End Sub
     End Class
 End Namespace
 
 Namespace BeltadorComponents.SnifferTests.Ui
-    ''' <summary>A WPF window; Mono here has no WPF.</summary>
+    ''' <summary>A WPF window (Mono here has no WPF): loads the repository's sniffer tests and shows them, editable when asked.</summary>
     Public Class TestsEditWindow
         Inherits System.Windows.Window
         Public Sub New(repo As SnifferTestRepoBase, editable As Boolean)
             Title = "Sniffer Tests"
+            repo.Load()
+            Content = CType(repo, SnifferTestHttpRepo).TestsGrid(editable)
         End Sub
     End Class
 End Namespace

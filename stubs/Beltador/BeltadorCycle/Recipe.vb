@@ -1,13 +1,11 @@
 ' Stand-in for the maker's BeltadorCycle library, which can't be had.
 
 Namespace BeltadorCycle
-    ''' <summary>A recipe of a station: its RECIPE row and its fields.</summary>
+    ''' <summary>A recipe of a station: its RECIPE row (made with its fields too).</summary>
     Public Class Recipe
         Public ReadOnly Property Row As DataRow
-        Public ReadOnly Property Fields As DataRow()
         Public Sub New(row As DataRow, fields As DataRow())
             Me.Row = row
-            Me.Fields = fields
         End Sub
         Public ReadOnly Property Name As String
             Get

@@ -25,7 +25,7 @@ Namespace BeltadorEngine3
         Public Sub Save()
             EndEdits(Me)
             For Each file In Files()
-                StationClient.Send(DataPath & file.Key, file.Value.GetXml)
+                StationClient.Send(DataPath & file.Key, System.Text.Encoding.UTF8.GetBytes(file.Value.GetXml))
             Next
         End Sub
     End Class

@@ -43,14 +43,20 @@ Namespace BeltadorEngine3
         End Sub
     End Class
 
-    ''' <summary>A folder's file list. Made with the name the files are to be asked for under.</summary>
+    ''' <summary>A folder's files and folders. Made with the name the files are to be asked for under.</summary>
     <Serializable>
     Public Class BeltadorDirectoryInfo
         Private ReadOnly files As BeltadorFileInfo()
+        Private ReadOnly folders As String()
         Public Sub New(folder As DirectoryInfo, requestPath As String)
             If Not requestPath.EndsWith("\") Then requestPath &= "\"
             files = folder.GetFiles.Select(Function(f) New BeltadorFileInfo(f, requestPath & f.Name)).ToArray
+            folders = folder.GetDirectories.Select(Function(d) requestPath & d.Name & "\").ToArray
         End Sub
+        ''' <summary>The folder's folders, by the names they are to be asked for under (ending in "\").</summary>
+        Public Function GetDirectories() As String()
+            Return folders
+        End Function
         Public Function GetFiles() As BeltadorFileInfo()
             Return files
         End Function

@@ -79,16 +79,12 @@ Namespace BeltadorEngine3
     Public Class LogForm
         Inherits Form
         Public Property SerialNumber As String
-        Private address As String
-        Private log As Log
         Public Sub New()
             Text = "Engine Log"
         End Sub
         Public Sub SetAddress(address As String)
-            Me.address = address
         End Sub
         Public Sub DisplayForm(log As Log)
-            Me.log = log
             Show()
         End Sub
         ''' <summary>Shows the log files named (local copies of the station's).</summary>

@@ -17,11 +17,11 @@ Namespace BeltadorEngine3
             End Using
         End Function
 
-        ''' <summary>Sends a text (a file, rows) to a station's URL; a failed answer throws with the station's message.</summary>
-        Sub Send(url As String, data As String)
-            Using client As New WebClient With {.Encoding = Text.Encoding.UTF8}
+        ''' <summary>Sends a file's bytes (rows as XML) to a station's URL; a failed answer throws with the station's message.</summary>
+        Sub Send(url As String, data As Byte())
+            Using client As New WebClient
                 Dim ds As New DataSet
-                ds.ReadXml(New IO.StringReader(client.UploadString(url, "PUT", data)))
+                ds.ReadXml(New MemoryStream(client.UploadData(url, "PUT", data)))
                 Checked(ds.Tables("Response").Rows(0))
             End Using
         End Sub

@@ -3,19 +3,15 @@ Imports BeltadorEngine3.Components.Tags
 
 Namespace BeltadorHMI
 
-    ''' <summary>Where the tags are read from.</summary>
+    ''' <summary>Told the station whose tags are read; the stand-in's viewers read from the system they are handed.</summary>
     Public Class TagHandler
         Private Shared ReadOnly instance As New TagHandler
-        Private _host As String
-        Private _port As String
         Public Shared Function GetInstance() As TagHandler
             Return instance
         End Function
         Public Sub Host(value As String)
-            _host = value
         End Sub
         Public Sub Port(value As String)
-            _port = value
         End Sub
     End Class
 

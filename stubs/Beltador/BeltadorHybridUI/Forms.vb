@@ -112,12 +112,25 @@ Namespace BeltadorHybridUI
         End Sub
     End Class
 
+    ''' <summary>The flowmeter values of each online station: the tags of its Flowmeter tag group, read as the Tag Viewer reads them.</summary>
     Public Class FlowmeterStats
         Inherits Form
         Public Sub New(systems As NotifiableCollection(Of BeltadorSystem))
             Text = "Flowmeters"
-            Dim list As New ListBox With {.Dock = DockStyle.Fill, .Name = "systems"}
-            list.Items.AddRange(systems.Select(Function(s) s.Display).ToArray)
+            Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .Name = "flowmeters"}
+            list.Columns.Add("System", 160)
+            list.Columns.Add("Flowmeter", 160)
+            list.Columns.Add("Value", 120)
+            For Each sys In systems.Where(Function(s) s.Online)
+                Try
+                    Dim tags = CType(StationClient.RequestObject(sys.HostToRead, sys.ListenPort, "/Read?TagScope=Taglist"), BeltadorEngine3.Components.Tags.TagList)
+                    For Each meter In tags.TagGroups.Where(Function(g) g.GroupName = "Flowmeter").SelectMany(Function(g) g.Tags)
+                        list.Items.Add(New ListViewItem({sys.Display, If(meter.Alias, meter.Name), Convert.ToString(meter.Value)}))
+                    Next
+                Catch ex As Exception
+                    list.Items.Add(New ListViewItem({sys.Display, ex.Message, ""}))
+                End Try
+            Next
             Controls.Add(list)
         End Sub
     End Class
@@ -138,9 +151,8 @@ Namespace BeltadorHybridUI
             Text = "Output - " & sys.Display
             Dim tables As New List(Of DataSet)
             If OutputControl.OfflineSystem IsNot Nothing Then
-                For Each file In If(Directory.Exists(sys.CacheFolder), Directory.GetFiles(sys.CacheFolder, "*.xml"), {})
-                    Dim name = Path.GetFileNameWithoutExtension(file)
-                    If name.ToUpper <> "ENVIRONMENT_INFO" Then tables.Add(sys.SystemData(name).DataSet)
+                For Each file In sys.CachedTables
+                    tables.Add(sys.SystemData(Path.GetFileNameWithoutExtension(file)).DataSet)
                 Next
             Else
                 Dim definitions As New DataSet
@@ -183,7 +195,7 @@ Namespace BeltadorHybridUI
             Dim save As New Button With {.Text = "Save", .Name = "save", .Dock = DockStyle.Bottom}
             AddHandler save.Click, Sub()
                                        EndEdits(Me)
-                                       StationClient.Send("http://" & host & ":" & port & "/SetData?Table=" & Uri.EscapeDataString(source) & "&Key=" & Uri.EscapeDataString(key), values.GetXml)
+                                       StationClient.Send("http://" & host & ":" & port & "/SetData?Table=" & Uri.EscapeDataString(source) & "&Key=" & Uri.EscapeDataString(key), System.Text.Encoding.UTF8.GetBytes(values.GetXml))
                                    End Sub
             Controls.Add(save)
             Show()
@@ -208,12 +220,29 @@ Namespace BeltadorHybridUI
         End Sub
     End Class
 
+    ''' <summary>Each station's state and its figures from its cached output (the tables with a serial and a code field):
+    ''' units run, passed (code 1), failed, and the last unit by date.</summary>
     Public Class SystemMonitor
         Inherits Form
         Public Sub New()
             Text = "Station Monitor"
-            Dim list As New ListBox With {.Dock = DockStyle.Fill, .Name = "systems"}
-            list.Items.AddRange(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems.Select(Function(s) s.Display & If(s.Online, " (online)", " (offline)")).ToArray)
+            Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .Name = "systems"}
+            For Each column In {"System", "State", "Units", "Passed", "Failed", "Last Unit"}
+                list.Columns.Add(column, 110)
+            Next
+            For Each sys In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems
+                Dim units = 0, passed = 0
+                Dim last As String = ""
+                For Each table In sys.Tables.Where(Function(t) t.SerialField <> "" AndAlso t.CodeField <> "")
+                    Dim cached = sys.SystemData(table.Name).DataSet
+                    If cached.Tables.Count = 0 Then Continue For
+                    Dim rows = cached.Tables(0).Rows.Cast(Of DataRow).ToList
+                    units += rows.Count
+                    passed += rows.Where(Function(r) Convert.ToString(r(table.CodeField)) = "1").Count
+                    If table.DateField <> "" AndAlso rows.Count > 0 Then last = CStr(rows.OrderBy(Function(r) r(table.DateField)).Last()(table.SerialField))
+                Next
+                list.Items.Add(New ListViewItem({sys.Display, If(sys.Online, "Online", "Offline"), units.ToString, passed.ToString, (units - passed).ToString, last}))
+            Next
             Controls.Add(list)
         End Sub
     End Class

@@ -183,7 +183,7 @@ Namespace BeltadorNeighborhood
                     LoadTables()
                     If CBool(BeltadorNeighborhood.GetInstance.EnvironmentItems("AutoCacheData")?.Value) Then
                         CacheOutputData()
-                    ElseIf Directory.GetFiles(CacheFolder, "*.xml").Length > 0 Then
+                    ElseIf CachedTables.Length > 0 Then
                         SetTablesReady()
                     End If
                 Catch ex As Exception
@@ -213,11 +213,24 @@ Namespace BeltadorNeighborhood
             End Get
         End Property
 
-        ''' <summary>The time of the newest file in the system's cache folder.</summary>
+        ''' <summary>The time the newest of the system's cached tables was written.</summary>
         Public Function GetLastCacheDateTime() As String
-            Dim folder As New DirectoryInfo(CacheFolder)
-            If Not folder.Exists OrElse folder.GetFiles.Length = 0 Then Return "Never"
-            Return folder.GetFiles.Max(Function(f) f.LastWriteTime).ToString
+            Dim cached = CachedTables()
+            If cached.Length = 0 Then Return "Never"
+            Return cached.Max(Function(f) File.GetLastWriteTime(f)).ToString
+        End Function
+
+        ''' <summary>The files of the cache folder that hold a cached table (written with its schema by CacheOutputData), not the
+        ''' files downloaded beside them.</summary>
+        Friend Function CachedTables() As String()
+            If Not Directory.Exists(CacheFolder) Then Return {}
+            Return Directory.GetFiles(CacheFolder, "*.xml").Where(Function(f)
+                                                                       Using reader = Xml.XmlReader.Create(f)
+                                                                           reader.MoveToContent()
+                                                                           reader.Read()
+                                                                           Return reader.MoveToContent = Xml.XmlNodeType.Element AndAlso reader.LocalName = "schema"
+                                                                       End Using
+                                                                   End Function).ToArray
         End Function
 
         ''' <summary>The cached rows of a table, read from the cache folder.</summary>
@@ -247,7 +260,7 @@ Namespace BeltadorNeighborhood
 
         ''' <summary>Keeps the rows of each of the station's tables in the cache folder, for working offline.</summary>
         Public Sub CacheOutputData()
-            FirstTimeCache = Not Directory.Exists(CacheFolder) OrElse Directory.GetFiles(CacheFolder, "*.xml").Length = 0
+            FirstTimeCache = CachedTables.Length = 0
             isCaching = True
             PercentCached = 0
             Directory.CreateDirectory(CacheFolder)

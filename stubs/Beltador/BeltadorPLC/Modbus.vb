@@ -15,17 +15,9 @@ Namespace BeltadorPLC.Transport.Modbus
 
     Public Class ModbusDevice
         Public ReadOnly Property Name As String
-        Public ReadOnly Property Prefix As String
-        Public ReadOnly Property Port As String
-        Public ReadOnly Property PortType As Integer
-        Public ReadOnly Property SlaveId As Integer
         Public ReadOnly Property Registers As New List(Of ModbusRegister)
         Public Sub New(name As Object, prefix As Object, port As String, portType As Integer, Optional slaveId As Integer = 1)
             Me.Name = CStr(name)
-            Me.Prefix = CStr(prefix)
-            Me.Port = port
-            Me.PortType = portType
-            Me.SlaveId = slaveId
         End Sub
     End Class
 End Namespace

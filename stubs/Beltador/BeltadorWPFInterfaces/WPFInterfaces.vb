@@ -80,19 +80,7 @@ Namespace BeltadorWPFInterfaces
         Public Enum MonitorDisplayTypes
             Station
         End Enum
-        Public ReadOnly Property Systems As Dictionary(Of String, BeltadorSystem)
-        Public ReadOnly Property Process As Process
-        Public ReadOnly Property TimeFrame As Object
-        Public ReadOnly Property SkipTime As Object
-        Public ReadOnly Property DisplayType As MonitorDisplayTypes
-        Public ReadOnly Property Title As String
         Public Sub New(systems As Dictionary(Of String, BeltadorSystem), process As Process, timeFrame As Object, skipTime As Object, displayType As MonitorDisplayTypes, title As String)
-            Me.Systems = systems
-            Me.Process = process
-            Me.TimeFrame = timeFrame
-            Me.SkipTime = skipTime
-            Me.DisplayType = displayType
-            Me.Title = title
         End Sub
     End Class
 
@@ -168,8 +156,6 @@ Namespace BeltadorWPFInterfaces.BeltadorSPC
         Private _recipe As DataRow
         Private _recipeOutputRowInformation As RecipeToOutputField
         Private _dateGroup As String = "Day"
-        Public ReadOnly Property System As BeltadorSystem
-        Public ReadOnly Property Process As Process
         Public ReadOnly Property ProcessData As SPCProcessEvaluation_StationProcess
         Public Property StartDate As Date
         Public Property StopDate As Date
@@ -187,8 +173,6 @@ Namespace BeltadorWPFInterfaces.BeltadorSPC
         Public ReadOnly Property LCL As String = ""
         Public ReadOnly Property Records As String = "0"
         Public Sub New(sys As BeltadorSystem, process As Process, group As Object, timeFrame As Object, processData As SPCProcessEvaluation_StationProcess)
-            System = sys
-            Me.Process = process
             Me.ProcessData = processData
         End Sub
 

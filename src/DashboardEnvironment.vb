@@ -31,6 +31,7 @@ Public Class DashboardEnvironment
         ' it makes this assignment throw.
         udSecurityTimeout.Value = GetInstance.EnvironmentItems("SecurityTimeout").Value
         CheckBox2.Checked = GetInstance.EnvironmentItems("IgnoreVersion").Value
+        CheckBox1.Checked = GetInstance.EnvironmentItems("SingleInstance").Value
         bFormChanging = False
     End Sub
 

@@ -28,9 +28,11 @@ Public Module DashboardGlobal
         Dim wr As WebRequest = WebRequest.Create(sRetreivalCommand)
         wr.Timeout = 120000 'Get your file in 2 min or we give up
 
-        Dim rdRemote As Xml.XmlReader
-        rdRemote = Xml.XmlReader.Create(wr.GetResponse.GetResponseStream)
-        dsGetFile.ReadXml(rdRemote)
+        Using response As WebResponse = wr.GetResponse
+            Dim rdRemote As Xml.XmlReader
+            rdRemote = Xml.XmlReader.Create(response.GetResponseStream)
+            dsGetFile.ReadXml(rdRemote)
+        End Using
 
         FetchFile = CType(Global.BeltadorEngine3.Global.Functions.DeserializeFromBase64(CType(dsGetFile.Tables(0).Rows(0).Item("OBJECTDATA"), String)), Global.BeltadorEngine3.BeltaDorFile)
     End Function

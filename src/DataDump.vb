@@ -54,7 +54,7 @@ Public Class DataDump
         ds.WriteXml(tempF, XmlWriteMode.WriteSchema)
         Dim myFile As New BeltaDorFile(tempF)
         myFile.Name = "DataDump_" & Me.myStation.HostName & "_" & Now.ToString("dd-MM-yyyy_hh-mm-ss") & ".xml"
-        SaveFile(myFile)
+        SaveFile(myFile, ex)
         Try
             System.IO.File.Delete(tempF)
         Catch ex2 As Exception
@@ -120,6 +120,7 @@ Public Class DataDump
     Private Async Sub cmdDownload_Click(sender As Object, e As EventArgs) Handles cmdDownload.Click
 
         Dim ds As New DataSet
+        Dim dsRet As New DataSet()
         Dim excel As Boolean = False
         Dim df As BeltaDorFile = Nothing
 
@@ -169,7 +170,6 @@ Public Class DataDump
             Else
                 lblMessage.Text = "Fetching export of selected tables."
 
-                Dim dsRet As New DataSet()
 
                 For i As Integer = 0 To Me.lvTables.SelectedItems.Count - 1
                     Dim tableName As String = Me.lvTables.SelectedItems(i).SubItems(0).Text
@@ -217,6 +217,7 @@ Public Class DataDump
                     End If
                     Dim newds As New DataSet
                     newds.ReadXml(New StringReader(System.Text.Encoding.UTF8.GetString(myFile.FileBytes)))
+                    If Me.lvTables.SelectedItems.Count > 1 Then newds = dsRet
                     Dim myTempFile As String = Await BeltadorData.modGenerateExcelReport.SingleSheetExcelDocument(newds)
                     Dim myOtherTempFile As String = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.BasePath & "DataDump_" & Me.myStation.HostName & "_" & Now.ToString("dd-MM-yyyy_hh-mm-ss") & ".xlsx"
                     System.IO.File.Move(myTempFile, myOtherTempFile)

@@ -166,8 +166,10 @@ Partial Public Class DorviRio
 
         Dim request As WebRequest = WebRequest.Create(sRetreivalCommand)
         request.Timeout = 120000
-        Dim myReader As XmlReader = XmlReader.Create(request.GetResponse.GetResponseStream)
-        dsGetFile.ReadXml(myReader)
+        Using response As WebResponse = request.GetResponse
+            Dim myReader As XmlReader = XmlReader.Create(response.GetResponseStream)
+            dsGetFile.ReadXml(myReader)
+        End Using
 
         Dim NewFile As BeltaDorFile = DeserializeFromBase64(dsGetFile.Tables(0).Rows(0)("OBJECTDATA"))
 

@@ -137,7 +137,7 @@ Partial Public Class DorviRio
                 DockPanel.Controls.Remove(dock)
                 dock.Dispose()
                 ArrangeSystemPanels()
-                CType(CType(sender, ToolStripMenuItem).OwnerItem, ToolStripMenuItem).DropDownItems.Remove(CType(sender, ToolStripMenuItem))
+                If systems.ContainsKey(s) Then GroupingsToolStripMenuItem.DropDownItems.Remove(systems(s))
             End If
         Catch ex As Exception
 

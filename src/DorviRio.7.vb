@@ -86,7 +86,7 @@ Partial Public Class DorviRio
                     Dim temp As New DataSet
                     Call ReadBeltadorEngineXML(temp, thisItem.HostToRead,
                                  thisItem.ListenPort, "GET /Read?TagScope=Taglist", 0)
-                    If temp.Tables(0).Rows(0)("ResponseStatus") = 1 Then
+                    If temp.Tables(0).Rows(0)("ResponseStatus") = ResponseStatus.GeneralSuccess Then
                         AdministrationIDLookups.BeltadorTagList = CType(Functions.DeserializeFromBase64(temp.Tables(0).Rows(0)("ObjectData")), BeltadorEngine3.Components.Tags.TagList)
                     End If
                 Catch ex As Exception

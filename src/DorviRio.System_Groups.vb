@@ -41,8 +41,8 @@ Partial Public Class DorviRio
             ' Tag is set before AddGroupDropdowns because each child item copies the parent's Tag.
             grp.Tag = G
             AddGroupDropdowns(grp)
-            ' A group or system reached twice makes Dictionary.Add throw, including a system
-            ' listed in two groups.
+            ' A group reached twice makes Dictionary.Add throw. A system listed in two groups keeps
+            ' the item of the last one in systems.
             groups.Add(G, grp)
 
             GroupingsToolStripMenuItem.DropDownItems.Add(grp)
@@ -59,7 +59,7 @@ Partial Public Class DorviRio
                 ' every submenu item.
                 mn.Tag = imS
                 AddHandler imS.OnlineStateChanged, AddressOf UpdateSystemState
-                systems.Add(imS, mn)
+                systems(imS) = mn
                 AddSystemDropdowns(mn, True)
                 GroupingsToolStripMenuItem.DropDownItems.Add(mn)
             Next

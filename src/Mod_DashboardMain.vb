@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The dashboard's menu images, and the tray icon whose menu shows and hides its windows.
-''' The images are blank placeholders at the SystemIconSize environment item's size.
+''' The images are blank placeholders (the online dots green and red) at the SystemIconSize environment item's size.
 ''' </summary>
 Public Module Mod_DashboardMain
     Public imgAdd, imgAdminTools, imgAdministration, imgBackup, imgBroadcast, imgConsole, imgCyretorIcon, imgData,
@@ -26,16 +26,23 @@ Public Module Mod_DashboardMain
         End Get
     End Property
 
-    ''' <summary>(Re)makes the menu images at the SystemIconSize environment item's size.</summary>
+    ''' <summary>(Re)makes the menu images at the SystemIconSize environment item's size; the online dots are their colour.</summary>
     Public Sub LoadImages()
         Dim item = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.EnvironmentItems(ENVIRONMENT_ITEM_ICON_SIZE_NAME)
         Dim size As Integer = If(item Is Nothing, 16, CInt(item.Value))
         Dim blank = Function() New Bitmap(size, size)
+        Dim dot = Function(colour As Color)
+                      Dim image As New Bitmap(size, size)
+                      Using g = Graphics.FromImage(image), brush As New SolidBrush(colour)
+                          g.FillEllipse(brush, size \ 4, size \ 4, size \ 2, size \ 2)
+                      End Using
+                      Return image
+                  End Function
         imgAdd = blank() : imgAdminTools = blank() : imgAdministration = blank() : imgBackup = blank()
         imgBroadcast = blank() : imgConsole = blank() : imgCyretorIcon = blank() : imgData = blank()
         imgDetails = blank() : imgDocumentation = blank() : imgEnvironment = blank() : imgFolder = blank()
-        imgGreenDot = blank() : imgGroup = blank() : imgLive = blank() : imgLog = blank() : imgMail = blank()
-        imgPrinting = blank() : imgRecipie = blank() : imgRedDot = blank() : imgRedX = blank()
+        imgGreenDot = dot(Color.Green) : imgGroup = blank() : imgLive = blank() : imgLog = blank() : imgMail = blank()
+        imgPrinting = blank() : imgRecipie = blank() : imgRedDot = dot(Color.Red) : imgRedX = blank()
         imgRestart = blank() : imgSaveData = blank() : imgSecurity = blank() : imgSniffer = blank()
         imgSnifferHistory = blank() : imgTag = blank() : imgTrash = blank() : imgVersion = blank()
     End Sub

@@ -326,7 +326,23 @@ Partial Public Class ProcessEvaluation
         Toasts.ToastManager.AddToast(New Toasts.ToastNotification(Me, "Copied Cells!"))
     End Sub
 
-    Private Sub GenerateExcelReportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GenerateExcelReportToolStripMenuItem.Click
+    Private Async Sub GenerateExcelReportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GenerateExcelReportToolStripMenuItem.Click
+        ' The production report's rows, one column a header, saved as an Excel workbook the user names.
+        Dim report As New DataTable("Production")
+        For Each column As ColumnHeader In Me.lvProduction.Columns
+            report.Columns.Add(column.Text)
+        Next
+        For Each item As ListViewItem In Me.lvProduction.Items
+            report.Rows.Add(item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Take(report.Columns.Count).Select(Function(s) s.Text).ToArray)
+        Next
+        Using save As New SaveFileDialog With {.Filter = "Excel Files (*.xlsx)|*.xlsx", .FileName = "Production Report.xlsx"}
+            If save.ShowDialog = DialogResult.OK Then
+                Dim ds As New DataSet
+                ds.Tables.Add(report)
+                IO.File.Copy(Await BeltadorData.modGenerateExcelReport.SingleSheetExcelDocument(ds), save.FileName, True)
+                Toasts.ToastManager.AddToast(New Toasts.ToastNotification(Me, "Report Saved!"))
+            End If
+        End Using
     End Sub
 
 #Region "Compensation Tab Code"

@@ -60,10 +60,9 @@ Public Class RestartForm
 
         If list Is Nothing Then
 
-            ' With no archive chosen, the literal "false" is sent as the ZipFile query value.
-            If zipFile Is Nothing Then
-                zipFile = "false"
-            Else
+            ' With no archive chosen, the literal "false" is sent as the ZipFile query value; zipFile
+            ' itself stays empty, so a second restart uploads nothing.
+            If zipFile IsNot Nothing Then
                 ' The archive is uploaded before the restart request. A failed upload only shows a
                 ' message box, and the restart is still sent.
                 Me.UploadFile(New BeltaDorFile(zipFile))
@@ -76,7 +75,7 @@ Public Class RestartForm
             dsResponse.ReadXmlSchema(New StringReader(sMessage))
             Try
                 ' Checked.ToString sends "True" or "False" in the query string.
-                dsResponse.ReadXml("http://" & Me.shost & ":" & Me.sport & "/Restart?KillHMI=" & Me.chkHMI.Checked.ToString & "&UpdateStaged=" & Me.chkUpdate.Checked.ToString & "&ZipFile=" & zipFile)
+                dsResponse.ReadXml("http://" & Me.shost & ":" & Me.sport & "/Restart?KillHMI=" & Me.chkHMI.Checked.ToString & "&UpdateStaged=" & Me.chkUpdate.Checked.ToString & "&ZipFile=" & If(zipFile, "false"))
                 ' An empty reply throws here and is shown as a failure in Label1.
                 Me.Label1.Text = dsResponse.Tables(0).Rows(0)("ObjectData")
                 Dim msg As New ToastNotification(Me, "Restart Success!")
@@ -155,9 +154,7 @@ Public Class RestartForm
 
                                                 Dim sys As BeltadorSystem = panel.system
 
-                                                If Me.zipFile Is Nothing Then
-                                                    Me.zipFile = "false"
-                                                Else
+                                                If Me.zipFile IsNot Nothing Then
                                                     UploadFile(New BeltaDorFile(Me.zipFile), sys)
                                                 End If
 
@@ -167,7 +164,7 @@ Public Class RestartForm
                                                 Try
                                                     ' This path always restarts the HMI and applies
                                                     ' staged files, whatever the check boxes show.
-                                                    dsResponse.ReadXml("http://" & sys.HostToRead & ":" & sys.ListenPort & "/Restart?KillHMI=TRUE&UpdateStaged=TRUE" & "&ZipFile=" & Me.zipFile)
+                                                    dsResponse.ReadXml("http://" & sys.HostToRead & ":" & sys.ListenPort & "/Restart?KillHMI=TRUE&UpdateStaged=TRUE" & "&ZipFile=" & If(Me.zipFile, "false"))
                                                     Console.WriteLine(dsResponse.Tables(0).Rows(0)("ObjectData"))
                                                     ' Panels and toasts belong to the UI thread, so they
                                                     ' are changed through BeginInvoke. Only successful

@@ -51,6 +51,7 @@ Public Class UnitTrace
 
     Private Sub GetUnitHistory(sSerial As String)
 
+        lvResults.Items.Clear()
         Dim aryUnitResults As New List(Of UnitTraceObject)
         Dim aryDisplay As New List(Of String)
         For Each DP As BeltadorNeighborhood.Process In AllBeltadorProcesses

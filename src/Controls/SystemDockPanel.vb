@@ -169,6 +169,7 @@ Public Class SystemDockPanel
         showInfo = False
     End Sub
     Private Sub Online()
+        If IsHandleCreated Then BeginInvoke(Sub() Invalidate())
     End Sub
     Function VersionString() As String
         Dim entryVersion As Version = Reflection.Assembly.GetEntryAssembly.GetName.Version

@@ -8,7 +8,8 @@ Namespace My
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
         Public Sub New()
             MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
-            Me.IsSingleInstance = False
+            ' The dashboard's "One Dashboard at Any Given Time" setting.
+            Me.IsSingleInstance = CBool(Global.BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.EnvironmentItems("SingleInstance").Value)
             Me.EnableVisualStyles = True
             Me.SaveMySettingsOnExit = False
             Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses

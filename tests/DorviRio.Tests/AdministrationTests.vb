@@ -16,9 +16,9 @@ Public Class AdministrationTests
         Dim plc = StationMenu(form, "Admin Tools", "Administration", "PLC Administration")
         Dim opened = Function() form.MdiChildren.OfType(Of AdministrationPLC).Count
 
-        Assert.That(SignIn(Nothing) IsNot Nothing)
+        Dim cancelled = SignIn(Nothing)
         plc.PerformClick()
-        Assert.That(opened(), [Is].EqualTo(0), "Cancel")
+        Assert.That(cancelled() AndAlso opened() = 0, "Cancel")
 
         SignIn("admin", "wrong")
         Dim told = AnswerMessage()

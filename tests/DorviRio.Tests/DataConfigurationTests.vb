@@ -70,9 +70,12 @@ Public Class DataConfigurationTests
         Member(Of ToolStripMenuItem)(trace, "DetailedRecordToolStripMenuItem").PerformClick()
         Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorHybridUI.Output).Single), [Is].EqualTo(1))
 
+        Member(Of TextBox)(trace, "txtSerial").Text = "1000000042"
+        Click(trace, "Trace This Unit")
+        Assert.That(results.Items.Cast(Of ListViewItem).Single.SubItems(3).Text, [Is].EqualTo("Pass"), "the next serial's runs only")
         Member(Of TextBox)(trace, "txtSerial").Text = "999"
         Click(trace, "Trace This Unit")
-        Assert.That(results.Items.Count, [Is].EqualTo(1), "an unknown serial adds nothing")
+        Assert.That(results.Items, [Is].Empty, "an unknown serial has no runs")
     End Sub
 
     <Test>

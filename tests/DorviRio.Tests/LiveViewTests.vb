@@ -82,13 +82,13 @@ Public Class LiveViewTests
     End Sub
 
     <Test>
-    Public Sub ATileShowsItsStationGoingOfflineAndRecovers()
+    Public Sub TheGroupingsDotShowsTheStationGoingOfflineAndRecovering()
         Dim form = Start()
-        Dim tile = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Single
-        Assert.That(WaitFor(Function() tile.system.Online))
+        Dim item = MenuItem(form, "Systems", "Groupings", "Charger 1")
+        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgGreenDot))
         station.Kill()
-        Assert.That(WaitFor(Function() Not tile.system.Online), "the tile's station stopped answering")
+        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgRedDot), "the station stopped answering")
         station = StartStation(port, samePort:=True)
-        Assert.That(WaitFor(Function() tile.system.Online), "it answers again")
+        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgGreenDot), "it answers again")
     End Sub
 End Class

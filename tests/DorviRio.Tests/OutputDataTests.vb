@@ -12,33 +12,46 @@ Public Class OutputDataTests
     <Test>
     Public Sub SelectedTilesAreRestartedBackedUpAndUpdated()
         Dim data = StationData()
-        Dim form = StartOn(data)
-        Dim tile = Descendants(Of SystemDockPanel)(form).Single
-        Dim multiMenu = CType(tile.Tag, ContextMenuStrip).Items.Cast(Of ToolStripItem)
-        tile.isSelected = True
-        multiMenu.Single(Function(i) i.Text = "Restart Selected").PerformClick()
-        Assert.That(File.ReadAllText(Path.Combine(data, "Requests.log")), Does.Contain("Restart KillHMI=true"))
+        Dim others = {StationData(), StationData()}
+        Dim ports = {0, 0}
+        Dim stations = {StartStation(ports(0), others(0)), StartStation(ports(1), others(1))}
+        Try
+            Dim form = StartOn(data, Tuple.Create("Second", ports(0)), Tuple.Create("Third", ports(1)))
+            Dim tiles = Descendants(Of SystemDockPanel)(form)
+            Dim tile = tiles.Single(Function(t) t.system.Display = "Charger 1")
+            Dim multiMenu = CType(tile.Tag, ContextMenuStrip).Items.Cast(Of ToolStripItem)
+            tile.isSelected = True
+            multiMenu.Single(Function(i) i.Text = "Restart Selected").PerformClick()
+            Assert.That(File.ReadAllText(Path.Combine(data, "Requests.log")), Does.Contain("Restart KillHMI=true"))
 
-        Dim saved = FilesFolder(tile.system)
-        If Directory.Exists(saved) Then Directory.Delete(saved, True)
-        tile.isSelected = True
-        multiMenu.Single(Function(i) i.Text = "Backup Selected").PerformClick()
-        Assert.That(WaitFor(Function() Directory.Exists(saved) AndAlso Directory.GetFiles(saved, "*.zip").Length = 1))
+            Dim saved = FilesFolder(tile.system)
+            If Directory.Exists(saved) Then Directory.Delete(saved, True)
+            tile.isSelected = True
+            multiMenu.Single(Function(i) i.Text = "Backup Selected").PerformClick()
+            Assert.That(WaitFor(Function() Directory.Exists(saved) AndAlso Directory.GetFiles(saved, "*.zip").Length = 1))
 
-        tile.isSelected = True
-        multiMenu.Single(Function(i) i.Text = "Update Selected").PerformClick()
-        Dim update = form.MdiChildren.OfType(Of Global.DorviRio.RestartForm).Single
-        Descendants(Of Button)(update).Single(Function(b) b.Name = "cmdRestart").PerformClick()
-        Assert.That(WaitFor(Function() File.ReadAllText(Path.Combine(data, "Requests.log")).Contains("UpdateStaged=TRUE")))
+            Assert.That(WaitFor(Function() tiles.All(Function(t) t.system.Online)))
+            tiles.ForEach(Sub(t) t.isSelected = True)
+            multiMenu.Single(Function(i) i.Text = "Update Selected").PerformClick()
+            Dim update = form.MdiChildren.OfType(Of Global.DorviRio.RestartForm).Single
+            Descendants(Of Button)(update).Single(Function(b) b.Name = "cmdRestart").PerformClick()
+            Dim restarted = Function(d As String) File.Exists(Path.Combine(d, "Requests.log")) AndAlso File.ReadAllText(Path.Combine(d, "Requests.log")).Contains("UpdateStaged=TRUE ZipFile=false")
+            Assert.That(WaitFor(Function() {data}.Concat(others).All(restarted)), "each selected station without a zip")
+        Finally
+            Array.ForEach(stations, Sub(p) p.Kill())
+        End Try
     End Sub
 
     <Test>
-    Public Sub EngineLogShowsTheNewestLogAndNothingWithoutLogs()
-        Dim form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Log", "Engine_20261213.log"))))
+    Public Sub EngineLogShowsTheNewestLogEachTimeItIsAsked()
+        Dim form = Start()
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
-        StationMenu(form, "View Engine Log").PerformClick()
-        Dim log = form.MdiChildren.OfType(Of BeltadorEngine3.LogForm).Single
-        Assert.That(Descendants(Of TextBox)(log).Single.Text, Does.Contain("1000000043"))
+        Dim logs = Function() form.MdiChildren.OfType(Of BeltadorEngine3.LogForm).Where(Function(l) Descendants(Of TextBox)(l).Any).Select(Function(l) Descendants(Of TextBox)(l).Single.Text)
+        For i = 1 To 3
+            StationMenu(form, "View Engine Log").PerformClick()
+        Next
+        Assert.That(WaitFor(Function() logs().Count = 3, 20), "each fetch gives its connection back")
+        Assert.That(logs(), Has.All.Contain("1000000043").And.All.Not.Contain("1000000041"))
     End Sub
 
     <Test>
@@ -127,8 +140,25 @@ Public Class OutputDataTests
         tables.Items(0).Selected = True
         Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
         Assert.That(WaitFor(Function() Directory.GetFiles(folder, "DataDump_*.xlsx").Length = 1))
-        Using archive = IO.Compression.ZipFile.OpenRead(Directory.GetFiles(folder, "DataDump_*.xlsx").Single)
-            Assert.That(archive.Entries.Select(Function(e) e.FullName), Has.Member("xl/worksheets/sheet1.xml"))
-        End Using
+        Dim sheets = Function(file As String)
+                         Using archive = IO.Compression.ZipFile.OpenRead(file)
+                             Return archive.Entries.Where(Function(e) e.FullName.StartsWith("xl/worksheets/sheet")).Count
+                         End Using
+                     End Function
+        Assert.That(sheets(Directory.GetFiles(folder, "DataDump_*.xlsx").Single), [Is].EqualTo(1))
+        Directory.GetFiles(folder, "DataDump_*.xlsx").ToList.ForEach(AddressOf File.Delete)
+        CloseAll()
+        form = StartOn(StationData())
+        StationMenu(form, "Output Data", "Copy Data").PerformClick()
+        dump = form.MdiChildren.OfType(Of Global.DorviRio.DataDump).Single
+        tables = Descendants(Of ListView)(dump).Single
+        Assert.That(WaitFor(Function() tables.Items.Count = 2))
+        Descendants(Of CheckBox)(dump).Single(Function(c) c.Name = "OpenBox").Checked = False
+        Descendants(Of ComboBox)(dump).Single.SelectedIndex = 2
+        tables.Items(0).Selected = True
+        tables.Items(1).Selected = True
+        Click(dump, Descendants(Of Button)(dump).Single(Function(b) b.Name = "cmdDownload").Text)
+        Assert.That(WaitFor(Function() Directory.GetFiles(folder, "DataDump_*.xlsx").Length = 1))
+        Assert.That(sheets(Directory.GetFiles(folder, "DataDump_*.xlsx").Single), [Is].EqualTo(2), "a sheet for each table, with no save dialog")
     End Sub
 End Class

@@ -34,6 +34,7 @@ Public Class PerSystemMenuTests
         MenuItem(form, "Systems", "Groupings", "Second", "Remove from Dashboard").PerformClick()
         Assert.That(Descendants(Of SystemDockPanel)(form).Select(Function(t) t.system.Display), [Is].EqualTo({"Charger 1"}))
         Assert.That(SavedSystems, [Is].EqualTo({"Charger 1"}))
+        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.No.Member("Second"))
     End Sub
 
     <Test>

@@ -79,6 +79,19 @@ Public Class SystemsMenuTests
         Assert.That(GetInstance.SystemGroups.Single.GroupName, [Is].EqualTo("Line B"))
         Assert.That(GetInstance.SystemGroups.Single.Systems.Single.Display, [Is].EqualTo("Charger 1"))
 
+        AnswerInput("Add New Group", "Line C")
+        MenuItem(form, "Systems", "Groupings", "Add Grouping...").PerformClick()
+        WhenShown(Function(f) TypeOf f Is Global.DorviRio.GroupForm, Sub(f)
+                                                                          Descendants(Of ListView)(f).Single(Function(l) l.Name = "lvAvailable").Items(0).Selected = True
+                                                                          Click(f, "-->")
+                                                                          Click(f, "Apply Group Membership Changes")
+                                                                      End Sub)
+        MenuItem(form, "Systems", "Groupings", "Line C", "Edit Group Members").PerformClick()
+        form.Dispose()
+        form = MainForm()
+        Assert.That(Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Count, [Is].EqualTo(1), "a system in two groups still starts")
+        MenuItem(form, "Systems", "Groupings", "Line C", "Delete This Group").PerformClick()
+
         form.Dispose()
         form = MainForm()
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Remove from this Grouping").PerformClick()

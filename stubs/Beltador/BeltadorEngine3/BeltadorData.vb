@@ -110,11 +110,11 @@ Namespace BeltadorEngine3.BeltadorData
     End Class
 
     Public Class modGenerateExcelReport
-        ''' <summary>Writes the data set's first table as the one sheet of an .xlsx file (with MiniExcel); returns the file's path.</summary>
+        ''' <summary>Writes the data set's tables as an .xlsx file, a sheet each (with MiniExcel); returns the file's path.</summary>
         Public Shared Function SingleSheetExcelDocument(ds As DataSet) As Task(Of String)
             Return Task.Run(Function()
                                 Dim path = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xlsx")
-                                MiniExcelLibs.MiniExcel.SaveAs(path, ds.Tables(0))
+                                MiniExcelLibs.MiniExcel.SaveAs(path, ds)
                                 Return path
                             End Function)
         End Function

@@ -3,6 +3,11 @@ Imports System.Net
 
 Namespace BeltadorEngine3
 
+    ''' <summary>The ResponseStatus of a station's answer that says it did what was asked.</summary>
+    Public Enum ResponseStatus
+        GeneralSuccess = 1
+    End Enum
+
     ''' <summary>Reads a station's BeltaDor_Response envelopes over HTTP.</summary>
     Friend Module StationClient
 

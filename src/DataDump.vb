@@ -209,15 +209,18 @@ Public Class DataDump
 
 
                 If ds IsNot Nothing Then
-                    Dim myFile As BeltaDorFile = Nothing
-                    If CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectCompressed"), Boolean) Then
-                        myFile = DirectCast(Functions.DeserializeCompressedObjectFromBase64(ds.Tables("RESPONSE").Rows(0).Item("ObjectData")), BeltaDorFile)
-                    Else
-                        myFile = DirectCast(Functions.DeserializeFromBase64(ds.Tables("RESPONSE").Rows(0).Item("ObjectData")), BeltaDorFile)
+                    ' Several tables were gathered in dsRet; one table is read from its response.
+                    Dim newds As DataSet = dsRet
+                    If Me.lvTables.SelectedItems.Count = 1 Then
+                        Dim myFile As BeltaDorFile = Nothing
+                        If CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectCompressed"), Boolean) Then
+                            myFile = DirectCast(Functions.DeserializeCompressedObjectFromBase64(ds.Tables("RESPONSE").Rows(0).Item("ObjectData")), BeltaDorFile)
+                        Else
+                            myFile = DirectCast(Functions.DeserializeFromBase64(ds.Tables("RESPONSE").Rows(0).Item("ObjectData")), BeltaDorFile)
+                        End If
+                        newds = New DataSet
+                        newds.ReadXml(New StringReader(System.Text.Encoding.UTF8.GetString(myFile.FileBytes)))
                     End If
-                    Dim newds As New DataSet
-                    newds.ReadXml(New StringReader(System.Text.Encoding.UTF8.GetString(myFile.FileBytes)))
-                    If Me.lvTables.SelectedItems.Count > 1 Then newds = dsRet
                     Dim myTempFile As String = Await BeltadorData.modGenerateExcelReport.SingleSheetExcelDocument(newds)
                     Dim myOtherTempFile As String = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.BasePath & "DataDump_" & Me.myStation.HostName & "_" & Now.ToString("dd-MM-yyyy_hh-mm-ss") & ".xlsx"
                     System.IO.File.Move(myTempFile, myOtherTempFile)

@@ -45,9 +45,9 @@ Namespace BeltadorComponents.Performance
                     Dim cpu As New PerformanceData With {.Source = "Processor", .Time = Now, .Value = figures(0)}
                     Dim memory As New PerformanceData With {.Source = "Memory", .Time = cpu.Time, .MemoryValue = figures(1)}
                     SyncLock Me
-                        For Each q In {CpuData, MemoryData}
-                            q.Enqueue(If(q Is CpuData, cpu, memory))
-                            If q.Count > MaxPoints Then q.Dequeue()
+                        For Each sample In {(CpuData, cpu), (MemoryData, memory)}
+                            sample.Item1.Enqueue(sample.Item2)
+                            If sample.Item1.Count > MaxPoints Then sample.Item1.Dequeue()
                         Next
                     End SyncLock
                     RaiseEvent OnDataAdded(Me, New DataAddedArgs(cpu))

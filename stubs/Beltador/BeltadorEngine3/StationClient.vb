@@ -16,18 +16,21 @@ Namespace BeltadorEngine3
             Dim wr = WebRequest.Create("http://" & host & ":" & port & If(path.StartsWith("/"), "", "/") & path)
             wr.Timeout = timeoutMs
             Using resp = wr.GetResponse, stream = resp.GetResponseStream
-                Dim ds As New DataSet
-                ds.ReadXml(stream)
-                Return ds.Tables("Response").Rows(0)
+                Return ResponseRow(stream)
             End Using
+        End Function
+
+        ''' <summary>The Response row of a BeltaDor_Response envelope.</summary>
+        Private Function ResponseRow(stream As Stream) As DataRow
+            Dim ds As New DataSet
+            ds.ReadXml(stream)
+            Return ds.Tables("Response").Rows(0)
         End Function
 
         ''' <summary>Sends a file's bytes (rows as XML) to a station's URL; a failed answer throws with the station's message.</summary>
         Sub Send(url As String, data As Byte())
             Using client As New WebClient
-                Dim ds As New DataSet
-                ds.ReadXml(New MemoryStream(client.UploadData(url, "PUT", data)))
-                Checked(ds.Tables("Response").Rows(0))
+                Checked(ResponseRow(New MemoryStream(client.UploadData(url, "PUT", data))))
             End Using
         End Sub
 

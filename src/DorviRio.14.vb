@@ -212,7 +212,7 @@ Partial Public Class DorviRio
                 DockPanel.Controls.RemoveAt(iIdx)
                 control.Dispose()
                 BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems.Remove(oSystem)
-                If systems.ContainsKey(oSystem) Then GroupingsToolStripMenuItem.DropDownItems.Remove(systems(oSystem))
+                SystemMenuItems(oSystem).ForEach(Sub(m) GroupingsToolStripMenuItem.DropDownItems.Remove(m))
             End If
         Next
 

@@ -137,7 +137,7 @@ Partial Public Class DorviRio
                 DockPanel.Controls.Remove(dock)
                 dock.Dispose()
                 ArrangeSystemPanels()
-                If systems.ContainsKey(s) Then GroupingsToolStripMenuItem.DropDownItems.Remove(systems(s))
+                SystemMenuItems(s).ForEach(Sub(m) GroupingsToolStripMenuItem.DropDownItems.Remove(m))
             End If
         Catch ex As Exception
 

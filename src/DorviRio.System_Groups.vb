@@ -76,7 +76,6 @@ Partial Public Class DorviRio
 
     Private Sub UpdateSystemState(sender As Object, e As OnlineStateChangedEventArgs)
         Dim csys As BeltadorSystem
-        Dim mn As ToolStripMenuItem
 
         Try
             csys = CType(sender, BeltadorSystem)
@@ -89,9 +88,8 @@ Partial Public Class DorviRio
                                          })
             End If
 
-            'Do Scan Menu Items
-            If systems.ContainsKey(csys) Then
-                mn = systems.Item(csys)
+            'Do Scan Menu Items: the system's item under each group it is in
+            For Each mn As ToolStripMenuItem In SystemMenuItems(csys)
                 If Me.InvokeRequired Then ' menu items can only be changed on the main thread
                     ' The lambda reads csys.Online when it runs on the UI thread, so a later state
                     ' change can be shown instead of the one that raised this event.
@@ -107,7 +105,7 @@ Partial Public Class DorviRio
                     End If
                     mn.Image = If(csys.Online, imgGreenDot, imgRedDot)
                 End If
-            End If
+            Next
 
             'Dock Menu Items
             For Each dp As SystemDockPanel In DockPanel.Controls
@@ -127,6 +125,11 @@ Partial Public Class DorviRio
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>The Groupings items of the system: one under each group it is in, or the ungrouped one.</summary>
+    Private Function SystemMenuItems(sys As BeltadorSystem) As List(Of ToolStripMenuItem)
+        Return GroupingsToolStripMenuItem.DropDownItems.OfType(Of ToolStripMenuItem).Where(Function(m) m.Tag Is sys).ToList
+    End Function
 
     Private Sub CheckForMenuItemUpdates(mnu As ToolStripMenuItem)
         System.Threading.ThreadPool.QueueUserWorkItem(Sub()

@@ -44,6 +44,7 @@ Public Class DockTests
         multiMenu.Single(Function(i) i.Text = "Work Offline").PerformClick()
         Assert.That(tiles.Select(Function(t) t.system.WorkingOffline), [Is].EqualTo({True, True, False}))
 
+        JoinGroup(form, "Line A", tiles(0).system.Display, addGroup:=True)
         tiles(0).isSelected = True
         tiles(2).isSelected = True
         multiMenu.Single(Function(i) i.Text = "Remove Systems").PerformClick()

@@ -146,6 +146,20 @@ Public Module Harness
                                                      End Sub)
     End Function
 
+    ''' <summary>Puts the system named into the group with the group's Edit Group Members (Add Grouping... first when asked).</summary>
+    Public Sub JoinGroup(form As Form, group As String, display As String, Optional addGroup As Boolean = False)
+        If addGroup Then
+            AnswerInput("Add New Group", group)
+            MenuItem(form, "Systems", "Groupings", "Add Grouping...").PerformClick()
+        End If
+        WhenShown(Function(f) TypeOf f Is Global.DorviRio.GroupForm, Sub(f)
+                                                                          Descendants(Of ListView)(f).Single(Function(l) l.Name = "lvAvailable").Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith(display & "(")).Selected = True
+                                                                          Click(f, "-->")
+                                                                          Click(f, "Apply Group Membership Changes")
+                                                                      End Sub)
+        MenuItem(form, "Systems", "Groupings", group, "Edit Group Members").PerformClick()
+    End Sub
+
     ''' <summary>Answers the next SystemForm: sets the fields named (name, value, name, value ...) and clicks the button.</summary>
     Public Function AnswerSystemForm(button As String, ParamArray fields As String()) As Func(Of Boolean)
         Return WhenShown(Function(f) TypeOf f Is BeltadorHybridUI.SystemForm, Sub(f)

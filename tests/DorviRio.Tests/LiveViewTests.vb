@@ -84,11 +84,14 @@ Public Class LiveViewTests
     <Test>
     Public Sub TheGroupingsDotShowsTheStationGoingOfflineAndRecovering()
         Dim form = Start()
-        Dim item = MenuItem(form, "Systems", "Groupings", "Charger 1")
-        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgGreenDot))
+        JoinGroup(form, "Line A", "Charger 1", addGroup:=True)
+        JoinGroup(form, "Line B", "Charger 1", addGroup:=True)
+        Dim items = MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Where(Function(i) i.Text.Trim = "Charger 1").ToList
+        Assert.That(items.Count, [Is].EqualTo(2), "an item under each group")
+        Assert.That(WaitFor(Function() items.All(Function(i) i.Image Is Mod_DashboardMain.imgGreenDot)))
         station.Kill()
-        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgRedDot), "the station stopped answering")
+        Assert.That(WaitFor(Function() items.All(Function(i) i.Image Is Mod_DashboardMain.imgRedDot)), "the station stopped answering")
         station = StartStation(port, samePort:=True)
-        Assert.That(WaitFor(Function() item.Image Is Mod_DashboardMain.imgGreenDot), "it answers again")
+        Assert.That(WaitFor(Function() items.All(Function(i) i.Image Is Mod_DashboardMain.imgGreenDot)), "it answers again")
     End Sub
 End Class

@@ -31,10 +31,12 @@ Public Class PerSystemMenuTests
     <Test>
     Public Sub RemoveFromDashboardDropsTheTileAndTheSystem()
         Dim form = Start(Tuple.Create("Second", FreePort()))
-        MenuItem(form, "Systems", "Groupings", "Second", "Remove from Dashboard").PerformClick()
+        JoinGroup(form, "Line A", "Second", addGroup:=True)
+        JoinGroup(form, "Line B", "Second", addGroup:=True)
+        Descendants(Of SystemDockPanel)(form).Single(Function(t) t.system.Display = "Second").ContextMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(i) i.Text = "Remove from Dashboard").PerformClick()
         Assert.That(Descendants(Of SystemDockPanel)(form).Select(Function(t) t.system.Display), [Is].EqualTo({"Charger 1"}))
         Assert.That(SavedSystems, [Is].EqualTo({"Charger 1"}))
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.No.Member("Second"))
+        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.No.Member("Second"), "nor under either group")
     End Sub
 
     <Test>

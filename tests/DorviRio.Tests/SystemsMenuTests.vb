@@ -61,14 +61,6 @@ Public Class SystemsMenuTests
     <Test>
     Public Sub GroupingsAreAddedRenamedFilledEmptiedAndDeletedAndKept()
         Dim form = Start()
-        Dim joinFirstSystem = Sub(group As String)
-                                  WhenShown(Function(f) TypeOf f Is Global.DorviRio.GroupForm, Sub(f)
-                                                                                                    Descendants(Of ListView)(f).Single(Function(l) l.Name = "lvAvailable").Items(0).Selected = True
-                                                                                                    Click(f, "-->")
-                                                                                                    Click(f, "Apply Group Membership Changes")
-                                                                                                End Sub)
-                                  MenuItem(form, "Systems", "Groupings", group, "Edit Group Members").PerformClick()
-                              End Sub
         AnswerInput("Add New Group", "")
         MenuItem(form, "Systems", "Groupings", "Add Grouping...").PerformClick()
         Assert.That(GetInstance.SystemGroups, [Is].Empty, "an empty name is refused")
@@ -77,14 +69,12 @@ Public Class SystemsMenuTests
         MenuItem(form, "Systems", "Groupings", "Add Grouping...").PerformClick()
         AnswerInput("Group Name Change", "Line B")
         MenuItem(form, "Systems", "Groupings", "Line A", "Change Group Name").PerformClick()
-        joinFirstSystem("Line B")
+        JoinGroup(form, "Line B", "Charger 1")
         GetInstance.ReloadNeighborhood(folder)
         Assert.That(GetInstance.SystemGroups.Single.GroupName, [Is].EqualTo("Line B"))
         Assert.That(GetInstance.SystemGroups.Single.Systems.Single.Display, [Is].EqualTo("Charger 1"))
 
-        AnswerInput("Add New Group", "Line C")
-        MenuItem(form, "Systems", "Groupings", "Add Grouping...").PerformClick()
-        joinFirstSystem("Line C")
+        JoinGroup(form, "Line C", "Charger 1", addGroup:=True)
         form.Dispose()
         form = MainForm()
         Assert.That(Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Count, [Is].EqualTo(1), "a system in two groups still starts")

@@ -49,35 +49,41 @@ Public Class AdministrationTests
         Dim data = StationData()
         Dim form = StartOn(data)
         SignIn("admin")
-        Dim forms As New Dictionary(Of String, Type) From {
-            {"PLC Administration", GetType(AdministrationPLC)}, {"Tag Administration", GetType(AdministrationTag)},
-            {"Table Administration", GetType(AdministrationTable)}, {"ID Lookup Administration", GetType(AdministrationIDLookups)},
-            {"Circuit Administration", GetType(AdministrationCircuit)}, {"Cycle Administration", GetType(AdministrationCycle)},
-            {"Recipe Administration", GetType(AdministrationRecipe)}, {"Output Mapping Administration", GetType(AdministrationOutputMapping)},
-            {"Scan Item Administration", GetType(AdministrationScannerConfiguration)}, {"Manual Operation Administration", GetType(AdministrationManualOperation)},
-            {"Stream Sampling Administration", GetType(AdministrationStreamSample)}, {"Modbus Administration", GetType(AdministrationModbus)},
-            {"Analog Calibration", GetType(AdministrationAnalogCalibration)}, {"Printing/Print Layout Administration", GetType(AdministrationPrintLayout)},
-            {"Printing/Print Mapping Administration", GetType(AdministrationPrintMapping)}, {"Printing/Print Link Administration", GetType(AdministrationPrintLink)},
-            {"Watchdog Administration", GetType(AdministrationWatchdog)}, {"Leak Prompts", GetType(AdministrationLeakPrompts)},
-            {"Periodic Backups", GetType(AdministrationPeriodicBackups)}}
+        Dim forms = {
+            ("PLC Administration", GetType(AdministrationPLC), "PLC.xml"), ("Tag Administration", GetType(AdministrationTag), "TagGroup.xml Tag.xml"),
+            ("Table Administration", GetType(AdministrationTable), "Table.xml"), ("ID Lookup Administration", GetType(AdministrationIDLookups), "IDLookups.xml"),
+            ("Circuit Administration", GetType(AdministrationCircuit), "Circuit.xml"), ("Cycle Administration", GetType(AdministrationCycle), "Cycle.xml"),
+            ("Recipe Administration", GetType(AdministrationRecipe), "Recipe.xml"), ("Output Mapping Administration", GetType(AdministrationOutputMapping), "OutputMapping.xml"),
+            ("Scan Item Administration", GetType(AdministrationScannerConfiguration), "ScannerConfig.xml"), ("Manual Operation Administration", GetType(AdministrationManualOperation), "ManualOperation.xml"),
+            ("Stream Sampling Administration", GetType(AdministrationStreamSample), "StreamSampling.xml"), ("Modbus Administration", GetType(AdministrationModbus), "Modbus.xml"),
+            ("Analog Calibration", GetType(AdministrationAnalogCalibration), "AnalogCalibration.xml"), ("Printing/Print Layout Administration", GetType(AdministrationPrintLayout), "PrintLayout.xml"),
+            ("Printing/Print Mapping Administration", GetType(AdministrationPrintMapping), "PrintMapping.xml"), ("Printing/Print Link Administration", GetType(AdministrationPrintLink), "PrintLink.xml"),
+            ("Watchdog Administration", GetType(AdministrationWatchdog), "Watchdog.xml ScannerConfig.xml Table.xml"), ("Leak Prompts", GetType(AdministrationLeakPrompts), "LeakPrompt.xml"),
+            ("Periodic Backups", GetType(AdministrationPeriodicBackups), "Backup.xml")}
         Dim messages = CollectMessages()
+        Dim log = Path.Combine(data, "Requests.log")
+        Dim saves = Function() If(File.Exists(log), File.ReadAllLines(log), {}).Where(Function(l) l.Contains(" Save ")).Select(Function(l) l.Substring(l.IndexOf(" Save ") + 6)).ToList
         For Each item In forms
-            StationMenu(form, {"Admin Tools", "Administration"}.Concat(item.Key.Split("/"c)).ToArray).PerformClick()
-            Dim child = form.MdiChildren.SingleOrDefault(Function(f) f.GetType Is item.Value)
-            Assert.That(child, [Is].Not.Null, item.Key & ": " & String.Join(" ", messages))
-            Assert.That(ShownRows(child), [Is].GreaterThan(0), item.Key & " shows the station's file")
-            If item.Key = "PLC Administration" Then
-                Dim grid = Descendants(Of DataGridView)(child).Single
+            StationMenu(form, {"Admin Tools", "Administration"}.Concat(item.Item1.Split("/"c)).ToArray).PerformClick()
+            Dim child = form.MdiChildren.SingleOrDefault(Function(f) f.GetType Is item.Item2)
+            Assert.That(child, [Is].Not.Null, item.Item1 & ": " & String.Join(" ", messages))
+            Assert.That(ShownRows(child), [Is].GreaterThan(0), item.Item1 & " shows the station's file")
+            Dim grid = Descendants(Of DataGridView)(child).First
+            Assert.That(grid.Rows.Count, [Is].EqualTo(CType(grid.DataSource, DataTable).Rows.Count), item.Item1 & " offers no new row")
+            If item.Item1 = "PLC Administration" Then
                 grid.CurrentCell = grid.Rows(0).Cells("IP")
                 grid.BeginEdit(True)
                 grid.EditingControl.Text = "10.0.0.9"
             End If
-            If TypeOf child Is AdministrationForm Then Click(child, "Save")
+            If item.Item1 = "Watchdog Administration" Then CType(Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "ScanItem").DataSource, DataTable).Rows(0)("Display") = "Watched Serial"
+            Dim before = saves().Count
+            Click(child, "Save")
+            Assert.That(saves().Skip(before), [Is].EqualTo(item.Item3.Split(" "c)), item.Item1 & " saves its files")
         Next
         Assert.That(Descendants(Of TabControl)(form.MdiChildren.OfType(Of AdministrationPeriodicBackups).Single).Single.TabPages(0).Text, [Is].EqualTo("BACKUP"))
-        Dim saved = File.ReadAllLines(Path.Combine(data, "Requests.log")).Where(Function(l) l.Contains(" Save ")).ToList
-        Assert.That(saved.Count, [Is].EqualTo(forms.Count), "each file once, Tag's two and Modbus's none")
+        Assert.That(Descendants(Of TreeView)(form.MdiChildren.OfType(Of AdministrationModbus).Single).Single.Nodes(0).Nodes.Count, [Is].EqualTo(2), "Modbus keeps its device tree")
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "PLC.xml")), Does.Contain("<IP>10.0.0.9</IP>"))
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "ScannerConfig.xml")), Does.Contain("<Display>Watched Serial</Display>"))
         StationMenu(form, "Admin Tools", "Administration", "PLC Administration").PerformClick()
         Assert.That(CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of AdministrationPLC).Last).Single.DataSource, DataTable).Rows(0)("IP"), [Is].EqualTo("10.0.0.9"))
         StationMenu(form, "Admin Tools", "Mail").PerformClick()
@@ -111,6 +117,8 @@ Public Class StationToolsTests
         Dim items = Function() CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of BeltadorHybridUI.Environment).Last).Single.DataSource, DataTable)
         Dim line = items().Rows.Cast(Of DataRow).Single(Function(r) CStr(r("Name")) = "LineName")
         Assert.That(line("Value"), [Is].EqualTo("Line 1"))
+        Dim grid = Descendants(Of DataGridView)(form.MdiChildren.OfType(Of BeltadorHybridUI.Environment).Last).Single
+        Assert.That(grid.Rows.Count, [Is].EqualTo(items().Rows.Count), "no new row")
         Dim kept = Path.Combine(folder, "localhost_" & port, "ENVIRONMENT_INFO.XML")
         Assert.That(File.ReadAllText(kept), Does.Contain("<ResponseStatus>1</ResponseStatus>"))
 
@@ -129,6 +137,7 @@ Public Class StationToolsTests
         Assert.That(recipe.Text, Does.Contain("R100").And.Contain("operator"))
         Dim values = CType(Descendants(Of DataGridView)(recipe).Single.DataSource, DataTable)
         Assert.That(values.Rows(0).ItemArray, [Is].EqualTo({"AC-100", "1.25", "1.20", "1.30"}))
+        Assert.That(Descendants(Of DataGridView)(recipe).Single.Rows.Count, [Is].EqualTo(values.Rows.Count), "no new row")
         values.Rows(1)("MaxWeight") = "2.10"
         Click(recipe, "Save")
         StationMenu(form, "Recipes", "Edit Recipes").PerformClick()

@@ -11,11 +11,11 @@ Namespace BeltadorEngine3
         ''' <summary>Each station file the form edits, by its name in the configuration folder, with the data set that holds it.</summary>
         Protected MustOverride Function Files() As Dictionary(Of String, DataSet)
         ''' <summary>The data sets the form shows: its files.</summary>
-        Protected Overridable Function Shown() As DataSet()
+        Protected Overridable Function ShownSets() As DataSet()
             Return Files.Values.ToArray
         End Function
         Protected Overrides Sub OnLoad(e As EventArgs)
-            ShowDataSets(Me, Shown)
+            ShowDataSets(Me, ShownSets)
             Dim button As New Button With {.Text = "Save", .Name = "save", .Dock = DockStyle.Bottom}
             AddHandler button.Click, Sub() Save()
             Controls.Add(button)
@@ -239,15 +239,25 @@ Namespace BeltadorEngine3
     End Class
 
     Public Class AdministrationModbus
-        Inherits Form
-        Public Property DataPath As String
+        Inherits AdministrationForm
         Private ReadOnly devices As List(Of BeltadorPLC.Transport.Modbus.ModbusDevice)
+        Private data As DataSet
         Public Sub New(devices As List(Of BeltadorPLC.Transport.Modbus.ModbusDevice))
             Text = "Modbus"
             Me.devices = devices
         End Sub
+        ''' <summary>Modbus.xml, loaded from DataPath when first asked for.</summary>
+        Protected Overrides Function Files() As Dictionary(Of String, DataSet)
+            If data Is Nothing Then
+                data = New DataSet
+                data.ReadBeltadorEngineXML(DataPath & "Modbus.xml")
+            End If
+            Return New Dictionary(Of String, DataSet) From {{"Modbus.xml", data}}
+        End Function
+        ''' <summary>Shows the file, with the tree of the devices and registers it was handed beside it.</summary>
         Protected Overrides Sub OnLoad(e As EventArgs)
-            Dim tree As New TreeView With {.Dock = DockStyle.Fill, .Name = "devices"}
+            MyBase.OnLoad(e)
+            Dim tree As New TreeView With {.Dock = DockStyle.Left, .Width = 260, .Name = "devices"}
             For Each d In devices
                 Dim node = tree.Nodes.Add(d.Name)
                 For Each r In d.Registers
@@ -255,7 +265,6 @@ Namespace BeltadorEngine3
                 Next
             Next
             Controls.Add(tree)
-            MyBase.OnLoad(e)
         End Sub
     End Class
 
@@ -265,15 +274,15 @@ Namespace BeltadorEngine3
         Public Sub New()
             Text = "Watchdog"
         End Sub
-        ''' <summary>Shows the rules (Watchdog.xml, which it edits) beside the scan items and tables they name.</summary>
+        ''' <summary>Shows the rules (Watchdog.xml) beside the scan items (ScannerConfig.xml) and tables (Table.xml) they name; Save keeps all three.</summary>
         Public Sub DisplayForm(rules As DataSet, scanItems As DataSet, tables As DataSet)
             sets = {rules, scanItems, tables}
             Show()
         End Sub
         Protected Overrides Function Files() As Dictionary(Of String, DataSet)
-            Return New Dictionary(Of String, DataSet) From {{"Watchdog.xml", sets(0)}}
+            Return New Dictionary(Of String, DataSet) From {{"Watchdog.xml", sets(0)}, {"ScannerConfig.xml", sets(1)}, {"Table.xml", sets(2)}}
         End Function
-        Protected Overrides Function Shown() As DataSet()
+        Protected Overrides Function ShownSets() As DataSet()
             Return sets
         End Function
     End Class

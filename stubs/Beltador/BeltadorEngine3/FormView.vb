@@ -4,13 +4,14 @@ Namespace BeltadorEngine3
 
     Friend Module FormView
 
-        ''' <summary>Shows every table of the data sets in a tab of the form, one grid a table.</summary>
+        ''' <summary>Shows every table of the data sets in a tab of the form, one grid a table. The grids offer no new row: Mono's grid
+        ''' fails to take a row the user adds.</summary>
         Sub ShowDataSets(form As Form, ParamArray sets As DataSet())
             Dim tabs As New TabControl With {.Dock = DockStyle.Fill, .Name = "tabs"}
             For Each ds In sets.Where(Function(d) d IsNot Nothing)
                 For Each t As DataTable In ds.Tables
                     Dim page As New TabPage(t.TableName)
-                    page.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = t, .Name = t.TableName})
+                    page.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = t, .Name = t.TableName, .AllowUserToAddRows = False})
                     tabs.TabPages.Add(page)
                 Next
             Next

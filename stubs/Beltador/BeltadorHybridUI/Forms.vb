@@ -104,7 +104,6 @@ Namespace BeltadorHybridUI
             For Each item In items
                 table.Rows.Add(item.Key, item.Value)
             Next
-            table.DefaultView.AllowNew = False
             AddHandler table.ColumnChanged, Sub(sender, e) StationClient.RequestText(sys.HostToRead, sys.ListenPort, "/SetEnvironmentItem?Name=" & Uri.EscapeDataString(CStr(e.Row("Name"))) & "&Value=" & Uri.EscapeDataString(CStr(e.ProposedValue)))
             Dim data As New DataSet
             data.Tables.Add(table)

@@ -61,10 +61,10 @@ Public Class OutputDataTests
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         StationMenu(form, "Remote File Drop").PerformClick()
         Dim drop = form.MdiChildren.OfType(Of BeltadorComponents.Video.FileDropForm).Single
-        Dim dropped = Path.Combine(folder, "Dropped.txt")
+        Dim dropped = Path.Combine(folder, "Batch#7 Dropped.txt")
         File.WriteAllText(dropped, "from the dashboard")
         drop.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(drop, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
-        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Dropped.txt")), [Is].EqualTo("from the dashboard"))
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Batch#7 Dropped.txt")), [Is].EqualTo("from the dashboard"))
 
         CloseAll()
         form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Video.xml"))))

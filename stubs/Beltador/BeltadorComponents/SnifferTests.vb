@@ -19,10 +19,14 @@ Namespace BeltadorComponents.SnifferTests
         ''' <summary>The station's sniffer tests, as Load read them.</summary>
         Friend ReadOnly Property Tests As New DataSet
 
+        ''' <summary>Raised when Load has read the tests.</summary>
+        Friend Event TestsLoaded()
+
         ''' <summary>Reads the station's sniffer tests (its SnifferTests.xml).</summary>
         Public Overrides Sub Load()
             Tests.Clear()
             BeltadorEngine3.Extensions.ReadBeltadorEngineXML(Tests, "http://" & Host & ":" & Port & "/%%SPECIAL::CONFIGURATIONDATAPATH%%SnifferTests.xml")
+            RaiseEvent TestsLoaded()
         End Sub
 
         ''' <summary>A WPF grid of the tests Load has read (none before it has).</summary>
@@ -38,12 +42,16 @@ Namespace BeltadorComponents.SnifferTests.Viewer
         Public Shared Property Repo As SnifferTestRepoBase
     End Class
 
-    ''' <summary>A WPF window (Mono here has no WPF): the sniffer tests of RecordViewer.Repo, as its Load has read them when the window opens.</summary>
+    ''' <summary>A WPF window (Mono here has no WPF): the sniffer tests of RecordViewer.Repo, as its Load has read them, also when
+    ''' Load ends after the window has opened.</summary>
     Public Class ResultsViewer
         Inherits System.Windows.Window
         Public Sub New(host As String, port As String)
             Title = "Sniffer History - " & host & ":" & port
-            AddHandler Loaded, Sub() Content = CType(RecordViewer.Repo, SnifferTestHttpRepo).TestsGrid(False)
+            Dim repo = CType(RecordViewer.Repo, SnifferTestHttpRepo)
+            Dim showTests As Action = Sub() Content = repo.TestsGrid(False)
+            AddHandler Loaded, Sub() showTests()
+            AddHandler repo.TestsLoaded, Sub() Dispatcher.BeginInvoke(showTests)
         End Sub
     End Class
 End Namespace

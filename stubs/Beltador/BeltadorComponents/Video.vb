@@ -53,7 +53,7 @@ Namespace BeltadorComponents.Video
         Private Sub Send(files As String())
             Try
                 For Each file In files
-                    StationClient.Send(configurationPath & Path.GetFileName(file), IO.File.ReadAllBytes(file))
+                    StationClient.Send(configurationPath & Uri.EscapeDataString(Path.GetFileName(file)), IO.File.ReadAllBytes(file))
                 Next
                 label.Text = "Sent " & String.Join(", ", files.Select(Function(f) Path.GetFileName(f))) & " to " & configurationPath
             Catch ex As Exception

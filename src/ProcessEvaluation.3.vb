@@ -339,7 +339,9 @@ Partial Public Class ProcessEvaluation
             If save.ShowDialog = DialogResult.OK Then
                 Dim ds As New DataSet
                 ds.Tables.Add(report)
-                IO.File.Copy(Await BeltadorData.modGenerateExcelReport.SingleSheetExcelDocument(ds), save.FileName, True)
+                Dim workbook As String = Await BeltadorData.modGenerateExcelReport.SingleSheetExcelDocument(ds)
+                IO.File.Delete(save.FileName)
+                IO.File.Move(workbook, save.FileName)
                 Toasts.ToastManager.AddToast(New Toasts.ToastNotification(Me, "Report Saved!"))
             End If
         End Using

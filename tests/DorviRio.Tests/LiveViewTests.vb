@@ -71,6 +71,7 @@ Public Class LiveViewTests
             Assert.That(centre.Visible AndAlso centre.SelectedDock Is tile)
             Dim values = Function(chart As String) CType(centre.GetType.GetField(chart, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(centre), IEnumerable(Of BeltadorComponents.Performance.PerformanceData))
             Assert.That(WaitFor(Function() values("ramValues")?.Count >= 2))
+            Assert.That(values("cpuValues"), [Is].Not.Empty)
             Assert.That(values("cpuValues").All(Function(p) p.Source = "Processor" AndAlso CDbl(p.Value) >= 0), "the CPU chart gets the CPU figures")
             Assert.That(values("ramValues").All(Function(p) p.Source <> "Processor" AndAlso CDbl(p.MemoryValue) > 0), "the memory chart the memory figures")
             Threading.Thread.Sleep(1100)

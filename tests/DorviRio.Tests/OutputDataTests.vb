@@ -44,7 +44,10 @@ Public Class OutputDataTests
 
     <Test>
     Public Sub EngineLogShowsTheNewestLogEachTimeItIsAsked()
-        Dim form = Start()
+        Dim form = StartOn(StationData(Sub(d)
+                                           File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261213.log"), Now.AddDays(-2))
+                                           File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261214.log"), Now.AddDays(-1))
+                                       End Sub))
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         Dim logs = Function() form.MdiChildren.OfType(Of BeltadorEngine3.LogForm).Where(Function(l) Descendants(Of TextBox)(l).Any).Select(Function(l) Descendants(Of TextBox)(l).Single.Text)
         For i = 1 To 3

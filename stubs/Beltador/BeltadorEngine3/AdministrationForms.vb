@@ -21,6 +21,14 @@ Namespace BeltadorEngine3
             Controls.Add(button)
             MyBase.OnLoad(e)
         End Sub
+        ''' <summary>The file, loaded from DataPath into the data set when it has none yet.</summary>
+        Protected Function FromDataPath(ByRef data As DataSet, file As String) As Dictionary(Of String, DataSet)
+            If data Is Nothing Then
+                data = New DataSet
+                data.ReadBeltadorEngineXML(DataPath & file)
+            End If
+            Return New Dictionary(Of String, DataSet) From {{file, data}}
+        End Function
         ''' <summary>Ends the edit under way and sends each file to DataPath, where the station keeps it.</summary>
         Public Sub Save()
             EndEdits(Me)
@@ -36,13 +44,8 @@ Namespace BeltadorEngine3
         Public Sub New()
             Text = "AnalogCalibration"
         End Sub
-        ''' <summary>AnalogCalibration.xml, loaded from DataPath when first asked for.</summary>
         Protected Overrides Function Files() As Dictionary(Of String, DataSet)
-            If data Is Nothing Then
-                data = New DataSet
-                data.ReadBeltadorEngineXML(DataPath & "AnalogCalibration.xml")
-            End If
-            Return New Dictionary(Of String, DataSet) From {{"AnalogCalibration.xml", data}}
+            Return FromDataPath(data, "AnalogCalibration.xml")
         End Function
     End Class
 
@@ -246,13 +249,8 @@ Namespace BeltadorEngine3
             Text = "Modbus"
             Me.devices = devices
         End Sub
-        ''' <summary>Modbus.xml, loaded from DataPath when first asked for.</summary>
         Protected Overrides Function Files() As Dictionary(Of String, DataSet)
-            If data Is Nothing Then
-                data = New DataSet
-                data.ReadBeltadorEngineXML(DataPath & "Modbus.xml")
-            End If
-            Return New Dictionary(Of String, DataSet) From {{"Modbus.xml", data}}
+            Return FromDataPath(data, "Modbus.xml")
         End Function
         ''' <summary>Shows the file, with the tree of the devices and registers it was handed beside it.</summary>
         Protected Overrides Sub OnLoad(e As EventArgs)

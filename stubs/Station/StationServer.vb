@@ -96,18 +96,21 @@ Public Class StationServer
         Dim command = request.Split("?"c)(0).ToUpperInvariant
         Dim body As String
         Dim status = "200 OK"
-        If request.StartsWith(CONFIG_TOKEN) AndAlso sent.Length > 0 Then
-            Dim name = Path.GetFileName(Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
-            IO.File.WriteAllBytes(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
-            Record("Save " & name)
-            body = Envelope(target, 1, "System.String", name & " saved.")
-        ElseIf request.StartsWith(CONFIG_TOKEN) Then
-            Dim file = DataFile("Configuration\" & Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0)))
-            If file Is Nothing Then
-                status = "404 Not Found"
-                body = "Not found"
+        If request.StartsWith(CONFIG_TOKEN) Then
+            Dim configFile = Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0))
+            If sent.Length > 0 Then
+                Dim name = Path.GetFileName(configFile)
+                IO.File.WriteAllBytes(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
+                Record("Save " & name)
+                body = Envelope(target, 1, "System.String", name & " saved.")
             Else
-                body = IO.File.ReadAllText(file)
+                Dim file = DataFile("Configuration\" & configFile)
+                If file Is Nothing Then
+                    status = "404 Not Found"
+                    body = "Not found"
+                Else
+                    body = IO.File.ReadAllText(file)
+                End If
             End If
         Else
             Try

@@ -36,7 +36,7 @@ Namespace BeltadorEngine3
 
         ''' <summary>The answer's row if it succeeded; a failed one throws with the station's message.</summary>
         Private Function Checked(row As DataRow) As DataRow
-            If CInt(row("ResponseStatus")) <> 1 Then Throw New IOException(CStr(row("ObjectData")))
+            If CInt(row("ResponseStatus")) <> ResponseStatus.GeneralSuccess Then Throw New IOException(CStr(row("ObjectData")))
             Return row
         End Function
 

@@ -53,7 +53,10 @@ Namespace BeltadorNeighborhood
                 Next
             End If
             _Systems = LoadSystems()
-            AddHandler _Systems.CollectionChanged, Sub() WriteSystemXml()
+            AddHandler _Systems.CollectionChanged, Sub()
+                                                       WriteSystemXml()
+                                                       LeaveGroups()
+                                                   End Sub
             _SystemGroups = LoadItems(GROUP_FILE, "GROUP", AddressOf GroupOf)
             SystemGroups.OnAnyChange(AddressOf WriteGroupXml)
             _EnvironmentItems = LoadEnvironment()
@@ -181,9 +184,18 @@ Namespace BeltadorNeighborhood
                 Return
             End If
             old.StopWatching()
-            Systems(Systems.IndexOf(old)) = sys
             For Each grp In SystemGroups.Where(Function(g) g.Systems.Contains(old))
                 grp.Systems(grp.Systems.IndexOf(old)) = sys
+            Next
+            Systems(Systems.IndexOf(old)) = sys
+        End Sub
+
+        ''' <summary>Takes the systems the neighbourhood no longer has out of every group, so SystemGroups.xml follows.</summary>
+        Private Sub LeaveGroups()
+            For Each grp In SystemGroups
+                For Each gone In grp.Systems.Where(Function(s) Not Systems.Contains(s)).ToList()
+                    grp.Systems.Remove(gone)
+                Next
             Next
         End Sub
 

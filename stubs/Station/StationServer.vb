@@ -44,7 +44,7 @@ Public Class StationServer
                         While read < length
                             read += stream.Read(sent, read, length - read)
                         End While
-                        AnswerHttp(stream, target, sent)
+                        AnswerHttp(stream, parts(0), target, sent)
                         Return
                     End If
                     AnswerRaw(stream, target)
@@ -90,15 +90,15 @@ Public Class StationServer
         Return Directory.GetFiles(dir).FirstOrDefault(Function(f) String.Equals(Path.GetFileName(f), Path.GetFileName(full), StringComparison.OrdinalIgnoreCase))
     End Function
 
-    ''' <summary>Answers a request; what a request sends (a configuration file sent back, rows to keep) is handed on.</summary>
-    Private Sub AnswerHttp(stream As NetworkStream, target As String, sent As Byte())
+    ''' <summary>Answers a request; what a request sends (a configuration file sent back with PUT, rows to keep) is handed on.</summary>
+    Private Sub AnswerHttp(stream As NetworkStream, method As String, target As String, sent As Byte())
         Dim request = Normalize(target)
         Dim command = request.Split("?"c)(0).ToUpperInvariant
         Dim body As String
         Dim status = "200 OK"
         If request.StartsWith(CONFIG_TOKEN) Then
             Dim configFile = Uri.UnescapeDataString(request.Substring(CONFIG_TOKEN.Length).Split("?"c)(0))
-            If sent.Length > 0 Then
+            If method = "PUT" Then
                 Dim name = Path.GetFileName(configFile)
                 IO.File.WriteAllBytes(If(DataFile("Configuration\" & name), ConfigFolder & name), sent)
                 Record("Save " & name)

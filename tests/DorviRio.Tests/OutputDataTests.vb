@@ -59,15 +59,17 @@ Public Class OutputDataTests
 
     <Test>
     Public Sub FileDropSendsTheDroppedFileAndAMissingVideoFileGivesTheMessage()
-        Dim data = StationData()
+        Dim data = StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Configuration", "Empty.txt"), "old text"))
         Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         StationMenu(form, "Remote File Drop").PerformClick()
         Dim drop = form.MdiChildren.OfType(Of BeltadorComponents.Video.FileDropForm).Single
         Dim dropped = Path.Combine(folder, "Batch#7 Dropped.txt")
         File.WriteAllText(dropped, "from the dashboard")
-        drop.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(drop, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        File.WriteAllText(Path.Combine(folder, "Empty.txt"), "")
+        drop.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(drop, {New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped, Path.Combine(folder, "Empty.txt")}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Batch#7 Dropped.txt")), [Is].EqualTo("from the dashboard"))
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Empty.txt")), [Is].Empty)
 
         CloseAll()
         form = StartOn(StationData(Sub(d) File.Delete(Path.Combine(d, "Configuration", "Video.xml"))))

@@ -75,6 +75,12 @@ Public Class AdministrationTests
                 grid.BeginEdit(True)
                 grid.EditingControl.Text = "10.0.0.9"
             End If
+            If item.Item1 = "Modbus Administration" Then
+                grid = Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "Device")
+                grid.CurrentCell = grid.Rows(0).Cells("BaudRate")
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "fast"
+            End If
             If item.Item1 = "Watchdog Administration" Then CType(Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "ScanItem").DataSource, DataTable).Rows(0)("Display") = "Watched Serial"
             Dim before = saves().Count
             Click(child, "Save")
@@ -84,6 +90,9 @@ Public Class AdministrationTests
         Assert.That(Descendants(Of TreeView)(form.MdiChildren.OfType(Of AdministrationModbus).Single).Single.Nodes(0).Nodes.Count, [Is].EqualTo(2), "Modbus keeps its device tree")
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "PLC.xml")), Does.Contain("<IP>10.0.0.9</IP>"))
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "ScannerConfig.xml")), Does.Contain("<Display>Watched Serial</Display>"))
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Modbus.xml")), Does.Contain("<BaudRate>9600</BaudRate>"), "a non-number is not saved")
+        StationMenu(form, "Admin Tools", "Administration", "Modbus Administration").PerformClick()
+        Assert.That(form.MdiChildren.OfType(Of AdministrationModbus).Count, [Is].EqualTo(2), "Modbus Administration opens again after its Save")
         StationMenu(form, "Admin Tools", "Administration", "PLC Administration").PerformClick()
         Assert.That(CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of AdministrationPLC).Last).Single.DataSource, DataTable).Rows(0)("IP"), [Is].EqualTo("10.0.0.9"))
         StationMenu(form, "Admin Tools", "Mail").PerformClick()

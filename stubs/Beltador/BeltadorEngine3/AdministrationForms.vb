@@ -252,12 +252,13 @@ Namespace BeltadorEngine3
         ''' <summary>Modbus.xml, with the fields the program reads as numbers typed Integer, so the grid refuses text in them.</summary>
         Protected Overrides Function Files() As Dictionary(Of String, DataSet)
             If data Is Nothing Then
-                Dim text = FromDataPath(data, "Modbus.xml").Values.Single.GetXml
-                data = data.Clone
+                Dim loaded As DataSet = Nothing
+                FromDataPath(loaded, "Modbus.xml")
+                data = loaded.Clone
                 For Each column In data.Tables.Cast(Of DataTable).SelectMany(Function(t) t.Columns.Cast(Of DataColumn))
                     If {"PortType", "DataBits", "StopBits", "Parity", "BaudRate", "SlaveId", "Address", "Length", "ReadInterval"}.Contains(column.ColumnName) Then column.DataType = GetType(Integer)
                 Next
-                data.ReadXml(New StringReader(text), XmlReadMode.IgnoreSchema)
+                data.ReadXml(New StringReader(loaded.GetXml), XmlReadMode.IgnoreSchema)
             End If
             Return FromDataPath(data, "Modbus.xml")
         End Function

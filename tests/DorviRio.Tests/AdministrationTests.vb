@@ -70,17 +70,8 @@ Public Class AdministrationTests
             Assert.That(ShownRows(child), [Is].GreaterThan(0), item.Item1 & " shows the station's file")
             Dim grid = Descendants(Of DataGridView)(child).First
             Assert.That(grid.Rows.Count, [Is].EqualTo(CType(grid.DataSource, DataTable).Rows.Count), item.Item1 & " offers no new row")
-            If item.Item1 = "PLC Administration" Then
-                grid.CurrentCell = grid.Rows(0).Cells("IP")
-                grid.BeginEdit(True)
-                grid.EditingControl.Text = "10.0.0.9"
-            End If
-            If item.Item1 = "Modbus Administration" Then
-                grid = Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "Device")
-                grid.CurrentCell = grid.Rows(0).Cells("BaudRate")
-                grid.BeginEdit(True)
-                grid.EditingControl.Text = "fast"
-            End If
+            If item.Item1 = "PLC Administration" Then TypeInto(child, "PLC", "IP", "10.0.0.9")
+            If item.Item1 = "Modbus Administration" Then TypeInto(child, "Device", "BaudRate", "fast")
             If item.Item1 = "Watchdog Administration" Then CType(Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "ScanItem").DataSource, DataTable).Rows(0)("Display") = "Watched Serial"
             Dim before = saves().Count
             Click(child, "Save")
@@ -97,6 +88,14 @@ Public Class AdministrationTests
         Assert.That(CType(Descendants(Of DataGridView)(form.MdiChildren.OfType(Of AdministrationPLC).Last).Single.DataSource, DataTable).Rows(0)("IP"), [Is].EqualTo("10.0.0.9"))
         StationMenu(form, "Admin Tools", "Mail").PerformClick()
         Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorNotification.MailConfigForm).Single), [Is].GreaterThan(0))
+    End Sub
+
+    ''' <summary>Types a text into the first row's cell of a column in the form's grid of a table, leaving the edit under way.</summary>
+    Private Sub TypeInto(f As Form, table As String, column As String, text As String)
+        Dim grid = Descendants(Of DataGridView)(f).Single(Function(g) g.Name = table)
+        grid.CurrentCell = grid.Rows(0).Cells(column)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = text
     End Sub
 
     <Test>

@@ -291,11 +291,12 @@ Partial Public Class DorviRio
 
         For Each kvpSystem As KeyValuePair(Of BeltadorSystem, ToolStripMenuItem) In systems
             Dim oSystem As BeltadorSystem = kvpSystem.Key
-            Dim existingMenuItem As ToolStripMenuItem = kvpSystem.Value
+            For Each existingMenuItem As ToolStripMenuItem In SystemMenuItems(oSystem).Union({kvpSystem.Value})
 
-            existingMenuItem.Text = "    " & oSystem.Display
-            existingMenuItem.Image = CType(IIf(oSystem.Online, imgGreenDot, imgRedDot), Image)
-            existingMenuItem.Tag = oSystem
+                existingMenuItem.Text = "    " & oSystem.Display
+                existingMenuItem.Image = CType(IIf(oSystem.Online, imgGreenDot, imgRedDot), Image)
+                existingMenuItem.Tag = oSystem
+            Next
 
         Next kvpSystem
     End Sub

@@ -29,6 +29,7 @@ Public Class SystemsMenuTests
     <Test>
     Public Sub SystemDetailsEditsTheSystemAndCancelKeepsItsName()
         Dim form = Start()
+        JoinGroup(form, "Line A", "Charger 1", addGroup:=True)
         AnswerSystemForm("Cancel")
         MenuItem(form, "Systems", "Groupings", "Charger 1", "System Details").PerformClick()
         Assert.That(GetInstance.Systems(0).Display, [Is].EqualTo("Charger 1"))
@@ -36,6 +37,8 @@ Public Class SystemsMenuTests
         AnswerSystemForm("OK", "Display", "Renamed")
         MenuItem(form, "Systems", "Groupings", "Charger 1", "System Details").PerformClick()
         Assert.That(SavedSystems, [Is].EqualTo({"Renamed"}))
+        MenuItem(form, "Systems").ShowDropDown()
+        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.Member("Renamed").And.No.Member("Charger 1"), "the group's item is renamed")
     End Sub
 
     <Test>

@@ -152,15 +152,15 @@ Partial Public Class DorviRio
                 CType(GroupingsToolStripMenuItem.DropDownItems(i).Tag, BeltadorSystemGroup).Systems.Remove(s)
                 CType(menuGroup.OwnerItem, ToolStripMenuItem).DropDownItems.Remove(menuGroup)
                 For j = 0 To GroupingsToolStripMenuItem.DropDownItems.Count - 1
-                    If GroupingsToolStripMenuItem.DropDownItems(j).Tag Is menuGroup.Tag Then Exit For
-                    GroupingsToolStripMenuItem.DropDownItems.Add(menuGroup)
-                    For k As Integer = 0 To CType(menuGroup, ToolStripDropDownItem).DropDownItems.Count - 1
-                        If CType(menuGroup, ToolStripDropDownItem).DropDownItems(k).Text.ToUpper = "REMOVE FROM THIS GROUPING" Then
-                            CType(menuGroup, ToolStripDropDownItem).DropDownItems.RemoveAt(k)
-                            AddRemoveFromDashboard(menuGroup)
-                            Exit Sub
-                        End If
-                    Next
+                    If GroupingsToolStripMenuItem.DropDownItems(j).Tag Is menuGroup.Tag Then Exit Sub
+                Next
+                GroupingsToolStripMenuItem.DropDownItems.Add(menuGroup)
+                For k As Integer = 0 To CType(menuGroup, ToolStripDropDownItem).DropDownItems.Count - 1
+                    If CType(menuGroup, ToolStripDropDownItem).DropDownItems(k).Text.ToUpper = "REMOVE FROM THIS GROUPING" Then
+                        CType(menuGroup, ToolStripDropDownItem).DropDownItems.RemoveAt(k)
+                        AddRemoveFromDashboard(menuGroup)
+                        Exit Sub
+                    End If
                 Next
             End If
         Next

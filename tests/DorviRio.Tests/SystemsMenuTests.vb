@@ -81,6 +81,9 @@ Public Class SystemsMenuTests
         form.Dispose()
         form = MainForm()
         Assert.That(Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Count, [Is].EqualTo(1), "a system in two groups still starts")
+        MenuItem(form, "Systems", "Groupings", "Charger 1", "Remove from this Grouping").PerformClick()
+        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Count(Function(i) i.Text.Trim = "Charger 1"), [Is].EqualTo(1), "under the other group only, not under Ungrouped Systems")
+        JoinGroup(form, "Line B", "Charger 1")
         MenuItem(form, "Systems", "Groupings", "Line C", "Delete This Group").PerformClick()
 
         form.Dispose()

@@ -72,6 +72,7 @@ Public Class AdministrationTests
             Assert.That(grid.Rows.Count, [Is].EqualTo(CType(grid.DataSource, DataTable).Rows.Count), item.Item1 & " offers no new row")
             If item.Item1 = "PLC Administration" Then TypeInto(child, "PLC", "IP", "10.0.0.9")
             If item.Item1 = "Modbus Administration" Then TypeInto(child, "Device", "BaudRate", "fast")
+            If item.Item1 = "Modbus Administration" Then TypeInto(child, "Register", "Address", "70000")
             If item.Item1 = "Watchdog Administration" Then CType(Descendants(Of DataGridView)(child).Single(Function(g) g.Name = "ScanItem").DataSource, DataTable).Rows(0)("Display") = "Watched Serial"
             Dim before = saves().Count
             Click(child, "Save")
@@ -82,6 +83,7 @@ Public Class AdministrationTests
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "PLC.xml")), Does.Contain("<IP>10.0.0.9</IP>"))
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "ScannerConfig.xml")), Does.Contain("<Display>Watched Serial</Display>"))
         Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Modbus.xml")), Does.Contain("<BaudRate>9600</BaudRate>"), "a non-number is not saved")
+        Assert.That(File.ReadAllText(Path.Combine(data, "Configuration", "Modbus.xml")), Does.Contain("<Address>40001</Address>"), "nor an address the program can't read")
         StationMenu(form, "Admin Tools", "Administration", "Modbus Administration").PerformClick()
         Assert.That(form.MdiChildren.OfType(Of AdministrationModbus).Count, [Is].EqualTo(2), "Modbus Administration opens again after its Save")
         StationMenu(form, "Admin Tools", "Administration", "PLC Administration").PerformClick()
@@ -90,9 +92,10 @@ Public Class AdministrationTests
         Assert.That(ShownRows(form.MdiChildren.OfType(Of BeltadorNotification.MailConfigForm).Single), [Is].GreaterThan(0))
     End Sub
 
-    ''' <summary>Types a text into the first row's cell of a column in the form's grid of a table, leaving the edit under way.</summary>
+    ''' <summary>Types a text into the first row's cell of a column in the form's grid of a table, on its tab, leaving the edit under way.</summary>
     Private Sub TypeInto(f As Form, table As String, column As String, text As String)
         Dim grid = Descendants(Of DataGridView)(f).Single(Function(g) g.Name = table)
+        CType(grid.Parent.Parent, TabControl).SelectedTab = CType(grid.Parent, TabPage)
         grid.CurrentCell = grid.Rows(0).Cells(column)
         grid.BeginEdit(True)
         grid.EditingControl.Text = text

@@ -249,14 +249,14 @@ Namespace BeltadorEngine3
             Text = "Modbus"
             Me.devices = devices
         End Sub
-        ''' <summary>Modbus.xml, with the fields the program reads as numbers typed Integer, so the grid refuses text in them.</summary>
+        ''' <summary>Modbus.xml, with the fields the program reads as numbers typed Integer (Address UShort, as the program reads it), so the grid refuses what the program can't read.</summary>
         Protected Overrides Function Files() As Dictionary(Of String, DataSet)
             If data Is Nothing Then
                 Dim loaded As DataSet = Nothing
                 FromDataPath(loaded, "Modbus.xml")
                 data = loaded.Clone
                 For Each column In data.Tables.Cast(Of DataTable).SelectMany(Function(t) t.Columns.Cast(Of DataColumn))
-                    If {"PortType", "DataBits", "StopBits", "Parity", "BaudRate", "SlaveId", "Address", "Length", "ReadInterval"}.Contains(column.ColumnName) Then column.DataType = GetType(Integer)
+                    If {"PortType", "DataBits", "StopBits", "Parity", "BaudRate", "SlaveId", "Address", "Length", "ReadInterval"}.Contains(column.ColumnName) Then column.DataType = If(column.ColumnName = "Address", GetType(UShort), GetType(Integer))
                 Next
                 data.ReadXml(New StringReader(loaded.GetXml), XmlReadMode.IgnoreSchema)
             End If

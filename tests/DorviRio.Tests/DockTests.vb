@@ -50,6 +50,6 @@ Public Class DockTests
         multiMenu.Single(Function(i) i.Text = "Remove Systems").PerformClick()
         Assert.That(Descendants(Of SystemDockPanel)(form).Select(Function(t) t.system.Display), [Is].EqualTo({tiles(1).system.Display}))
         Assert.That(SavedSystems, [Is].EqualTo({tiles(1).system.Display}))
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.No.Member(tiles(0).system.Display).And.No.Member(tiles(2).system.Display))
+        Assert.That(GroupingsTexts(form), Has.No.Member(tiles(0).system.Display).And.No.Member(tiles(2).system.Display))
     End Sub
 End Class

@@ -223,6 +223,11 @@ Public Module Harness
         Return result
     End Function
 
+    ''' <summary>The texts (trimmed) of the items under Systems > Groupings.</summary>
+    Public Function GroupingsTexts(form As Form) As IEnumerable(Of String)
+        Return MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim)
+    End Function
+
     ''' <summary>A menu item by the path of its texts (trimmed), from the form's menu strip.</summary>
     Public Function MenuItem(form As Form, ParamArray path As String()) As ToolStripMenuItem
         Dim items As ToolStripItemCollection = form.MainMenuStrip.Items

@@ -37,9 +37,9 @@ Public Class PerSystemMenuTests
         Descendants(Of SystemDockPanel)(form).Single(Function(t) t.system.Display = "Second").ContextMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(i) i.Text = "Remove from Dashboard").PerformClick()
         Assert.That(Descendants(Of SystemDockPanel)(form).Select(Function(t) t.system.Display), [Is].EqualTo({"Charger 1"}))
         Assert.That(SavedSystems, [Is].EqualTo({"Charger 1"}))
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.No.Member("Second"), "nor under either group")
+        Assert.That(GroupingsTexts(form), Has.No.Member("Second"), "nor under either group")
         JoinGroup(form, "Line A", "Charger 1")
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.Member("Charger 1").And.No.Member("Second"), "another Edit Group Members leaves it out")
+        Assert.That(GroupingsTexts(form), Has.Member("Charger 1").And.No.Member("Second"), "another Edit Group Members leaves it out")
         Assert.That(File.ReadAllText(folder & "SystemGroups.xml"), Does.Not.Contain(second))
     End Sub
 

@@ -38,7 +38,7 @@ Public Class SystemsMenuTests
         MenuItem(form, "Systems", "Groupings", "Charger 1", "System Details").PerformClick()
         Assert.That(SavedSystems, [Is].EqualTo({"Renamed"}))
         MenuItem(form, "Systems").ShowDropDown()
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text.Trim), Has.Member("Renamed").And.No.Member("Charger 1"), "the group's item is renamed")
+        Assert.That(GroupingsTexts(form), Has.Member("Renamed").And.No.Member("Charger 1"), "the group's item is renamed")
     End Sub
 
     <Test>
@@ -82,7 +82,7 @@ Public Class SystemsMenuTests
         form = MainForm()
         Assert.That(Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form).Count, [Is].EqualTo(1), "a system in two groups still starts")
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Remove from this Grouping").PerformClick()
-        Assert.That(MenuItem(form, "Systems", "Groupings").DropDownItems.Cast(Of ToolStripItem).Count(Function(i) i.Text.Trim = "Charger 1"), [Is].EqualTo(1), "under the other group only, not under Ungrouped Systems")
+        Assert.That(GroupingsTexts(form).Count(Function(t) t = "Charger 1"), [Is].EqualTo(1), "under the other group only, not under Ungrouped Systems")
         JoinGroup(form, "Line B", "Charger 1")
         MenuItem(form, "Systems", "Groupings", "Line C", "Delete This Group").PerformClick()
 

@@ -148,13 +148,14 @@ Partial Public Class DorviRio
             If sdp.isSelected Then
                 Dim ds As DataservNeighborhood.DataservSystem = sdp.system
 
+                If Not Await DashboardGlobal.CheckSecurity(ds, "RestartAndUpdate", Me) Then Continue For
                 dsResponse = New DataSet
                 dsResponse.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""DataServ_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
                 Try
                     dsResponse.ReadXml("http://" & ds.HostToRead & ":" & ds.ListenPort & "/Restart?KillHMI=true&UpdateStaged=false&ZipFile=false")
                     Console.WriteLine(dsResponse.Tables(0).Rows(0).Item("ObjectData"))
                 Catch ex As Exception
-                    Console.WriteLine("FAIL")
+                    MsgBox("Restart of '" & ds.Display & "' failed: " & ex.Message, MsgBoxStyle.Exclamation, "Restart Failure")
                 End Try
 
                 sdp.isSelected = False

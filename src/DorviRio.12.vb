@@ -15,6 +15,7 @@ Partial Public Class DorviRio
 
                 Dim tmpHost As BeltadorNeighborhood.BeltadorSystem = entry.system
 
+                If Not Await CheckSecurity(tmpHost, "RestartAndUpdate", Me) Then Continue For
                 Dim tmpX As New DataSet
                 tmpX.ReadXmlSchema(New IO.StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
                 Try
@@ -22,7 +23,7 @@ Partial Public Class DorviRio
                     tmpX.ReadXml("http://" & tmpHost.HostToRead & ":" & tmpHost.ListenPort & "/Restart?KillHMI=true&UpdateStaged=false&ZipFile=false")
                     Console.WriteLine(tmpX.Tables(0).Rows(0).Item("ObjectData"))
                 Catch ex As Exception
-                    Console.WriteLine("FAIL")
+                    MsgBox("Restart of '" & tmpHost.Display & "' failed: " & ex.Message, MsgBoxStyle.Exclamation, "Restart Failure")
                 End Try
 
                 entry.isSelected = False

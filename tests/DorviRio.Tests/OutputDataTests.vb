@@ -20,9 +20,15 @@ Public Class OutputDataTests
             Dim tiles = Descendants(Of SystemDockPanel)(form)
             Dim tile = tiles.Single(Function(t) t.system.Display = "Charger 1")
             Dim multiMenu = CType(tile.Tag, ContextMenuStrip).Items.Cast(Of ToolStripItem)
+            Dim log = Path.Combine(data, "Requests.log")
             tile.isSelected = True
+            SignIn("operator")
+            AnswerMessage()
             multiMenu.Single(Function(i) i.Text = "Restart Selected").PerformClick()
-            Assert.That(File.ReadAllText(Path.Combine(data, "Requests.log")), Does.Contain("Restart KillHMI=true"))
+            Assert.That(Not File.Exists(log) OrElse Not File.ReadAllText(log).Contains("Restart KillHMI=true"), "not restarted for a user without the right")
+            SignIn("admin")
+            multiMenu.Single(Function(i) i.Text = "Restart Selected").PerformClick()
+            Assert.That(File.ReadAllText(log), Does.Contain("Restart KillHMI=true"))
 
             Dim saved = FilesFolder(tile.system)
             If Directory.Exists(saved) Then Directory.Delete(saved, True)
@@ -44,10 +50,12 @@ Public Class OutputDataTests
 
     <Test>
     Public Sub EngineLogShowsTheNewestLogEachTimeItIsAsked()
-        Dim form = StartOn(StationData(Sub(d)
-                                           File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261213.log"), Now.AddDays(-2))
-                                           File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261214.log"), Now.AddDays(-1))
-                                       End Sub))
+        Dim data = StationData(Sub(d)
+                                   File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261213.log"), Now.AddDays(-2))
+                                   File.SetLastWriteTime(Path.Combine(d, "Configuration", "Log", "Engine_20261214.log"), Now.AddDays(-1))
+                                   File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Charger 1</Name><Version>4.0.0</Version></STATION>")
+                               End Sub)
+        Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         Dim logs = Function() form.MdiChildren.OfType(Of BeltadorEngine3.LogForm).Where(Function(l) Descendants(Of TextBox)(l).Any).Select(Function(l) Descendants(Of TextBox)(l).Single.Text)
         For i = 1 To 3
@@ -55,6 +63,11 @@ Public Class OutputDataTests
         Next
         Assert.That(WaitFor(Function() logs().Count = 3, 20), "each fetch gives its connection back")
         Assert.That(logs(), Has.All.Contain("1000000043").And.All.Not.Contain("1000000041"))
+
+        Array.ForEach(Directory.GetFiles(Path.Combine(data, "Configuration", "Log")), AddressOf File.Delete)
+        Dim told = AnswerMessage()
+        StationMenu(form, "View Engine Log").PerformClick()
+        Assert.That(WaitFor(Function() told() IsNot Nothing) AndAlso told().StartsWith("Failed to get the current log file"), "an empty log folder is told")
     End Sub
 
     <Test>

@@ -217,7 +217,7 @@ Partial Public Class DorviRio
             FileToRetreive.Save(System.AppDomain.CurrentDomain.BaseDirectory & "Files\" & dst.HostName.Trim() & "_" & dst.ListenPort & "\Log\" & FileToRetreive.Name)
             Return System.AppDomain.CurrentDomain.BaseDirectory & "Files\" & dst.HostName.Trim() & "_" & dst.ListenPort & "\Log\" & FileToRetreive.Name
         Catch ex As Exception
-
+            MsgBox("Failed to get the current log file: " & ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
         End Try
     End Function
 
@@ -301,6 +301,7 @@ Partial Public Class DorviRio
             Dim menu As New ToolStripMenuItem
             menu.Text = "    " & s.Display
             menu.Image = IIf(s.Online, Mod_DashboardMain.imgGreenDot, Mod_DashboardMain.imgRedDot)
+            RemoveHandler s.OnlineStateChanged, AddressOf UpdateSystemState
             AddHandler s.OnlineStateChanged, AddressOf UpdateSystemState
             menu.Tag = s
             AddSystemDropdowns(menu, True) 'send true to add mbr functions like (remove from group);

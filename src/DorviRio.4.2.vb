@@ -146,6 +146,7 @@ Partial Public Class DorviRio
                 Return AppDomain.CurrentDomain.BaseDirectory & "Files\" & dst.HostName.Trim & "_" & dst.ListenPort & "\Log\" & fetchedfile.Name
             End With
         Catch ex As Exception
+            MsgBox("Failed to get the current log file: " & ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
         End Try
     End Function
     Private Async Sub ShowLog(sender As Object, e As EventArgs)

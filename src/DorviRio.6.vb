@@ -47,13 +47,12 @@ Partial Public Class DorviRio
             ' RecordViewer.Repo is assigned before the load starts and before the viewer is
             ' created, so the viewer finds the repository for this station.
             RecordViewer.Repo = GetSnifferTestsRepo(system)
-            ' Load runs on a thread pool thread and is not awaited, so the viewer can open before
-            ' the repository finishes loading. Exceptions thrown by Load are not caught by this
-            ' Try.
+            ' Load runs on a thread pool thread and is awaited, so the viewer opens once the
+            ' repository has loaded, and an exception thrown by Load is shown by the Catch.
             Dim fnLoad As Action = Sub()
                                        RecordViewer.Repo.Load()
                                    End Sub
-            Task.Run(fnLoad)
+            Await Task.Run(fnLoad)
             Dim f As New ResultsViewer(system.HostToRead, system.ListenPort)
 
             ' A WPF window shown modelessly from a Windows Forms message loop needs this so that
@@ -98,11 +97,10 @@ Partial Public Class DorviRio
 
         system = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem)
 
-        ' Only the Build component of the version is compared, so the major and minor parts never
-        ' change the result. "3.0.1" gives Build 1 and is refused, and "3.0.2" gives Build 2 and
-        ' passes. A two-part string such as "3.0" has Build -1 and is refused. A string that
-        ' System.Version can't parse throws here.
-        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion).Build < 2) Then
+        ' The whole version is compared: "3.0.1" is refused, and "3.0.2" or "4.0.0" passes. A
+        ' two-part string such as "3.0" has Build -1 and is refused. A string that System.Version
+        ' can't parse throws here.
+        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion) < New System.Version(3, 0, 2)) Then
             MsgBox("This feature is not supported before version 3.0.2!")
             Return
         End If

@@ -37,9 +37,9 @@ Partial Public Class DorviRio
 
 
             RecordViewer.Repo = Me.GetSnifferTestsRepo(DS)
-            ' The load runs on a pool thread and is not awaited, so the viewer opens while loading
-            ' may still be running. An exception thrown by Load does not reach the Catch below.
-            Task.Run(Sub() RecordViewer.Repo.Load())
+            ' The load runs on a pool thread and is awaited, so the viewer opens once it is done,
+            ' and an exception thrown by Load reaches the Catch below.
+            Await Task.Run(Sub() RecordViewer.Repo.Load())
 
             Dim rr As ResultsViewer = New ResultsViewer(DS.HostToRead, DS.ListenPort)
 
@@ -114,7 +114,7 @@ Partial Public Class DorviRio
             logForm.LoadLogFiles(Nothing, {Filename})
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub

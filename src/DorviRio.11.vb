@@ -150,9 +150,10 @@ Partial Public Class DorviRio
                 myNotificationRules = New BeltadorNotification.RuleConfigForm_Remote(directoryPath)
                 myNotificationRules.MdiParent = Me
                 ' The constructor can leave the form disposed or flagged with ErrorClose. In
-                ' either case it is not shown and no message is given, which also keeps Show from
-                ' running on a disposed form.
+                ' either case it is disposed, not shown, and no message is given, which also keeps
+                ' Show from running on a disposed form.
                 If (myNotificationRules Is Nothing) OrElse myNotificationRules.IsDisposed OrElse (myNotificationRules.ErrorClose) Then
+                    myNotificationRules?.Dispose()
                 Else
                     myNotificationRules.Show()
                 End If

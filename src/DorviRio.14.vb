@@ -107,8 +107,9 @@ Partial Public Class DorviRio
             Dim drc As DataRowCollection = ds.Tables("Response").Rows
 
             If drc IsNot Nothing And drc.Count > 0 Then
-                Dim ob = BeltadorEngine3.[Global].Functions.DeserializeFromBase64(CStr(drc(0).Item("ObjectData")))
+                Dim ob As Object = Nothing
                 If drc(0).Item("ObjectClass").Equals("BeltadorEngine3.Components.Tags.TagList") Then
+                    ob = BeltadorEngine3.[Global].Functions.DeserializeFromBase64(CStr(drc(0).Item("ObjectData")))
                     If Me.InvokeRequired Then
                         BeginInvoke(Sub()
                                         SuspendLayout()

@@ -142,10 +142,10 @@ Partial Public Class DorviRio
 
     Private Sub CheckForMenuItemUpdates(mnu As ToolStripMenuItem)
 
-        ThreadPool.QueueUserWorkItem(
+        BeginInvoke(New MethodInvoker(
             Sub()
-                ' mnu.Tag must hold a BeltadorSystem. This runs on a thread pool thread, outside
-                ' the Try in UpdateSystemState.
+                ' mnu.Tag must hold a BeltadorSystem. This runs on the UI thread, outside the Try
+                ' in UpdateSystemState.
                 Dim sys As BeltadorSystem = DirectCast(mnu.Tag, BeltadorSystem)
 
                 If Not sys.Online Then
@@ -153,6 +153,7 @@ Partial Public Class DorviRio
                     mnu.Enabled = False
                     Exit Sub
                 End If
+                mnu.Enabled = True
 
                 Dim item As ToolStripItem = mnu
 
@@ -175,7 +176,7 @@ Partial Public Class DorviRio
 
                 item.Visible = True
 
-            End Sub)
+            End Sub))
 
     End Sub
 

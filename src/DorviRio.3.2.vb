@@ -309,7 +309,7 @@ Partial Public Class DorviRio
   Private Function GetSnifferTestsRepo(mySystem As BeltadorSystem) As SnifferTestHttpRepo
     If snifferTestsRepo Is Nothing Then
       Return GetUpdatedSnifferTestsRepo(mySystem)
-    ElseIf snifferTestsHostName <> mySystem.IP Then
+    ElseIf snifferTestsHostName <> mySystem.HostToRead Then
       Return GetUpdatedSnifferTestsRepo(mySystem)
     ElseIf snifferTestsListenPort <> mySystem.ListenPort Then
       Return GetUpdatedSnifferTestsRepo(mySystem)
@@ -319,13 +319,13 @@ Partial Public Class DorviRio
   End Function
 
   Private Function GetUpdatedSnifferTestsRepo(mySystem As BeltadorSystem) As SnifferTestHttpRepo
-    ' The host and port are stored before the repo is built, and later calls compare against them.
-    snifferTestsHostName = mySystem.HostToRead
-    snifferTestsListenPort = mySystem.ListenPort
     ' ListenPort is a string, so CUShort must parse it and it must fit 0 to 65535. For example,
     ' "8080" becomes 8080. A non-numeric or out-of-range port throws here, before the new repo is
     ' assigned.
     snifferTestsRepo = New SnifferTestHttpRepo(mySystem.HostToRead, CUShort(mySystem.ListenPort))
+    ' The host and port are stored once the repo is built, and later calls compare against them.
+    snifferTestsHostName = mySystem.HostToRead
+    snifferTestsListenPort = mySystem.ListenPort
     ' Any failure while reading the environment item is swallowed. The repo is still returned, and
     ' FileSharePath keeps whatever value it had.
     Try

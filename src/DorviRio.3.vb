@@ -73,7 +73,7 @@ Partial Public Class DorviRio
             dock.BeginInvoke(
                 New MethodInvoker(
                     Sub()
-                        dock.MainMenu.Items.RemoveByKey(dock.MainMenu.Items.IndexOfKey("Backup"))
+                        dock.MainMenu.Items.RemoveByKey("Backup")
                     End Sub
                 )
             )
@@ -394,10 +394,10 @@ Partial Public Class DorviRio
             If di.Exists Then
                 di.Delete(True)
             End If
-            Dim ToastNotification As New ToastNotification(Me, "Caches deleted!")
-            ToastNotification.SetType(NotificationType.Informative)
-            ToastManager.AddToast(ToastNotification)
         Next
+        Dim ToastNotification As New ToastNotification(Me, "Caches deleted!")
+        ToastNotification.SetType(NotificationType.Informative)
+        ToastManager.AddToast(ToastNotification)
     End Sub
 
     Private Sub ClearRemoteCache(sys As BeltadorSystem)

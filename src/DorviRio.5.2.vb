@@ -69,6 +69,7 @@ Partial Public Class DorviRio
             Dim tsmiSystem As New ToolStripMenuItem
             tsmiSystem.Text = "    " & ds.Display
             tsmiSystem.Image = IIf(ds.Online, imgGreenDot, imgRedDot)
+            RemoveHandler ds.OnlineStateChanged, AddressOf UpdateSystemState
             AddHandler ds.OnlineStateChanged, AddressOf UpdateSystemState
 
             tsmiSystem.Tag = ds
@@ -444,7 +445,7 @@ Partial Public Class DorviRio
         'find index of group 'separator' in tab strip
         For I As Integer = GroupingsToolStripMenuItem.DropDownItems.IndexOf(tsmiGroupDropdown) To 2 Step -1
             If TypeOf (GroupingsToolStripMenuItem.DropDownItems(I).Tag) Is BeltadorSystemGroup Then
-                BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.SystemGroups.Remove(CType(GroupingsToolStripMenuItem.DropDownItems(I).Tag, BeltadorSystemGroup))
+                CType(GroupingsToolStripMenuItem.DropDownItems(I).Tag, BeltadorSystemGroup).Systems.Remove(ds)
                 'should result in the removal of the group drop down item from it's parent
                 CType(CType(tsmiGroupDropdown, ToolStripMenuItem).OwnerItem, ToolStripMenuItem).DropDownItems.Remove(tsmiGroupDropdown)
 

@@ -342,11 +342,10 @@ Partial Public Class DorviRio
         If dir.Exists Then
           dir.Delete(True)
         End If
-        Dim toast As New ToastNotification(Me, "Caches deleted!")
-        toast.SetType(BeltadorComponents.Toasts.NotificationType.Informative)
-        BeltadorComponents.Toasts.ToastManager.AddToast(toast)
-
       Next
+      Dim toast As New ToastNotification(Me, "Caches deleted!")
+      toast.SetType(BeltadorComponents.Toasts.NotificationType.Informative)
+      BeltadorComponents.Toasts.ToastManager.AddToast(toast)
     End Sub
 
     Private Sub LoadConfigurationFileToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LoadConfigurationFileToolStripMenuItem.Click

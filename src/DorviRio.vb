@@ -370,7 +370,7 @@ Partial Public Class DorviRio
     Private Function GetSnifferTestsRepo(ByVal mySystem As BeltadorNeighborhood.BeltadorSystem) As SnifferTestHttpRepo
 
         If snifferTestsRepo Is Nothing Then Return GetUpdatedSnifferTestsRepo(mySystem)
-        If Not snifferTestsHostName = mySystem.IP Then Return GetUpdatedSnifferTestsRepo(mySystem)
+        If Not snifferTestsHostName = mySystem.HostToRead Then Return GetUpdatedSnifferTestsRepo(mySystem)
         If Not snifferTestsListenPort = mySystem.ListenPort Then Return GetUpdatedSnifferTestsRepo(mySystem)
 
         Return snifferTestsRepo
@@ -382,11 +382,11 @@ Partial Public Class DorviRio
     ''' instance is only dropped, so anything still holding it keeps using the old host.
     ''' </summary>
     Private Function GetUpdatedSnifferTestsRepo(ByVal mySystem As BeltadorNeighborhood.BeltadorSystem) As SnifferTestHttpRepo
+        ' CUShort needs ListenPort to be a whole number from 0 to 65535, or it throws. The host
+        ' and port fields are set after this line, so they keep the cached connection's if it throws.
+        snifferTestsRepo = New SnifferTestHttpRepo(mySystem.HostToRead, CUShort(mySystem.ListenPort))
         snifferTestsHostName = mySystem.HostToRead
         snifferTestsListenPort = mySystem.ListenPort
-        ' CUShort needs ListenPort to be a whole number from 0 to 65535, or it throws. The host
-        ' and port fields are set before this line, so they are already overwritten if it throws.
-        snifferTestsRepo = New SnifferTestHttpRepo(mySystem.HostToRead, CUShort(mySystem.ListenPort))
 
         ' Any failure while reading the environment item is swallowed. The new connection is
         ' already cached by then and keeps the FileSharePath it was built with.

@@ -79,9 +79,9 @@ Public Class GroupForm
                 sGroups &= ","
             End If
         Next
-        ' With no selected systems sGroups stays empty, and Split then returns one empty element
-        ' rather than an empty array.
-        Dim sGroupArray() As String = Split(sGroups, ",")
+        ' With no selected systems sGroups stays empty, and the array is empty (Split would give
+        ' one empty element).
+        Dim sGroupArray() As String = If(sGroups = "", {}, Split(sGroups, ","))
         RaiseEvent GroupSettingsAccepted(Me, grpSystemGroup, sGroupArray)
     End Sub
 End Class

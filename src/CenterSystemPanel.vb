@@ -43,9 +43,8 @@ Public Class CenterSystemPanel
         Set(value As SystemDockPanel)
             ' Selecting the dock that is already shown does nothing.
             If Not currentDock Is value Then
-                ' Only the Seconds component of the elapsed time is compared, so a change
-                ' arriving less than a second after the last one returns here.
-                If Date.Now.Subtract(LastSet).Seconds < 1 Then
+                ' A change arriving less than a second after the last one returns here.
+                If Date.Now.Subtract(LastSet).TotalSeconds < 1 Then
                     Return
                 End If
                 LastSet = Now
@@ -58,12 +57,11 @@ Public Class CenterSystemPanel
                     cpuchart?.Dispose()
                     ramChart?.Dispose()
                 Else
-                    ' Only the Build part of the version is checked. "3.0.7" gives 7 and hides
-                    ' the panel, "3.0.12" gives 12 and passes, and "3.0" gives -1 and hides
-                    ' it.
+                    ' The whole version is compared with 3.0.8. "3.0.7" hides the panel,
+                    ' "3.0.12" and "4.0.0" pass, and "3.0" hides it.
                     If Not value Is Nothing AndAlso value.system.Online Then
                         Dim versionText = value.system.AssemblyVersion
-                        If String.IsNullOrEmpty(versionText) OrElse New Version(versionText).Build < 8 Then
+                        If String.IsNullOrEmpty(versionText) OrElse New Version(versionText) < New Version(3, 0, 8) Then
                             Console.WriteLine("Less than 3.0.8 not supported for CPU/MEM performance.")
                             Me.Visible = False
                             Return
@@ -85,7 +83,7 @@ Public Class CenterSystemPanel
                     Sub()
                         If currentDock.system.Online Then
                             Dim versionText = currentDock.system.AssemblyVersion
-                            If String.IsNullOrEmpty(versionText) OrElse New Version(versionText).Build < 8 Then
+                            If String.IsNullOrEmpty(versionText) OrElse New Version(versionText) < New Version(3, 0, 8) Then
                                 Console.WriteLine("Less than 3.0.8 not supported for CPU/MEM performance.")
                                 Invoke(Sub()
                                            Me.Visible = False

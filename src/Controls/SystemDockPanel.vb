@@ -30,6 +30,8 @@ Public Class SystemDockPanel
     Private client As TcpClient
     Private ready As Boolean = False
     Private imageGraphics As Graphics
+    ''' <summary>Held while the cached image is drawn into (screen loop) or drawn (paint).</summary>
+    Private ReadOnly imageLock As New Object
     Private cachedImage As Image
     Public system As BeltadorSystem
     Private consecutiveFails As Object = 0
@@ -123,10 +125,12 @@ Public Class SystemDockPanel
                 Else
                     Dim panelBounds As New Rectangle(0, 0, Width, Height)
                     .FillRectangle(DarkBrush, panelBounds)
-                    .DrawImageUnscaled(cachedImage, Width / 2 - cachedImage.Width / 2, Height / 2 - cachedImage.Height / 2)
+                    SyncLock imageLock
+                        .DrawImageUnscaled(cachedImage, Width / 2 - cachedImage.Width / 2, Height / 2 - cachedImage.Height / 2)
+                    End SyncLock
                     .FillRectangle(DarkBrush, captionBounds)
                     .DrawString(system.Display & If(backwardsCompatibility, "*", ""), SmallFont, WhiteBrush, captionBounds, TextFormat)
-                    If showInfo Then
+                    If showInfo AndAlso PerformanceClient IsNot Nothing Then
                         Dim infoBounds As New Rectangle(0, Height - 20, Width, 20)
                         .FillRectangle(DarkBrush, infoBounds)
                         .DrawString("Response Time: " & ping, SmallerFont, WhiteBrush, infoBounds, TextFormat)
@@ -230,12 +234,12 @@ Public Class SystemDockPanel
         If Width < 15 Or system.WorkingOffline Then Return
         Try
             Dim asmVer = GetVersion()
-            If Not IgnoreVersion AndAlso asmVer.Build < 2 Then
+            If Not IgnoreVersion AndAlso asmVer < New Version(3, 0, 2) Then
                 backwardsCompatibility = True
                 Return
             End If
             Me.RequestScreen()
-            If asmVer.Build < 6 AndAlso (asmVer.Build > 1 Or IgnoreVersion) Then
+            If asmVer < New Version(3, 0, 6) AndAlso (asmVer >= New Version(3, 0, 2) Or IgnoreVersion) Then
                 Try
                     client.ReceiveBufferSize = 1131072
                     Dim sw As Stopwatch = Stopwatch.StartNew
@@ -248,9 +252,13 @@ Public Class SystemDockPanel
                     If client.Available > 0 Then
                         sw.Stop()
                         ping = sw.ElapsedMilliseconds
-                        Dim buffer = New Byte(client.Available - 1) {}
-                        client.GetStream.Read(buffer, 0, buffer.Length)
-                        incommingBuffer &= Encoding.UTF8.GetString(buffer)
+                        ' A large answer comes in several segments: read until its end is in.
+                        Do
+                            Dim buffer = New Byte(Math.Max(client.Available, 1) - 1) {}
+                            Dim count = client.GetStream.Read(buffer, 0, buffer.Length)
+                            If count = 0 Then Exit Do
+                            incommingBuffer &= Encoding.UTF8.GetString(buffer, 0, count)
+                        Loop Until incommingBuffer.IndexOf(vbCrLf & vbCrLf) > -1
                         If incommingBuffer.IndexOf(vbCrLf & vbCrLf) > -1 Then
                             ParseIncomming(incommingBuffer)
                         End If
@@ -262,7 +270,7 @@ Public Class SystemDockPanel
                     consecutiveFails += 1
                 End Try
             Else
-                If asmVer.Build >= 6 Then
+                If asmVer >= New Version(3, 0, 6) Then
                     If client Is Nothing OrElse client.GetStream Is Nothing OrElse Not client.GetStream.DataAvailable Then Return
                     Dim br As New BinaryReader(client.GetStream)
                     Dim dataLength = br.ReadInt32
@@ -302,7 +310,9 @@ Public Class SystemDockPanel
                     Dim sc As SectorCollection = DirectCast(objectData, SectorCollection)
                     For Each s As Sector In sc
                         Try
-                            imageGraphics.DrawImage(s.Image, s.Bounds.Location)
+                            SyncLock imageLock
+                                imageGraphics.DrawImage(s.Image, s.Bounds.Location)
+                            End SyncLock
                         Catch ex As Exception
                             MsgBox(ex.Message)
                         End Try

@@ -60,10 +60,11 @@ Public Class LiveViewTests
         Dim oldPort As Integer
         Dim old = StartStation(oldPort, StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Old</Name><Version>3.0.7</Version></STATION>")))
         Try
-            Dim form = Start(Tuple.Create("Old", oldPort))
+            Dim form = StartOn(StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Charger 1</Name><Version>4.0.0</Version></STATION>")), Tuple.Create("Old", oldPort))
             Dim tiles = Descendants(Of Global.DorviRio.Controls.SystemDockPanel)(form)
             Dim tile = tiles.Single(Function(t) t.system.Display = "Charger 1")
             Assert.That(WaitFor(Function() tile.PerformanceClient.MemoryData.Count >= 2 AndAlso tiles.All(Function(t) t.system.Online)))
+            Assert.That(tile.GetType.GetField("backwardsCompatibility", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(tile), [Is].False, "a 4.0.0 station's screen is shown")
 
             Global.DorviRio.DorviRio.DisableCenterPanel = False
             Dim centre = Global.DorviRio.DorviRio.CenterPanel

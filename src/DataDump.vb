@@ -146,26 +146,31 @@ Public Class DataDump
                 endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & If(radExclude.Checked, "NONE", If(radInclude.Checked, "INCLUDE", "REPLACE"))
 
                 ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
-                ds.ReadXml(endpoint)
-                If ds.Tables("RESPONSE").Rows(0).Item("ResponseStatus") = 1 Then
-                    If ds.Tables("RESPONSE").Rows(0).Item("ObjectClass") = "BeltadorEngine3.BeltaDorFile" Then
-                        If CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectCompressed"), Boolean) Then
+                Try
+                    ds.ReadXml(endpoint)
+                    If ds.Tables("RESPONSE").Rows(0).Item("ResponseStatus") = 1 Then
+                        If ds.Tables("RESPONSE").Rows(0).Item("ObjectClass") = "BeltadorEngine3.BeltaDorFile" Then
+                            If CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectCompressed"), Boolean) Then
 
-                            df = DirectCast(Functions.DeserializeCompressedObjectFromBase64(CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectData"), String)), BeltaDorFile)
+                                df = DirectCast(Functions.DeserializeCompressedObjectFromBase64(CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectData"), String)), BeltaDorFile)
+                            Else
+
+                                df = DirectCast(Functions.DeserializeFromBase64(CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectData"), String)), BeltaDorFile)
+                            End If
+                            SaveFile(df, excel)
+                            Toasts.ToastManager.AddToast(New Toasts.ToastNotification(Me, "Data Saved!"))
                         Else
-
-                            df = DirectCast(Functions.DeserializeFromBase64(CType(ds.Tables("RESPONSE").Rows(0).Item("ObjectData"), String)), BeltaDorFile)
+                            MsgBox(ds.Tables("RESPONSE").Rows(0).Item("ObjectClass"))
                         End If
-                        SaveFile(df, excel)
-                        Toasts.ToastManager.AddToast(New Toasts.ToastNotification(Me, "Data Saved!"))
                     Else
-                        MsgBox(ds.Tables("RESPONSE").Rows(0).Item("ObjectClass"))
+                        Dim t As New Toasts.ToastNotification(Me, "Error Saving!")
+                        t.SetType(Toasts.NotificationType.Warning)
+                        Toasts.ToastManager.AddToast(t)
                     End If
-                Else
-                    Dim t As New Toasts.ToastNotification(Me, "Error Saving!")
-                    t.SetType(Toasts.NotificationType.Warning)
-                    Toasts.ToastManager.AddToast(t)
-                End If
+                Catch ex As Exception
+                    MsgBox("Could not retreive data for table '" & tableName & "'", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
+                    Return
+                End Try
 
             Else
                 lblMessage.Text = "Fetching export of selected tables."
@@ -174,7 +179,7 @@ Public Class DataDump
                 For i As Integer = 0 To Me.lvTables.SelectedItems.Count - 1
                     Dim tableName As String = Me.lvTables.SelectedItems(i).SubItems(0).Text
                     lblMessage.Text = "Fetching export of table '" & tableName & "'"
-                    endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName
+                    endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & If(radExclude.Checked, "NONE", If(radInclude.Checked, "INCLUDE", "REPLACE"))
                     Try
                         ds = New DataSet
                         ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))

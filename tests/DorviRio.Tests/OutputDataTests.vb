@@ -140,7 +140,6 @@ Public Class OutputDataTests
             Assert.That(lines(0), Does.Contain(If(lookup = "Include", "CompletionCode,CompletionCode_Display,Model", "RunDate,CompletionCode,Model")))
             Assert.That(lines(1), Does.Contain(If(lookup = "Include", """1"",""Pass"",""AC-100""", ":12"",""Pass"",""AC-100""")))
         Next
-        Member(Of RadioButton)(dump, "radExclude").Checked = True
 
         format.SelectedIndex = 1
         tables.Items(0).Selected = True
@@ -152,6 +151,8 @@ Public Class OutputDataTests
         Dim saved As New DataSet
         saved.ReadXml(xml)
         Assert.That(saved.Tables("FinalData").Rows.Count, [Is].EqualTo(3), "FinalData's rows once; the missing Recipes table adds none")
+        Assert.That(saved.Tables("FinalData").Rows(0)("CompletionCode"), [Is].EqualTo("Pass"), "Replace holds for several tables")
+        Member(Of RadioButton)(dump, "radExclude").Checked = True
 
         format.SelectedIndex = 2
         tables.SelectedItems.Clear()

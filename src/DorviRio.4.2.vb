@@ -128,8 +128,10 @@ Partial Public Class DorviRio
         End If
         Dim rq1 As WebRequest = WebRequest.Create(sRetreivalCommand)
         rq1.Timeout = 120000 ' 2 minutes 
-        Dim reader As XmlReader = XmlReader.Create(rq1.GetResponse.GetResponseStream)
-        dsGetFile.ReadXml(reader)
+        Using response As WebResponse = rq1.GetResponse
+            Dim reader As XmlReader = XmlReader.Create(response.GetResponseStream)
+            dsGetFile.ReadXml(reader)
+        End Using
         Return CType(BeltadorEngine3.Global.Functions.DeserializeFromBase64(CStr(dsGetFile.Tables(0).Rows(0)("OBJECTDATA"))), BeltadorEngine3.BeltaDorFile)
     End Function
 

@@ -252,6 +252,7 @@ Public Class DownloadForm
       Dim sConfigDataPath As String = Await GetConfigurationDataPathAsync()
       Dim sNewPath As String = Replace(sPath, "%%SPECIAL::CONFIGURATIONDATAPATH%%", sConfigDataPath)
       Me.Text &= sNewPath
+      sPath = sNewPath
     End If
 
     lblStatus.Text = "Retreiving Directory Info..."

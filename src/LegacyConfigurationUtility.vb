@@ -15,7 +15,7 @@ Public Class LegacyConfigurationUtility
         Try
             Dim proc As Process = Process.Start(WebBrowser1.Url.AbsoluteUri)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 

@@ -575,7 +575,7 @@ Public Class LiveScreen
                                         End If
                                     End Sub)
                             End If
-                            Me.VNCPanel1.BackgroundImage = backroundImage
+                            Me.VNCPanel1.BeginInvoke(Sub() Me.VNCPanel1.BackgroundImage = backroundImage)
                             consecutiveFails = 0
                         Catch ex As Exception
                         End Try
@@ -660,6 +660,7 @@ Public Class LiveScreen
                 ds.ReadXml(New StringReader(xRead), XmlReadMode.ReadSchema)
             Catch ex As Exception
                 ds = Nothing
+                Continue While
             End Try
             Dim v As Object = Functions.DeserializeCompressedObjectFromBase64(ds.Tables("Response").Rows(0)("ObjectData"))
             Dim vClass As Object = ds.Tables("Response").Rows(0)("ObjectClass")

@@ -38,7 +38,7 @@ Public Class RestartForm
         If ds.IP <> "" Then
             Me.lblRestart.Text &= "(" & ds.IP & ")"
         Else
-            Me.lblRestart.Text = System.Net.Dns.GetHostEntry(ds.HostName).AddressList(0).ToString
+            Me.lblRestart.Text &= "(" & System.Net.Dns.GetHostEntry(ds.HostName).AddressList(0).ToString & ")"
         End If
 
         Me.Show()

@@ -81,11 +81,13 @@ Public Class SubTagViewer
     Private RunningTask As Task
     Private CancelSource As CancellationTokenSource = New CancellationTokenSource
 
-    Private Overloads Sub TagsUpdated(o As Object, e As EventArgs)
+    Private Overloads Async Sub TagsUpdated(o As Object, e As EventArgs)
         timer.Stop()
 
         TagsUpdated(o)
-        timer.Start()
+        ' The next tick waits for this read, however long it takes.
+        Await Task.WhenAny(RunningTask)
+        timer?.Start()
     End Sub
 
     Protected Overloads Sub TagsUpdated(ByVal o As Object)
@@ -143,7 +145,11 @@ Public Class SubTagViewer
                                                                End If
 
                                                                If item.SubItems(3).Text <> tag.Alias Then
-                                                                   item.SubItems(3).Text = tag.Alias
+                                                                   If lvTagList.InvokeRequired Then
+                                                                       lvTagList.BeginInvoke(Sub() item.SubItems(3).Text = tag.Alias)
+                                                                   Else
+                                                                       item.SubItems(3).Text = tag.Alias
+                                                                   End If
                                                                End If
                                                            Catch ex As Exception
                                                                'Do Nothing.

@@ -20,7 +20,9 @@ Public Class ProcessForm
 
             lstProcesses.Items.Add(item)
 
-            ' Hooks each process so edits to its member systems refresh the view.
+            ' Hooks each process so edits to its member systems refresh the view, once however
+            ' often the list is refilled.
+            RemoveHandler process.ProcessSystems.CollectionChanged, AddressOf FillSystems_Event
             AddHandler process.ProcessSystems.CollectionChanged, AddressOf FillSystems_Event
 
         Next process
@@ -30,8 +32,8 @@ Public Class ProcessForm
 
     Private Sub FillSystems_Event(ByVal sender As Object, ByVal e As BeltadorNeighborhood.CollectionChangedEventArgs)
         ' Only a change to the selected process's ProcessSystems redraws the member view; changes
-        ' to other processes are ignored. Requires a selected process.
-        If (sender Is DirectCast(DirectCast(lstProcesses.SelectedItems(0), ListViewItem).Tag, BeltadorNeighborhood.Process).ProcessSystems) Then
+        ' to other processes, or any change with no process selected, are ignored.
+        If lstProcesses.SelectedItems.Count = 1 AndAlso (sender Is DirectCast(DirectCast(lstProcesses.SelectedItems(0), ListViewItem).Tag, BeltadorNeighborhood.Process).ProcessSystems) Then
             FillSystems()
         End If
 
@@ -183,8 +185,9 @@ Public Class ProcessForm
 
 
                 ' Rebuilds the list from the Position order, so the moved process shows in its new
-                ' slot.
+                ' slot, and selects it there.
                 FillProcesses()
+                lstProcesses.SelectedIndex = previousIndex
             End If
         End If
     End Sub
@@ -209,6 +212,7 @@ Public Class ProcessForm
 
 
                 FillProcesses()
+                lstProcesses.SelectedIndex = nextIndex
             End If
         End If
     End Sub
@@ -266,6 +270,13 @@ Public Class ProcessForm
 
     End Sub
 
+    Private Sub ProcessForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        ' The processes outlive the form, so their hooks into it are released.
+        For Each process As BeltadorNeighborhood.Process In GetInstance().Processes
+            RemoveHandler process.ProcessSystems.CollectionChanged, AddressOf FillSystems_Event
+        Next
+    End Sub
+
     Private Sub DeleteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DeleteToolStripMenuItem.Click
         Dim process As BeltadorNeighborhood.Process
         Dim ps As BeltadorNeighborhood.ProcessSystem
@@ -273,16 +284,13 @@ Public Class ProcessForm
         If lvMemberSystems.SelectedItems.Count > 0 Then
             process = CType(lstProcesses.SelectedItems(0), ListViewItem).Tag
 
-            ' Walks backwards so that RemoveAt only shifts rows already visited, leaving each
-            ' remaining index valid for a multi-row delete.
-            For i As Integer = lvMemberSystems.Items.Count - 1 To 0 Step -1
+            ' The selected rows are taken first, because each removal raises CollectionChanged,
+            ' which rebuilds the view.
+            For Each row As ListViewItem In lvMemberSystems.SelectedItems.Cast(Of ListViewItem).ToList
+                ps = row.Tag
+                process.ProcessSystems.Remove(ps)
 
-                If lvMemberSystems.Items(i).Selected Then
-                    ps = lvMemberSystems.Items(i).Tag
-                    process.ProcessSystems.Remove(ps)
-
-                    lvMemberSystems.Items.RemoveAt(i)
-                End If
+                lvMemberSystems.Items.Remove(row)
             Next
 
         End If

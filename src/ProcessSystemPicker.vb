@@ -86,7 +86,7 @@ Public Class ProcessSystemPicker
         '' Add a brand new station to the current process...
         If Me.ps Is Nothing Then
             '' If we do not have the same working GUID (changed), verify the selected system is not already in the process...
-            If Not p.ProcessSystems.Item(CType(cboSystems.SelectedItem, BeltadorSystem).GUID) Is Nothing Then
+            If cboSystems.SelectedItem IsNot Nothing AndAlso Not p.ProcessSystems.Item(CType(cboSystems.SelectedItem, BeltadorSystem).GUID) Is Nothing Then
                 '' We havea  duplicate - Warn the user and continue if told to do so
                 If MsgBox("The current process already contains this system, " & _
                        "are you sure you want to add it again?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, _
@@ -132,7 +132,9 @@ Public Class ProcessSystemPicker
                     End If
                 End If
             End If
-            If bGO Then
+            If bGO AndAlso cboRecipeModel.SelectedItem Is Nothing Then
+                MsgBox("Invalid value(s)!")
+            ElseIf bGO Then
                 ' The existing ProcessSystem is edited in place, so no Add is needed; nothing
                 ' changes unless Accept is clicked.
                 ps.GUID = CType(cboSystems.SelectedItem, BeltadorSystem).GUID
@@ -184,7 +186,6 @@ Public Class ProcessSystemPicker
                             If Not ps Is Nothing Then
                                 If fld.Name = ps.RecipeModelField Then
                                     cboRecipeModel.SelectedItem = fld
-                                    Exit Sub
                                 End If
                             End If
                         Next

@@ -17,19 +17,42 @@ Public Class DataConfigurationTests
         Next
         Dim list = Member(Of ListBox)(processes, "lstProcesses")
         list.SelectedIndex = 1
-        Dim picked = WhenShown(Function(f) TypeOf f Is Global.DorviRio.ProcessSystemPicker, Sub(f)
-                                                                                              Member(Of ComboBox)(f, "cboSystems").SelectedIndex = 0
-                                                                                              Member(Of TextBox)(f, "txtOutputTable").Text = "FinalData"
-                                                                                              Member(Of TextBox)(f, "txtRecipeTable").Text = "Recipes"
-                                                                                              Member(Of ComboBox)(f, "cboRecipeModel").SelectedIndex = 0
-                                                                                              Click(f, "Accept Changes")
-                                                                                          End Sub)
+        Dim isPicker = Function(f As Form) TypeOf f Is Global.DorviRio.ProcessSystemPicker
+        Dim pick = Sub(f As Form)
+                       Member(Of ComboBox)(f, "cboSystems").SelectedIndex = 0
+                       Member(Of TextBox)(f, "txtOutputTable").Text = "FinalData"
+                       Member(Of TextBox)(f, "txtRecipeTable").Text = "Recipes"
+                       Member(Of ComboBox)(f, "cboRecipeModel").SelectedIndex = 0
+                       Click(f, "Accept Changes")
+                   End Sub
+        Dim picked = WhenShown(isPicker, pick)
         Member(Of ToolStripMenuItem)(processes, "NewToolStripMenuItem").PerformClick()
         Assert.That(picked())
-        Dim row = Member(Of ListView)(processes, "lvMemberSystems").Items.Cast(Of ListViewItem).Single
+        Dim members = Member(Of ListView)(processes, "lvMemberSystems")
+        Dim row = members.Items.Cast(Of ListViewItem).Single
         Assert.That(row.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text), [Is].EqualTo({"Charger 1", "Recipes", "FinalData"}))
 
         Member(Of ToolStripMenuItem)(processes, "MoveUpToolStripMenuItem").PerformClick()
+        Assert.That(CType(list.SelectedItem, ListViewItem).Text, [Is].EqualTo("Charging"), "the moved process stays selected")
+        Dim fields = 0
+        Dim refused = AnswerMessage()
+        WhenShown(isPicker, Sub(f)
+                                Dim model = Member(Of ComboBox)(f, "cboRecipeModel")
+                                fields = model.Items.Count
+                                model.SelectedIndex = -1
+                                Member(Of TextBox)(f, "txtOutputTable").Text = "Recipes"
+                                Click(f, "Accept Changes")
+                            End Sub)
+        members.Items(0).Selected = True
+        Member(Of ToolStripMenuItem)(processes, "EditToolStripMenuItem").PerformClick()
+        Assert.That(fields, [Is].EqualTo(4), "every field of the recipe table, not those up to the model field")
+        Assert.That(refused(), [Is].EqualTo("Invalid value(s)!"))
+        Assert.That(members.Items(0).SubItems(2).Text, [Is].EqualTo("FinalData"), "a refused edit changes nothing")
+        members.Items(0).Selected = True
+        Member(Of ToolStripMenuItem)(processes, "DeleteToolStripMenuItem").PerformClick()
+        Assert.That(members.Items, [Is].Empty)
+        WhenShown(isPicker, pick)
+        Member(Of ToolStripMenuItem)(processes, "NewToolStripMenuItem").PerformClick()
         list.SelectedIndex = 1
         Member(Of ToolStripMenuItem)(processes, "DeleteProcessToolStripMenuItem").PerformClick()
         Click(processes, "Save Processes")

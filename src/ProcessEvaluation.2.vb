@@ -39,6 +39,10 @@ Partial Public Class ProcessEvaluation
 
     Private dtProductionReportStart As Date = DateTime.MinValue
     Private dtProductionReportStop As Date = DateTime.MinValue
+    ''' <summary>Held while a refresh fills the production report, so two refreshes don't interleave.</summary>
+    Private ReadOnly productionReportLock As New Object
+    ''' <summary>The start and stop dates last chosen in a custom time range's date picker.</summary>
+    Private customDates As Date()
 
     Private pProductionReportProcess As Process = Nothing
     Private sProductionReportStationsGUIDs As List(Of String) = Nothing
@@ -325,10 +329,10 @@ Partial Public Class ProcessEvaluation
                         Dim XBar = dpSPC.XbarR
                         SetupXBAR()
                     Catch ex As Exception
-                        Dim bm As New Bitmap(pnlRBar.Width, pnlRBar.Height)
+                        Dim bm As New Bitmap(pnlXBar.Width, pnlXBar.Height)
                         Dim g As Graphics = Graphics.FromImage(bm)
                         g.Clear(Me.BackColor)
-                        pnlRBar.BackgroundImage = bm
+                        pnlXBar.BackgroundImage = bm
                     End Try
 
                 End If
@@ -373,6 +377,8 @@ Partial Public Class ProcessEvaluation
     ''' of the new span.
     ''' </summary>
     Private Sub UpdateScatterYAxis(sender As Object, e As EventArgs) Handles udScatterMin.ValueChanged, udScatterMax.ValueChanged
+        ' No scatter chart is built yet, for example while the form is set up.
+        If graph Is Nothing Then Return
         graph.Series(0).YMinValue = udScatterMin.Value
         graph.Series(0).YMaxValue = udScatterMax.Value
         graph.Series(0).YLabelStep = CDec(FlexGraph.GetStepSize(udScatterMax.Value - udScatterMin.Value, 5))

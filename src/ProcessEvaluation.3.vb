@@ -177,7 +177,9 @@ Partial Public Class ProcessEvaluation
                                   Cursor = Cursors.WaitCursor
                               End Sub)
 
-                    Call Me.SetProductionReportSource(dtMergedData)
+                    SyncLock productionReportLock
+                        Call Me.SetProductionReportSource(dtMergedData)
+                    End SyncLock
 
                     Me.Invoke(Sub()
                                   Cursor = Cursors.Default
@@ -310,7 +312,8 @@ Partial Public Class ProcessEvaluation
         Dim Data As New System.Text.StringBuilder("Model" & vbTab & "Seen (Unique Serial)" & vbTab & "Run (Total Cycles)" & vbTab & "Produced" & vbTab & "FPY" & vbTab & "FTY" & vbCrLf)
 
         ' Each row becomes tab-separated cells ending in CRLF, so the text pastes into spreadsheet
-        ' cells. At least one row must exist, since the last-row block indexes Count - 1.
+        ' cells. With no rows there is nothing to copy, since the last-row block indexes Count - 1.
+        If Me.lvProduction.Items.Count = 0 Then Return
         For i As Integer = 0 To Me.lvProduction.Items.Count - 2 'The last line is appended separately below.
             For j As Integer = 0 To Me.lvProduction.Items(i).SubItems.Count - 2
                 Data.Append(Me.lvProduction.Items(i).SubItems(j).Text & vbTab)
@@ -372,7 +375,9 @@ Partial Public Class ProcessEvaluation
                 If TimeRange = SPCTimeFrame.SPCTimeFrameTypes.Custom Then
                     Dim dp As New BeltadorEngine3.DatePicker
                     AddHandler dp.DatesChosen, AddressOf CustomDatesChosen
+                    customDates = Nothing
                     dp.ShowDialog()
+                    If customDates IsNot Nothing Then _Dataset = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & customDates(1).ToString & "' AND " & DateField & " >= '" & customDates(0).ToString & "'")
                 Else
                     Dim SpcTimeFrame As New SPCTimeFrame("", TimeRange)
                     SpcTimeFrame.RefreshDates()
@@ -380,7 +385,7 @@ Partial Public Class ProcessEvaluation
                     ' intact. Only rows with code 1 inside the time frame are kept.
                     _Dataset = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & SpcTimeFrame.StopDate.ToString & "' AND " & DateField & " >= '" & SpcTimeFrame.StartDate.ToString & "'")
                 End If
-                Me.lblRecords.Text = CStr(_Dataset.Count)
+                Me.lblRecords.Text = CStr(If(_Dataset?.Count, 0))
 
 
                 ' This local graph shadows the form's graph field, so the scatter panel's graph is
@@ -486,8 +491,9 @@ Partial Public Class ProcessEvaluation
     End Sub
 
 #End Region
-    ''' <summary>Closes the date picker of a custom time range once its dates are chosen.</summary>
+    ''' <summary>Keeps the dates of a custom time range and closes the date picker once they are chosen.</summary>
     Private Sub CustomDatesChosen(sender As Object, dtStart As Date, dtStop As Date)
+        customDates = {dtStart, dtStop}
         DirectCast(sender, BeltadorEngine3.DatePicker).Close()
     End Sub
 
@@ -511,7 +517,9 @@ Partial Public Class ProcessEvaluation
             If ViewOption = SPCTimeFrame.SPCTimeFrameTypes.Custom Then
                 Dim dp As New BeltadorEngine3.DatePicker
                 AddHandler dp.DatesChosen, AddressOf CustomDatesChosen
+                customDates = Nothing
                 dp.ShowDialog()
+                If customDates IsNot Nothing Then thisDataRows = dpSPC.ProcessData.OutputDataSet.Tables(InputTable.DatabaseName).Select(DateField & " <= '" & customDates(1).ToString & "' AND " & DateField & " >= '" & customDates(0).ToString & "'")
             Else
                 Dim SpcTimeFrame As New SPCTimeFrame("", ViewOption)
                 SpcTimeFrame.RefreshDates()
@@ -556,7 +564,8 @@ Partial Public Class ProcessEvaluation
             YAxis.MinRange = MinY
             YAxis.MaxRange = MaxY
 
-            ' A new chart is added to the panel on every click, docked to fill it.
+            ' The new chart replaces the last one in the panel, docked to fill it.
+            HistogramPanel.Controls.Clear()
             Dim Histogram As New LiveCharts.WinForms.CartesianChart With {.Size = Me.HistogramPanel.Size, .Dock = DockStyle.Fill}
             Histogram.AxisX.Add(XAxis) 'Yes this actually works, but so little is documented it isn't obvious.
             Histogram.AxisY.Add(YAxis) 'From what I can tell, these axis will allow you to set the domain of the abscissa and ordinate axes.

@@ -114,7 +114,7 @@ Partial Public Class ProcessEvaluation
                 sSystemGUID = Split(e.Node.Tag, "|")(0)
                 sProcessGUID = Split(e.Node.Tag, "|")(1)
             ElseIf e.Node IsNot tvMainProcessNode Then
-                sProcessGUID = e.Node.Text
+                sProcessGUID = e.Node.Name
             End If
         End If
         ' A system GUID means a station and process pair. A process alone uses SetProcess. Roots

@@ -41,9 +41,9 @@ Public Class ShiftForm
 
     Private Sub lstShifts_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstShifts.SelectedIndexChanged
         If lstShifts.SelectedItems.Count = 1 Then
-            tpStart.MinDate = DateTime.MinValue
+            tpStart.MinDate = DateTimePicker.MinimumDateTime
             tpStart.MaxDate = DateTimePicker.MaximumDateTime
-            tpEnd.MinDate = DateTime.MinValue
+            tpEnd.MinDate = DateTimePicker.MinimumDateTime
             tpEnd.MaxDate = DateTimePicker.MaximumDateTime
             Dim s As Shift = CType(lstShifts.SelectedItems(0), ListViewItem).Tag
             ' Times are kept as text, such as "08:00:00". A fixed date is put in front so the text

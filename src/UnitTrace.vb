@@ -8,14 +8,18 @@ Public Class UnitTrace
     Dim AllBeltadorStations As BeltadorNeighborhood.NotifiableCollection(Of BeltadorNeighborhood.BeltadorSystem) = New BeltadorNeighborhood.NotifiableCollection(Of BeltadorNeighborhood.BeltadorSystem)
     Dim AllBeltadorProcesses As BeltadorNeighborhood.NotifiableCollection(Of BeltadorNeighborhood.Process) = New BeltadorNeighborhood.NotifiableCollection(Of BeltadorNeighborhood.Process)
 
-    Private Sub cmdTrace_Click(sender As Object, e As EventArgs) Handles cmdTrace.Click
+    ''' <summary>The load of the processes and stations, which a trace waits for.</summary>
+    Private loading As Task
+
+    Private Async Sub cmdTrace_Click(sender As Object, e As EventArgs) Handles cmdTrace.Click
         Dim sSerial As String = txtSerial.Text
+        Await loading
         GetUnitHistory(sSerial)
     End Sub
 
     Private Sub UnitTrace_Load(sender As Object, e As EventArgs) Handles Me.Load
         ''The process of displaying this form is to load Processess and Stations in a seperate Thread. 
-        Threading.ThreadPool.QueueUserWorkItem(Sub() Me.LoadProcessAndStationInformation())
+        loading = Task.Run(Sub() Me.LoadProcessAndStationInformation())
     End Sub
 
     Private Sub LoadProcessAndStationInformation()

@@ -9,8 +9,8 @@ Module ModRecipeReconciliation
     ''' </summary>
     Public Function CompareSchemasAndData (rg as RecipeGroup) as Tuple(of List(of String),List(of String),Dictionary(of String, List(of Tuple(of String, String, BeltadorData.BeltadorDataMismatch))),Dictionary(of String, Tuple(of ProcessSystem, BeltadorSystem, BeltadorData.Table, DataSet))) 
         
-        ' Keyed by system GUID. A second member on the same system makes Add throw, and the catch
-        ' below then stops loading, so later members are left out of the comparison.
+        ' Keyed by member (system and process GUID), so two members on the same system are both
+        ' compared. A member that cannot be loaded stops the comparison with its error.
         Dim dicGuidModelTableDataset as Dictionary(of String, Tuple(of ProcessSystem, BeltadorSystem, BeltadorData.Table, dataset))= New Dictionary(of String, Tuple(of ProcessSystem, BeltadorSystem, BeltadorData.Table, dataset))
         Dim RecipesOverall as list(of String)= new list(of string)
         Dim RecipesMismatched as list(of string)= new list(of string)
@@ -25,7 +25,7 @@ Module ModRecipeReconciliation
         For Each rgm As RecipeGroupMember In rg.Members
             DSys = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems(rgm.SystemGUID)
             ' These messages only report. Execution goes on, and the null is dereferenced on the
-            ' next use, which throws into the catch and ends loading.
+            ' next use, which throws into the catch and ends the comparison.
             if Dsys is Nothing then msgbox("Sys nothing")
             Dim p As BeltadorNeighborhood.Process = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Processes(rgm.ProcessGUID)
             If p Is Nothing Then MsgBox("p nothing")
@@ -36,11 +36,16 @@ Module ModRecipeReconciliation
             Dsrtf = DSys.SystemData(Dt.Name).DataSet
                 If  dsrtf is Nothing Then msgbox("ds nothing")
             tupGuidModelTableData = Tuple.Create(ps, DSys, Dt, dsrtf)
-            dicGuidModelTableDataset.Add(DSys.GUID,tupGuidModelTableData)
+            dicGuidModelTableDataset.Add(DSys.GUID & "|" & rgm.ProcessGUID,tupGuidModelTableData)
+            ' Every system's models are collected, also those found only on a child side.
+            For Each dr As DataRow In dsrtf.Tables(0).Rows
+                If Not RecipesOverall.Contains(dr.Item(ps.RecipeModelField).ToString.ToUpper) Then RecipesOverall.Add(dr.Item(ps.RecipeModelField).ToString.ToUpper)
+            Next
         Next
         catch ex as Exception
-            ' After a failure the comparison still runs, over only the members loaded so far.
-            msgbox(ex.Message & vbcrlf & ex.StackTrace)
+            ' A failure ends the comparison rather than running it over part of the group; the
+            ' caller shows the error.
+            Throw
         End Try
 
         ' Each unordered pair is compared once, with j above i. Three systems give the pairs 0-1,
@@ -59,8 +64,7 @@ Module ModRecipeReconciliation
                         ' Models are upper-cased, so keys in the result lists and dictionary do
                         ' not vary by case.
                         Dim t1model as String = dr.item(t1data.Item1.RecipeModelField).ToString.ToUpper
-                        ' Only master-side models are collected here. A model found only in the
-                        ' last system reaches RecipesMismatched but not RecipesOverall.
+                        ' Master-side models were collected with every system's models above.
                         If Not RecipesOverall.contains(t1model)   Then
                             RecipesOverall.add(t1model)
                         End If
@@ -87,7 +91,7 @@ Module ModRecipeReconciliation
                                 If Not (dc.ColumnName = "RevNum" OrElse dc.ColumnName = "RevUser" OrElse dc.ColumnName = "RevDate") Then
                                     If clonedt2.tables(0).columns.contains(dc.ColumnName) then
                                         ' Only the first child row with this model is compared.
-                                        If (Not relrows(0).Item(dc.ColumnName) = dr.Item(dc.ColumnName)) Then
+                                        If (Not Equals(relrows(0).Item(dc.ColumnName), dr.Item(dc.ColumnName))) Then
                                             If RecipeAnywhereMismatches.containskey(t1model) then
                                                 RecipeAnywhereMismatches(t1model).add(Tuple.Create(t1data.Item1.GUID, t2data.Item1.GUID, New BeltadorData.BeltadorDataMismatch(dc.ColumnName,BeltadorData.BeltadorDataMismatch.BeltadorDataMismatchType.ValueMismatch)))
                                             Else

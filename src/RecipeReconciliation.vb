@@ -304,11 +304,12 @@ Public Class RecipeReconciliation
         Threading.ThreadPool.QueueUserWorkItem(AddressOf GetSelectedIDLookups)
 
         Try
-            ' If the comparison throws, tupDiffGram keeps its previous value, and that is what
-            ' gets displayed below.
+            ' If the comparison throws, or no group is selected, the error is shown and nothing
+            ' is displayed.
             tupDiffGram = CompareSchemasAndData(lvGroups.SelectedItems(0).Tag)
         Catch exc As Exception
             MsgBox("Compare Schema Error:" & vbCrLf & exc.Message & vbCrLf & exc.StackTrace)
+            Exit Sub
         End Try
 
         FillControls(tupDiffGram)

@@ -7,10 +7,10 @@ Public Class RecipeReconciliationDetails
             Dim procsys As ProcessSystem = dr.Item1
             Dim ds As DataSet = dr.Item4
             ' Rows are built once, from the first system's columns. Fields that only later systems
-            ' have get no row.
+            ' have get no row; a field a later system lacks gets a blank cell.
             If lvDifferences.Columns.Count = 0 Then
                 Dim chColumnHeader As New ColumnHeader
-                chColumnHeader.Text = sysLink.Display
+                chColumnHeader.Text = "Field"
                 lvDifferences.Columns.Add(chColumnHeader)
                 For Each dc As DataColumn In ds.Tables(0).Columns
                     Dim lviNew As ListViewItem = lvDifferences.Items.Add(dc.ColumnName)
@@ -31,10 +31,13 @@ Public Class RecipeReconciliationDetails
                         If dra.Length = 0 Then
                             lvi.SubItems.Add("")
                         Else
-                            lvi.SubItems.Add(dra(0).Item(ds.Tables(0).Columns(ctr).ColumnName))
+                            lvi.SubItems.Add(dra(0).Item(ds.Tables(0).Columns(ctr).ColumnName).ToString)
                         End If
                     End If
                 Next
+            Next
+            For Each lvi As ListViewItem In lvDifferences.Items
+                If lvi.SubItems.Count < lvDifferences.Columns.Count Then lvi.SubItems.Add("")
             Next
         Next
         MyBase.Show()

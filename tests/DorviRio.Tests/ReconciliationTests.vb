@@ -20,8 +20,8 @@ Public Class ReconciliationTests
     Public Sub GroupsOfTwoStationsAreAnalyzedAndTheirDifferencesShown()
         Dim port2 As Integer
         second = StartStation(port2, StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Tables", "Recipes.xml"),
-            "<DocumentElement><Recipes><Model>AC-200</Model><TargetWeight>1.90</TargetWeight><MinWeight>1.85</MinWeight><MaxWeight>2.05</MaxWeight></Recipes>" &
-            "<Recipes><Model>AC-300</Model><TargetWeight>2.50</TargetWeight><MinWeight>2.40</MinWeight><MaxWeight>2.60</MaxWeight></Recipes></DocumentElement>")))
+            "<DocumentElement><Recipes><Model>AC-200</Model><TargetWeight>1.90</TargetWeight></Recipes>" &
+            "<Recipes><Model>AC-300</Model><TargetWeight>2.50</TargetWeight><MinWeight>2.40</MinWeight></Recipes></DocumentElement>")))
         Dim form = Start(Tuple.Create("Charger 2", port2))
         Dim charging As New BeltadorNeighborhood.Process("Charging", 0)
         For Each sys In GetInstance.Systems
@@ -54,18 +54,22 @@ Public Class ReconciliationTests
 
         Click(rr, "Analyze This Group")
         Dim shown = Function(name As String) Member(Of ListView)(rr, name).Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList
-        Assert.That(shown("lvAllModels"), [Is].EqualTo({"AC-100", "AC-200"}))
+        Assert.That(shown("lvAllModels"), [Is].EqualTo({"AC-100", "AC-200", "AC-300"}), "the models of every station")
         Assert.That(shown("lvMismatchedModels"), [Is].EqualTo({"AC-100", "AC-200", "AC-300"}))
-        Assert.That(Member(Of ListView)(rr, "lvModelsByStation").Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text))), [Is].EqualTo({"AC-100|", "AC-200|AC-200"}))
+        Assert.That(Member(Of ListView)(rr, "lvModelsByStation").Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text))), [Is].EqualTo({"AC-100|", "AC-200|AC-200", "|AC-300"}))
         Dim differences = Member(Of TextBox)(rr, "txtDifferences").Text
         Assert.That(differences, Does.Contain("AC-100 Exists in Charger 1 and not in Charger 2"))
         Assert.That(differences, Does.Contain("Field: TargetWeight is different between Charger 1 and Charger 2"))
+        Assert.That(differences, Does.Contain("Field: MinWeight is different between Charger 1 and Charger 2"), "a value against none")
 
         Member(Of ListView)(rr, "lvMismatchedModels").Items(1).Selected = True
         Member(Of ToolStripMenuItem)(rr, "mnuDetails").PerformClick()
         Dim details = Member(Of ListView)(form.MdiChildren.OfType(Of Global.DorviRio.RecipeReconciliationDetails).Single, "lvDifferences")
         Dim target = details.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "TargetWeight")
         Assert.That(target.SubItems.Cast(Of ListViewItem.ListViewSubItem).Skip(1).Select(Function(c) c.Text), [Is].EqualTo({"1.95", "1.9"}))
+        Dim cells = Function(field As String) details.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = field).SubItems.Cast(Of ListViewItem.ListViewSubItem).Skip(1).Select(Function(c) c.Text)
+        Assert.That(cells("MinWeight"), [Is].EqualTo({"1.85", ""}), "no value")
+        Assert.That(cells("MaxWeight"), [Is].EqualTo({"2.05", ""}), "no such field")
 
         Member(Of ToolStripMenuItem)(rr, "mnuDeleteGroup").PerformClick()
         Assert.That(kept(), [Is].Empty)

@@ -124,7 +124,10 @@ Public Class RecipeToOutputForm
         If StationInformation.ContainsKey(sStationFolder) Then
             CurrentSystemInformation = StationInformation(sStationFolder)
         Else
-            CurrentSystemInformation = Await GetStationInfo(myStation)
+            Dim loaded As SystemInfo = Await GetStationInfo(myStation)
+            ' Another station selected meanwhile has its own load; this one is dropped.
+            If lvStations.SelectedItems.Count <> 1 OrElse lvStations.SelectedItems(0).Tag IsNot myStation Then Return
+            CurrentSystemInformation = loaded
 
             ' If any of the four DataSets is missing, the whole remote result is dropped and all
             ' four come from the local cache. Remote and cached files are never mixed for one
@@ -139,7 +142,7 @@ Public Class RecipeToOutputForm
                     CurrentSystemInformation.BeltadorSystemObject = myStation
                     ' A result taken from the cache is stored like a remote one, so selecting the
                     ' station again does not retry the remote host.
-                    StationInformation.Add(sStationFolder, CurrentSystemInformation)
+                    StationInformation(sStationFolder) = CurrentSystemInformation
                     ' The asterisk and red captions mark data read from the local cache. The
                     ' branch below restores the normal captions.
                     gbRelations.Text = "*Relationships (From Local Cache)"
@@ -152,7 +155,7 @@ Public Class RecipeToOutputForm
                 ' Successful remote data is written to disk before it is used, which refreshes the
                 ' copy the fallback above would read.
                 CurrentSystemInformation.CacheInfo(sStationFolder)
-                StationInformation.Add(sStationFolder, CurrentSystemInformation)
+                StationInformation(sStationFolder) = CurrentSystemInformation
                 gbRelations.Text = "Relationships"
                 gbCircuits.Text = "Circuits"
                 gbRelations.ForeColor = Color.Black
@@ -180,8 +183,8 @@ Public Class RecipeToOutputForm
     ''' Fetches the four configuration files of one station over HTTP at the same time. The position
     ''' of each name in sFiles decides which Select Case branch parses it: 0 is recipes, 1 output
     ''' mappings, 2 circuits, 3 tables. Reordering the array without changing the branches loads
-    ''' each file into the wrong DataSet. A file whose remote read fails leaves its DataSet field as
-    ''' Nothing, and SetCircuits checks for exactly that.
+    ''' each file into the wrong DataSet. A file whose remote read or re-read fails leaves every
+    ''' DataSet field as Nothing, and SetCircuits checks for exactly that.
     ''' </summary>
     Private Async Function GetStationInfo(ByVal myStation As BeltadorSystem) As Task(Of SystemInfo)
         Dim sFiles() As String = {"RECIPE.XML", "OUTPUTMAPPING.XML", "CIRCUIT.XML", "TABLE.XML"}
@@ -429,6 +432,8 @@ Public Class RecipeToOutputForm
                            End Sub)
                        End Sub)
 
+        ' A failed file, even one that left a partly read DataSet, drops the whole remote result.
+        If bFailed.Contains(True) Then myReturnValue = New SystemInfo()
         Return myReturnValue
     End Function
 

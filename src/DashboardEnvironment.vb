@@ -75,7 +75,6 @@ Public Class DashboardEnvironment
         cboTimeFrame.Items.Add(New ObjectComboItem("Units from This Fiscal Quarter", SPCTimeFrame.SPCTimeFrameTypes.ThisFiscalQuarter))
         cboTimeFrame.Items.Add(New ObjectComboItem("Units from This Year", SPCTimeFrame.SPCTimeFrameTypes.ThisYear))
         cboTimeFrame.Items.Add(New ObjectComboItem("Units from This Fiscal Year", SPCTimeFrame.SPCTimeFrameTypes.ThisFiscalYear))
-        cboTimeFrame.Items.Add(New ObjectComboItem("Units from Current Shift", SPCTimeFrame.SPCTimeFrameTypes.ThisShift))
 
         Dim iVal As Integer = GetInstance.EnvironmentItems("MonitorTimeFrame").Value
         ' The first item whose Value matches is selected. If none matches, nothing is selected and

@@ -217,10 +217,6 @@ Public Class LiveScreen
             mousePositionRelativeToCenter.X = CSng((vncScreenCoordinates.X - centerOfVncPanel.X) / VNCPanel1.Width)
             mousePositionRelativeToCenter.Y = CSng((vncScreenCoordinates.Y - centerOfVncPanel.Y) / VNCPanel1.Height)
 
-            ' Stretch along an axis
-            vncScreenCoordinates.X += If(dScaleX > dScaleY, mousePositionRelativeToCenter.X * dImagePixelXPositionOffset, 0) 'ScaledLeft / Right
-            vncScreenCoordinates.Y += If(dScaleY > dScaleX, mousePositionRelativeToCenter.Y * dImagePixelYPositionOffset, 0) 'ScaledUp / Down
-
             ' Convert to a fraction of the scaled image
             screenPointX = vncScreenCoordinates.X / (_rawWidth * dScale)
             screenPointY = vncScreenCoordinates.Y / (_rawHeight * dScale)

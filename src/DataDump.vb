@@ -129,6 +129,7 @@ Public Class DataDump
         If Me.lvTables.SelectedItems.Count > 0 Then
 
             Dim returnFormat As String = ""
+            Dim idLookups As String = If(radExclude.Checked, "NONE", If(radInclude.Checked, "INCLUDE", "REPLACE"))
 
             Select Case cboReturn.SelectedIndex
                 Case 0
@@ -143,7 +144,7 @@ Public Class DataDump
             If Me.lvTables.SelectedItems.Count = 1 Then
                 Dim tableName As String = Me.lvTables.SelectedItems(0).SubItems(0).Text
                 lblMessage.Text = "Fetching export of table '" & tableName & "'"
-                endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & If(radExclude.Checked, "NONE", If(radInclude.Checked, "INCLUDE", "REPLACE"))
+                endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & idLookups
 
                 ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
                 Try
@@ -179,7 +180,7 @@ Public Class DataDump
                 For i As Integer = 0 To Me.lvTables.SelectedItems.Count - 1
                     Dim tableName As String = Me.lvTables.SelectedItems(i).SubItems(0).Text
                     lblMessage.Text = "Fetching export of table '" & tableName & "'"
-                    endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & If(radExclude.Checked, "NONE", If(radInclude.Checked, "INCLUDE", "REPLACE"))
+                    endpoint = "http://" & myStation.HostToRead & ":" & myStation.ListenPort & "/GetData?RETURNFORMAT=" & returnFormat & "&TABLE=" & tableName & "&IDLOOKUPS=" & idLookups
                     Try
                         ds = New DataSet
                         ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))

@@ -209,14 +209,6 @@ Public Class LiveScreen
             vncScreenCoordinates.X = mouseEventCoordinates.X - dImagePixelXPositionOffset
             vncScreenCoordinates.Y = mouseEventCoordinates.Y - dImagePixelYPositionOffset
 
-            ' Flip position on center (mirror image), and convert to pct
-            Dim centerOfVncPanel As Point
-            centerOfVncPanel.X = CInt(VNCPanel1.Width / 2)
-            centerOfVncPanel.Y = CInt(VNCPanel1.Height / 2)
-            Dim mousePositionRelativeToCenter As PointF
-            mousePositionRelativeToCenter.X = CSng((vncScreenCoordinates.X - centerOfVncPanel.X) / VNCPanel1.Width)
-            mousePositionRelativeToCenter.Y = CSng((vncScreenCoordinates.Y - centerOfVncPanel.Y) / VNCPanel1.Height)
-
             ' Convert to a fraction of the scaled image
             screenPointX = vncScreenCoordinates.X / (_rawWidth * dScale)
             screenPointY = vncScreenCoordinates.Y / (_rawHeight * dScale)

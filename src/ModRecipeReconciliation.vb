@@ -39,7 +39,8 @@ Module ModRecipeReconciliation
             dicGuidModelTableDataset.Add(DSys.GUID & "|" & rgm.ProcessGUID,tupGuidModelTableData)
             ' Every system's models are collected, also those found only on a child side.
             For Each dr As DataRow In dsrtf.Tables(0).Rows
-                If Not RecipesOverall.Contains(dr.Item(ps.RecipeModelField).ToString.ToUpper) Then RecipesOverall.Add(dr.Item(ps.RecipeModelField).ToString.ToUpper)
+                Dim model As String = dr.Item(ps.RecipeModelField).ToString.ToUpper
+                If Not RecipesOverall.Contains(model) Then RecipesOverall.Add(model)
             Next
         Next
         catch ex as Exception
@@ -64,10 +65,6 @@ Module ModRecipeReconciliation
                         ' Models are upper-cased, so keys in the result lists and dictionary do
                         ' not vary by case.
                         Dim t1model as String = dr.item(t1data.Item1.RecipeModelField).ToString.ToUpper
-                        ' Master-side models were collected with every system's models above.
-                        If Not RecipesOverall.contains(t1model)   Then
-                            RecipesOverall.add(t1model)
-                        End If
                         ' Single quotes are doubled for the filter expression, so O'X becomes
                         ' 'O''X'.
                         Dim relrows = clonedt2.tables(0).select(t2data.item1.RecipeModelField & "='" & t1model.Replace("'", "''") & "'")

@@ -154,17 +154,17 @@ Partial Public Class DorviRio
                 ' the Catch below, and no window opens.
                 theManualOperationDataset.ReadXml(theDataPath + "ManualOperation.xml")
 
-                Dim theDWClient As New BeltadorEngine3.AdministrationManualOperation()
+                Dim theWindow As New BeltadorEngine3.AdministrationManualOperation()
                 ' Appending the system's display name lets windows opened for different systems be
                 ' told apart by title.
-                theDWClient.Text += ": " + pSystem.Display
-                theDWClient.DataPath = theDataPath
-                theDWClient.ManualOperationDataset = theManualOperationDataset
+                theWindow.Text += ": " + pSystem.Display
+                theWindow.DataPath = theDataPath
+                theWindow.ManualOperationDataset = theManualOperationDataset
                 ' MdiParent is set before Show so the window opens inside this form. This form
                 ' must be an MDI container, or the assignment throws and is reported as a load
                 ' failure.
-                theDWClient.MdiParent = Me
-                theDWClient.Show()
+                theWindow.MdiParent = Me
+                theWindow.Show()
             Catch ex As Exception
                 ' Schema, fetch, parse, constraint and window-creation failures all end here, and
                 ' no window is left open.
@@ -218,14 +218,14 @@ Partial Public Class DorviRio
                 ' Any fetch, parse or type failure reaches the Catch before a window is created.
                 theStreamSamplingDataset.ReadXml(theDataPath + "StreamSampling.xml")
 
-                Dim theDWClient As New BeltadorEngine3.AdministrationStreamSample()
-                theDWClient.Text += ": " + pSystem.Display
-                theDWClient.DataPath = theDataPath
+                Dim theWindow As New BeltadorEngine3.AdministrationStreamSample()
+                theWindow.Text += ": " + pSystem.Display
+                theWindow.DataPath = theDataPath
                 ' The window receives the loaded DataSet itself, with columns typed by the schema
                 ' above.
-                theDWClient.StreamSampleDataset = theStreamSamplingDataset
-                theDWClient.MdiParent = Me
-                theDWClient.Show()
+                theWindow.StreamSampleDataset = theStreamSamplingDataset
+                theWindow.MdiParent = Me
+                theWindow.Show()
             Catch ex As Exception
                 MsgBox("Failed to load remote Stream Sampling file: " + ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
             End Try
@@ -334,11 +334,11 @@ Partial Public Class DorviRio
                 Next
                 ' This window receives the built device list instead of the DataSet. DataPath
                 ' still gives it the same base URL.
-                Dim theDWClient As New AdministrationModbus(theList)
-                theDWClient.Text += ": " + pSystem.Display
-                theDWClient.DataPath = theDataPath
-                theDWClient.MdiParent = Me
-                theDWClient.Show()
+                Dim theWindow As New AdministrationModbus(theList)
+                theWindow.Text += ": " + pSystem.Display
+                theWindow.DataPath = theDataPath
+                theWindow.MdiParent = Me
+                theWindow.Show()
             Catch ex As Exception
                 ' Any failure in the device or register loop, including conversions and an empty
                 ' Registers lookup, is reported here.

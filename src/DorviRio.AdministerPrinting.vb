@@ -39,7 +39,7 @@ Partial Public Class DorviRio
         ' Nothing is fetched until the "AdministerPrintLayout" permission is granted. If it is
         ' refused, this handler shows no message of its own.
         If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLayout", Me) Then
-            Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim RemotePath As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try
                 ' This fixes table and column types before any data is read, so "x", "y" and the
@@ -51,7 +51,7 @@ Partial Public Class DorviRio
                 ' This must follow ReadXmlSchema. Because the DataSet already holds a schema, the
                 ' data loads into the typed tables instead of inferring its own, all-string
                 ' structure.
-                DS.ReadXml(PathHack & "PrintLayout.xml")
+                DS.ReadXml(RemotePath & "PrintLayout.xml")
 
                 Dim PrintLayoutForm As New BeltadorEngine3.AdministrationPrintLayout()
 
@@ -60,7 +60,7 @@ Partial Public Class DorviRio
                 PrintLayoutForm.Text &= ": " & thisSystem.Display
                 ' The form gets the same prefix used for reading, so it points at the same remote
                 ' location.
-                PrintLayoutForm.DataPath = PathHack
+                PrintLayoutForm.DataPath = RemotePath
                 PrintLayoutForm.LayoutDataset = DS
                 ' This makes the editor a child window of the dashboard. Each click builds a fresh
                 ' DataSet and form, so opening twice gives two independent copies.
@@ -83,18 +83,18 @@ Partial Public Class DorviRio
 
         Dim thisSystem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintMapping", Me) Then
-            Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim RemotePath As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try
                 ' Each mapping becomes a row, with its FIELD rows in a child table. Both "source"
                 ' and "variable" are typed as strings.
                 DS.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""PRINTMAPPINGS"">    <xs:complexType>      <xs:sequence>        <xs:element name=""PRINTMAPPING"">          <xs:complexType>            <xs:sequence>              <xs:element maxOccurs=""unbounded"" name=""FIELD"">                <xs:complexType>                  <xs:attribute name=""source"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""variable"" type=""xs:string"" use=""required"" />                </xs:complexType>              </xs:element>            </xs:sequence>            <xs:attribute name=""name"" type=""xs:string"" use=""required"" />          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
-                DS.ReadXml(PathHack & "PrintMapping.xml")
+                DS.ReadXml(RemotePath & "PrintMapping.xml")
 
                 Dim PrintMappingForm As New BeltadorEngine3.AdministrationPrintMapping()
 
                 PrintMappingForm.Text &= ": " & thisSystem.Display
-                PrintMappingForm.DataPath = PathHack
+                PrintMappingForm.DataPath = RemotePath
                 PrintMappingForm.PrintMappingDataset = DS
                 PrintMappingForm.MdiParent = Me
                 PrintMappingForm.Show()
@@ -113,7 +113,7 @@ Partial Public Class DorviRio
 
         Dim thisSystem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisSystem, "AdministerPrintLink", Me) Then
-            Dim PathHack As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim RemotePath As String = "HTTP://" & thisSystem.HostToRead & ":" & thisSystem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim DS As New DataSet()
             Try
                 ' "SCALEHORIZONTAL" and "SCALEVERTICAL" have minOccurs="0", so rows from older
@@ -121,12 +121,12 @@ Partial Public Class DorviRio
                 DS.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""PRINTLINKS"">    <xs:complexType>      <xs:sequence>        <xs:element name=""PRINTLINK"">          <xs:complexType>            <xs:sequence>              <xs:element name=""NAME"" type=""xs:string"" />              <xs:element name=""LAYOUT"" type=""xs:string"" />              <xs:element name=""MAPPING"" type=""xs:string"" />              <xs:element name=""PRINTER"" type=""xs:string"" />              <xs:element name=""COLOR"" type=""xs:boolean"" />              <xs:element name=""COPIES"" type=""xs:int"" />              <xs:element name=""PAPERNAME"" type=""xs:string"" />              <xs:element name=""MARGINS"" type=""xs:string"" />              <xs:element name=""RESOLUTION"" type=""xs:string"" />              <xs:element name=""PAPERHEIGHT"" type=""xs:decimal"" />              <xs:element name=""PAPERWIDTH"" type=""xs:decimal"" />              <xs:element name=""ROTATION"" type=""xs:int"" />              <xs:element name=""LANDSCAPE"" type=""xs:boolean"" />              <xs:element name=""PAPERFIT"" type=""xs:int"" />              <xs:element name=""XPOS"" type=""xs:decimal"" />              <xs:element name=""YPOS"" type=""xs:decimal"" />              <xs:element name=""SCALEHORIZONTAL"" type=""xs:boolean"" minOccurs=""0"" />              <xs:element name=""SCALEVERTICAL"" type=""xs:boolean"" minOccurs=""0"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
                 ' Link settings are child elements, not attributes. Each one therefore becomes a
                 ' column of the PRINTLINK table, typed as the schema declares.
-                DS.ReadXml(PathHack & "PrintLink.xml")
+                DS.ReadXml(RemotePath & "PrintLink.xml")
 
                 Dim PrintLinksForm As New BeltadorEngine3.AdministrationPrintLink()
 
                 PrintLinksForm.Text &= ": " & thisSystem.Display
-                PrintLinksForm.DataPath = PathHack
+                PrintLinksForm.DataPath = RemotePath
                 PrintLinksForm.PrintLinkDataset = DS
                 PrintLinksForm.MdiParent = Me
                 PrintLinksForm.Show()

@@ -86,15 +86,15 @@ Partial Public Class DorviRio
                 ' error, malformed XML, a non-integer Action or a duplicate Name all throw here
                 ' and end in the Catch.
                 recDataset.ReadXml(strDataPath & "Cycle.xml")
-                Dim frmRecipe As New BeltadorEngine3.AdministrationCycle(strDataPath)
-                frmRecipe.Text &= ": " & sysParent.Display
-                frmRecipe.DataPath = strDataPath
-                frmRecipe.CycleDataset = recDataset
+                Dim frmCycle As New BeltadorEngine3.AdministrationCycle(strDataPath)
+                frmCycle.Text &= ": " & sysParent.Display
+                frmCycle.DataPath = strDataPath
+                frmCycle.CycleDataset = recDataset
                 ' Setting MdiParent throws unless this form is an MDI container. Because form
                 ' creation and Show sit inside the Try, such failures are also reported as a load
                 ' failure.
-                frmRecipe.MdiParent = Me
-                frmRecipe.Show()
+                frmCycle.MdiParent = Me
+                frmCycle.Show()
             Catch ex As Exception
                 ' On any failure no editor is opened and the partly filled data set is discarded.
                 MsgBox("Failed to load remote Cycle file: " & ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
@@ -212,12 +212,12 @@ Partial Public Class DorviRio
                 recDataset.ReadXml(strDataPath & "OutputMapping.xml")
                 ' Unlike the recipe and scanner editors, this editor gets the data path both
                 ' through its constructor and through DataPath.
-                Dim frmRecipe As New BeltadorEngine3.AdministrationOutputMapping(strDataPath)
-                frmRecipe.Text &= ": " & sysParent.Display
-                frmRecipe.DataPath = strDataPath
-                frmRecipe.OutputMappingDataset = recDataset
-                frmRecipe.MdiParent = Me
-                frmRecipe.Show()
+                Dim frmOutputMapping As New BeltadorEngine3.AdministrationOutputMapping(strDataPath)
+                frmOutputMapping.Text &= ": " & sysParent.Display
+                frmOutputMapping.DataPath = strDataPath
+                frmOutputMapping.OutputMappingDataset = recDataset
+                frmOutputMapping.MdiParent = Me
+                frmOutputMapping.Show()
             Catch ex As Exception
                 MsgBox("Failed to load remote Output Mapping file: " & ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
             End Try
@@ -278,12 +278,12 @@ Partial Public Class DorviRio
                     "</xs:schema>"))
                 ' The file name is appended directly to the token path, as in the other handlers.
                 recDataset.ReadXml(strDataPath & "ScannerConfig.xml")
-                Dim frmRecipe As New BeltadorEngine3.AdministrationScannerConfiguration()
-                frmRecipe.Text &= ": " & sysParent.Display
-                frmRecipe.DataPath = strDataPath
-                frmRecipe.ScannerDataset = recDataset
-                frmRecipe.MdiParent = Me
-                frmRecipe.Show()
+                Dim frmScannerConfiguration As New BeltadorEngine3.AdministrationScannerConfiguration()
+                frmScannerConfiguration.Text &= ": " & sysParent.Display
+                frmScannerConfiguration.DataPath = strDataPath
+                frmScannerConfiguration.ScannerDataset = recDataset
+                frmScannerConfiguration.MdiParent = Me
+                frmScannerConfiguration.Show()
             Catch ex As Exception
                 MsgBox("Failed to load remote Scanner Configuration file: " & ex.Message, MsgBoxStyle.Exclamation, "Remote Data Load Failure")
             End Try

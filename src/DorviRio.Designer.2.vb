@@ -26,12 +26,12 @@ Partial Class DorviRio
         Me.mnuRecipeReconciliation = New System.Windows.Forms.ToolStripMenuItem()
         Me.ClearAllCachedDataToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.LoadConfigurationFileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.mnuDataAnalysys = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuDataAnalysis = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuDataConfiguration = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuShiftConfiguration = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuRecipeToOutput = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuProcesses = New System.Windows.Forms.ToolStripMenuItem()
-        Me.SPCTestToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.StationMonitorToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.SPCToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuUnitTrace = New System.Windows.Forms.ToolStripMenuItem()
         Me.WindowsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -44,7 +44,7 @@ Partial Class DorviRio
         'MenuStrip1
         '
         Me.MenuStrip1.AllowMerge = False
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.SystemsToolStripMenuItem, Me.mnuDataAnalysys, Me.WindowsToolStripMenuItem, Me.FlowmetersToolStripMenuItem})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.SystemsToolStripMenuItem, Me.mnuDataAnalysis, Me.WindowsToolStripMenuItem, Me.FlowmetersToolStripMenuItem})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.MdiWindowListItem = Me.WindowsToolStripMenuItem
         Me.MenuStrip1.Name = "MenuStrip1"
@@ -157,12 +157,12 @@ Partial Class DorviRio
         Me.LoadConfigurationFileToolStripMenuItem.Size = New System.Drawing.Size(213, 22)
         Me.LoadConfigurationFileToolStripMenuItem.Text = "Load Configuration Folder"
         '
-        'mnuDataAnalysys
+        'mnuDataAnalysis
         '
-        Me.mnuDataAnalysys.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDataConfiguration, Me.SPCTestToolStripMenuItem, Me.SPCToolStripMenuItem, Me.mnuUnitTrace})
-        Me.mnuDataAnalysys.Name = "mnuDataAnalysys"
-        Me.mnuDataAnalysys.Size = New System.Drawing.Size(89, 20)
-        Me.mnuDataAnalysys.Text = "Data Analysis"
+        Me.mnuDataAnalysis.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDataConfiguration, Me.StationMonitorToolStripMenuItem, Me.SPCToolStripMenuItem, Me.mnuUnitTrace})
+        Me.mnuDataAnalysis.Name = "mnuDataAnalysis"
+        Me.mnuDataAnalysis.Size = New System.Drawing.Size(89, 20)
+        Me.mnuDataAnalysis.Text = "Data Analysis"
         '
         'mnuDataConfiguration
         '
@@ -189,11 +189,11 @@ Partial Class DorviRio
         Me.mnuProcesses.Size = New System.Drawing.Size(245, 22)
         Me.mnuProcesses.Text = "Processes"
         '
-        'SPCTestToolStripMenuItem
+        'StationMonitorToolStripMenuItem
         '
-        Me.SPCTestToolStripMenuItem.Name = "SPCTestToolStripMenuItem"
-        Me.SPCTestToolStripMenuItem.Size = New System.Drawing.Size(243, 22)
-        Me.SPCTestToolStripMenuItem.Text = "Station Monitor"
+        Me.StationMonitorToolStripMenuItem.Name = "StationMonitorToolStripMenuItem"
+        Me.StationMonitorToolStripMenuItem.Size = New System.Drawing.Size(243, 22)
+        Me.StationMonitorToolStripMenuItem.Text = "Station Monitor"
         '
         'SPCToolStripMenuItem
         '

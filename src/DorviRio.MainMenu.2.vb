@@ -162,7 +162,7 @@ Partial Public Class DorviRio
       frm.Show()
     End Sub
 
-    Private Sub SPCTestToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SPCTestToolStripMenuItem.Click
+    Private Sub StationMonitorToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StationMonitorToolStripMenuItem.Click
       Analytics.Instance.Form("Station Monitor")
       ' When auto-caching is off, online systems are cached once here so the monitor has data.
       ' Boolean.Parse throws unless the setting reads true or false.

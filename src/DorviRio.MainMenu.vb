@@ -281,7 +281,7 @@ Partial Public Class DorviRio
         f.Show()
     End Sub
 
-    Private Sub SPCTestToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SPCTestToolStripMenuItem.Click
+    Private Sub StationMonitorToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StationMonitorToolStripMenuItem.Click
         Analytics.Instance.Form("Station Monitor")
         If Not Boolean.Parse(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.EnvironmentItems("AutoCacheData").Value.ToString()) Then
             For Each system As BeltadorSystem In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems

@@ -3,7 +3,7 @@ Partial Class DorviRio
 
     Friend WithEvents mnuRecipeToOutput As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuProcesses As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SPCTestToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StationMonitorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuDashboardEnvironment As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents XxToolStripMenuItem As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SPCToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

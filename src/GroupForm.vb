@@ -2,9 +2,9 @@ Imports BeltadorNeighborhood
 
 Public Class GroupForm
     ''' <summary>
-    ''' sGroups carries the GUIDs of the selected systems in list order.
+    ''' sMembers carries the GUIDs of the selected systems in list order.
     ''' </summary>
-    Public Event GroupSettingsAccepted(ByVal sender As Object, ByVal grp As BeltadorSystemGroup, ByVal sGroups() As String)
+    Public Event GroupSettingsAccepted(ByVal sender As Object, ByVal grp As BeltadorSystemGroup, ByVal sMembers() As String)
     Private grpSystemGroup As BeltadorSystemGroup
 
     Public Sub DisplayDialog(ByVal grp As BeltadorSystemGroup)
@@ -72,16 +72,16 @@ Public Class GroupForm
     End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click
-        Dim sGroups As String = ""
+        Dim sMembers As String = ""
         For i As Int32 = 0 To lvContained.Items.Count - 1 Step 1
-            sGroups &= CType(lvContained.Items(i).Tag, BeltadorSystem).GUID
+            sMembers &= CType(lvContained.Items(i).Tag, BeltadorSystem).GUID
             If i <> lvContained.Items.Count - 1 Then
-                sGroups &= ","
+                sMembers &= ","
             End If
         Next
-        ' With no selected systems sGroups stays empty, and the array is empty (Split would give
+        ' With no selected systems sMembers stays empty, and the array is empty (Split would give
         ' one empty element).
-        Dim sGroupArray() As String = If(sGroups = "", {}, Split(sGroups, ","))
-        RaiseEvent GroupSettingsAccepted(Me, grpSystemGroup, sGroupArray)
+        Dim sMemberArray() As String = If(sMembers = "", {}, Split(sMembers, ","))
+        RaiseEvent GroupSettingsAccepted(Me, grpSystemGroup, sMemberArray)
     End Sub
 End Class

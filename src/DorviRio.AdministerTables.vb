@@ -50,17 +50,17 @@ Partial Public Class DorviRio
     Private Async Sub AdministerTables(sender As Object, e As EventArgs)
         Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerTable", Me) Then
-            Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim remoteDataPath As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
             Try
                 ds.ReadXmlSchema(New System.IO.StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""TABLES"">    <xs:complexType>      <xs:sequence>        <xs:element maxOccurs=""unbounded"" name=""Table"">          <xs:complexType>            <xs:sequence>              <xs:element name=""Name"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""DatabaseName"" type=""xs:string"" />              <xs:element name=""Display"" type=""xs:string"" />              <xs:element name=""StorageType"" type=""xs:int"" />              <xs:element name=""CommandType"" type=""xs:int"" />              <xs:element name=""IdentityColumn"" type=""xs:string"" />              <xs:element name=""AppendMethod"" type=""xs:int"" />              <xs:element name=""ConnectionString"" type=""xs:string"" />              <xs:element name=""SchemaStyle"" type=""xs:int"" />              <xs:element name=""SchemaLocation"" type=""xs:string"" />              <xs:element name=""ShownInOutputView"" type=""xs:boolean"" />              <xs:element name=""DisableProcessing"" type=""xs:boolean"" default=""false"" />              <xs:element name=""DisableProcessing_User"" type=""xs:string"" default="""" />              <xs:element name=""DisableProcessing_Date"" type=""xs:dateTime"" default=""1970-01-01T00:00:00"" />              <xs:element name=""IsSnifferTable"" type=""xs:boolean"" default=""false"" />              <xs:element name=""AutoLoad"" type=""xs:boolean"" default=""false"" />              <xs:element name=""LoadRange"" type=""xs:int"" default=""30"" />              <xs:element name=""UseUTC"" type=""xs:boolean"" default=""false"" />              <xs:element minOccurs=""0"" name=""TemplateFile"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""CodeField"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""SerialField"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""ModelField"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""DateField"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""LocalCacheTable"" type=""xs:string"" />              <xs:element minOccurs=""0"" name=""LocalCacheStyle"" type=""xs:int"" />              <xs:element minOccurs=""0"" name=""LocalCacheFailoverStyle"" type=""xs:int"" />              <xs:element maxOccurs=""unbounded"" name=""KeyField"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""Name"" type=""xs:string"" />                  </xs:sequence>                </xs:complexType>              </xs:element>              <xs:element maxOccurs=""unbounded"" name=""Field"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""Name"" type=""xs:string"" />                    <xs:element name=""Display"" type=""xs:string"" />                    <xs:element name=""DataType"" type=""xs:string"" />                    <xs:element name=""DefaultValue"" type=""xs:string"" default="""" />                  </xs:sequence>                </xs:complexType>              </xs:element>            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType> <xs:unique name=""Constraint2"">" & vbCrLf &
                     "              <xs:selector xpath="".//Table"" />" & vbCrLf &
                     "              <xs:field xpath=""Name"" />" & vbCrLf &
                     "              </xs:unique> </xs:element></xs:schema>"))
-                ds.ReadXml(RemoteDataServEx & "Table.xml")
+                ds.ReadXml(remoteDataPath & "Table.xml")
                 Dim childForm As AdministrationTable = New AdministrationTable
                 childForm.Text &= ": " & thisItem.Display
-                childForm.DataPath = RemoteDataServEx
+                childForm.DataPath = remoteDataPath
                 childForm.TableDataset = ds
                 childForm.MdiParent = Me
                 childForm.Show()
@@ -73,14 +73,14 @@ Partial Public Class DorviRio
     Private Async Sub AdministerIDLookups(sender As Object, e As EventArgs)
         Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerIDLookups", Me) Then
-            Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim remoteDataPath As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
             Try
                 ds.ReadXmlSchema(New System.IO.StringReader("<?xml version=""1.0"" encoding=""utf-16""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""ROOT"">    <xs:complexType>      <xs:sequence>        <xs:element name=""LOOKUPLIST"">          <xs:complexType>            <xs:sequence>              <xs:element name=""UNKNOWNSTATE"">                <xs:complexType>                  <xs:attribute name=""display"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""spanish"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""forecolor"" type=""xs:int"" use=""required"" />                  <xs:attribute name=""backcolor"" type=""xs:int"" use=""required"" />                </xs:complexType>              </xs:element>              <xs:element name=""SOURCE"">                <xs:complexType>                  <xs:attribute name=""path"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""parameter1"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""parameter2"" type=""xs:string"" use=""required"" />                </xs:complexType>              </xs:element>              <xs:element maxOccurs=""unbounded"" name=""ITEM"">                <xs:complexType>                  <xs:attribute name=""value"" type=""xs:decimal"" use=""required"" />                  <xs:attribute name=""display"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""spanish"" type=""xs:string"" use=""required"" />                  <xs:attribute name=""forecolor"" type=""xs:int"" use=""required"" />                  <xs:attribute name=""backcolor"" type=""xs:int"" use=""required"" />                  <xs:attribute name=""isDefault"" type=""xs:boolean"" default=""false"" />                  <xs:attribute name=""isSubmitable"" type=""xs:boolean"" default=""true"" />                </xs:complexType>              </xs:element>            </xs:sequence>            <xs:attribute name=""description"" type=""xs:string"" use=""required"" />          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
-                ds.ReadXml(RemoteDataServEx & "IDLookups.xml")
+                ds.ReadXml(remoteDataPath & "IDLookups.xml")
                 Dim childForm As AdministrationIDLookups = New AdministrationIDLookups
                 childForm.Text &= ": " & thisItem.Display
-                childForm.DataPath = RemoteDataServEx
+                childForm.DataPath = remoteDataPath
 
                 Try
                     Dim temp As New DataSet
@@ -104,17 +104,17 @@ Partial Public Class DorviRio
         Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         BeltadorEngine3.Controls.AutoFillTextBox.BeltadorTags = GatherTagList(thisItem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerCircuit", Me) Then
-            Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
+            Dim remoteDataPath As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Dim ds As New DataSet
             Try
                 ds.ReadXmlSchema(New System.IO.StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""CIRCUITS"">    <xs:complexType>      <xs:sequence>        <xs:element name=""CIRCUIT"">          <xs:complexType>            <xs:sequence>              <xs:element name=""Name"" type=""xs:string"" />              <xs:element name=""Cycle"" type=""xs:string"" />              <xs:element name=""StartOn"" type=""xs:string"" />              <xs:element name=""FinalDataTrigger"" type=""xs:string"" />              <xs:element name=""FinalDataWriteback"" type=""xs:string"" />              <xs:element name=""StepNumberTag"" type=""xs:string"" />              <xs:element name=""ErrorStepNumberTag"" type=""xs:string"" default="""" />              <xs:element name=""CaptureManualCircuits"" type=""xs:boolean"" default=""false"" />              <xs:element name=""SkipConditional"" type=""xs:string"" minOccurs=""0"" />              <xs:element name=""Recipe"" type=""xs:string"" />              <xs:element name=""SerialScanItem"" minOccurs=""0"" type=""xs:string"" />              <xs:element name=""CircuitIDTag"" type=""xs:string"" default="""" />              <xs:element name=""FailedToWriteHistoryPromptTag"" type=""xs:string"" default="""" />              <xs:element name=""FailedToWriteHistoryPromptValue"" type=""xs:string"" default="""" />              <xs:element name=""FailedToWriteHistoryPromptFunction"" type=""xs:string"" default="""" />              <xs:element maxOccurs=""unbounded"" name=""OUTPUTMAPPING"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""Name"" type=""xs:string"" />                  </xs:sequence>                </xs:complexType>              </xs:element>              <xs:element name=""PRINTLINK"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""name"" type=""xs:string"" />                    <xs:element name=""PRINTCONDITION"">                      <xs:complexType>                        <xs:sequence>                          <xs:element name=""condition"" type=""xs:string"" />                        </xs:sequence>                      </xs:complexType>                    </xs:element>                  </xs:sequence>                </xs:complexType>              </xs:element>              <xs:element name=""FILETEMPLATE"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""name"" type=""xs:string"" />                    <xs:element name=""FILESAVECONDITION"">                      <xs:complexType>                        <xs:sequence>                          <xs:element name=""condition"" type=""xs:string"" />                        </xs:sequence>                      </xs:complexType>                    </xs:element>                  </xs:sequence>                </xs:complexType>              </xs:element>              <xs:element maxOccurs=""unbounded"" name=""SPAWNEDCIRCUIT"">                <xs:complexType>                  <xs:sequence>                    <xs:element name=""Name"" type=""xs:string"" />                    <xs:element name=""SpawnStyle"" type=""xs:int"" />                  </xs:sequence>                </xs:complexType>              </xs:element>            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType> <xs:unique name=""Constraint2"">" & vbCrLf &
                     "              <xs:selector xpath="".//CIRCUIT"" />" & vbCrLf &
                     "              <xs:field xpath=""Name"" />" & vbCrLf &
                     "              </xs:unique> </xs:element></xs:schema>"))
-                ds.ReadXml(RemoteDataServEx & "Circuit.xml")
-                Dim childForm As AdministrationCircuit = New AdministrationCircuit(RemoteDataServEx)
+                ds.ReadXml(remoteDataPath & "Circuit.xml")
+                Dim childForm As AdministrationCircuit = New AdministrationCircuit(remoteDataPath)
                 childForm.Text &= ": " & thisItem.Display
-                childForm.DataPath = RemoteDataServEx
+                childForm.DataPath = remoteDataPath
                 childForm.CircuitDataset = ds
                 childForm.MdiParent = Me
                 childForm.Show()
@@ -128,12 +128,11 @@ Partial Public Class DorviRio
         Dim thisItem As BeltadorNeighborhood.BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorNeighborhood.BeltadorSystem)
         BeltadorEngine3.Controls.AutoFillTextBox.BeltadorTags = GatherTagList(thisItem)
         If Await DashboardGlobal.CheckSecurity(thisItem, "AdministerAnalogCalibrations", Me) Then
-            Dim RemoteDataServEx As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
-            Dim ds As New DataSet
+            Dim remoteDataPath As String = "HTTP://" & thisItem.HostToRead & ":" & thisItem.ListenPort & "/%%SPECIAL::CONFIGURATIONDATAPATH%%"
             Try
                 Dim childForm As AdministrationAnalogCalibration = New AdministrationAnalogCalibration
                 childForm.Text &= ": " & thisItem.Display
-                childForm.DataPath = RemoteDataServEx
+                childForm.DataPath = remoteDataPath
                 childForm.MdiParent = Me
                 childForm.Show()
             Catch ex As Exception

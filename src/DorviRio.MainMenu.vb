@@ -132,7 +132,7 @@ Partial Public Class DorviRio
         Dim s As BeltadorSystem = CType(CType(sender, ToolStripMenuItem).Tag, BeltadorSystem)
         BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().Systems.Remove(s)
         Try
-            Dim dock = DockPanel.Controls.Cast(Of Object)().Select(Function(d) CType(d, SystemDockPanel)).Where(Function(d) d.system Is s).Select(Function(d) d).ElementAtOrDefault(0)
+            Dim dock = DockPanel.Controls.Cast(Of SystemDockPanel)().FirstOrDefault(Function(d) d.system Is s)
             If dock IsNot Nothing Then
                 DockPanel.Controls.Remove(dock)
                 dock.Dispose()
@@ -155,9 +155,9 @@ Partial Public Class DorviRio
                     If GroupingsToolStripMenuItem.DropDownItems(j).Tag Is menuGroup.Tag Then Exit Sub
                 Next
                 GroupingsToolStripMenuItem.DropDownItems.Add(menuGroup)
-                For k As Integer = 0 To CType(menuGroup, ToolStripDropDownItem).DropDownItems.Count - 1
-                    If CType(menuGroup, ToolStripDropDownItem).DropDownItems(k).Text.ToUpper = "REMOVE FROM THIS GROUPING" Then
-                        CType(menuGroup, ToolStripDropDownItem).DropDownItems.RemoveAt(k)
+                For k As Integer = 0 To menuGroup.DropDownItems.Count - 1
+                    If menuGroup.DropDownItems(k).Text.ToUpper = "REMOVE FROM THIS GROUPING" Then
+                        menuGroup.DropDownItems.RemoveAt(k)
                         AddRemoveFromDashboard(menuGroup)
                         Exit Sub
                     End If
@@ -330,9 +330,7 @@ Partial Public Class DorviRio
         Dim img As Image = Nothing
         Dim opd As New OpenFileDialog
         opd.Multiselect = False
-        Dim f As String = ";"
-        Dim it = Imaging.ImageCodecInfo.GetImageDecoders
-        Dim s = String.Join(f, System.Linq.Enumerable.Select(Of Imaging.ImageCodecInfo, String)(it, Function(ici) ici.FilenameExtension))
+        Dim s = String.Join(";", Imaging.ImageCodecInfo.GetImageDecoders.Select(Function(ici) ici.FilenameExtension))
         opd.Filter = String.Format("Images|{0}|All Files|*.*", s)
         If opd.ShowDialog() = DialogResult.OK Then
             Try
@@ -363,8 +361,8 @@ Partial Public Class DorviRio
     End Sub
 
     Public Sub ReplaceMenus()
-        For Each dock As Control In DockPanel.Controls
-            Dim system = CType(dock, SystemDockPanel).system
+        For Each dock As SystemDockPanel In DockPanel.Controls
+            Dim system = dock.system
             Dim menu As New ContextMenuStrip
             Dim mnu As New ToolStripMenuItem("temp")
             menu.Tag = system
@@ -375,9 +373,9 @@ Partial Public Class DorviRio
             For tm = 0 To arr.Count - 1
                 menu.Items.Add(arr(tm))
             Next
-            CType(dock, SystemDockPanel).MainMenu = menu
-            CType(dock, SystemDockPanel).ContextMenuStrip = menu
-            CType(dock, SystemDockPanel).Tag = GenerateMultiMenu()
+            dock.MainMenu = menu
+            dock.ContextMenuStrip = menu
+            dock.Tag = GenerateMultiMenu()
         Next
         systems.Clear()
         groups.Clear()

@@ -66,8 +66,6 @@ Partial Public Class DorviRio
 
         End If
 
-        Exit Sub
-
     End Sub
 
     ''' <summary>

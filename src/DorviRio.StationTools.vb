@@ -285,14 +285,14 @@ Partial Public Class DorviRio
 #End Region
 
 
-#Region "Live Charts"
+#Region "Screen Recordings and File Drop"
 
     Private Sub ViewRemoteVideoRecorder(sender As Object, e As EventArgs)
         Dim system As BeltadorSystem
 
         system = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem)
 
-        ' Same Build-only check with a threshold of 4: "3.0.3" is refused and "3.0.4" passes.
+        ' Only the Build number is compared, with a threshold of 4: "3.0.3" is refused and "3.0.4" passes.
         If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion).Build < 4) Then
             MsgBox("Video is not supported before version 3.0.4")
             Return
@@ -345,7 +345,7 @@ Partial Public Class DorviRio
 
         system = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem)
 
-        ' Same Build-only check with a threshold of 3.
+        ' Only the Build number is compared, with a threshold of 3.
         If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion).Build < 3) Then
             MsgBox("File Drop is not supported before version 3.0.3")
             Return

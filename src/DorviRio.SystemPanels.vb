@@ -146,10 +146,10 @@ Partial Public Class DorviRio
                 AddSystemDropdowns(itemTemp, False)
         End Select
 
-        Dim strItems(itemTemp.DropDownItems.Count - 1) As ToolStripItem
-        itemTemp.DropDownItems.CopyTo(strItems, 0)
-        For i As Integer = 0 To strItems.Count - 1
-            itemContext.Items.Add(strItems(i))
+        Dim menuItems(itemTemp.DropDownItems.Count - 1) As ToolStripItem
+        itemTemp.DropDownItems.CopyTo(menuItems, 0)
+        For i As Integer = 0 To menuItems.Count - 1
+            itemContext.Items.Add(menuItems(i))
         Next
 
         tempPanel.MainMenu = itemContext
@@ -258,7 +258,7 @@ Partial Public Class DorviRio
 
     Friend Sub ArrangeSystemPanels()
         For idx As Integer = 0 To DockPanel.Controls.Count - 1
-            Dim tempControl As Control = DirectCast(DockPanel.Controls(idx), Control)
+            Dim tempControl As Control = DockPanel.Controls(idx)
 
             If idx > 0 Then
                 Dim priorControl As Control = DockPanel.Controls(idx - 1)

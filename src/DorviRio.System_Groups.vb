@@ -113,7 +113,7 @@ Partial Public Class DorviRio
                 ' throws and the empty Catch ends the update there.
                 If dp.system.Equals(sender) Then 'this is the dockpanel for the station whos state just changed
                     If dp.ContextMenuStrip IsNot Nothing Then
-                        For Each itm As ToolStripItem In CType(dp.ContextMenuStrip, ToolStrip).Items
+                        For Each itm As ToolStripItem In dp.ContextMenuStrip.Items
                             If TypeOf itm Is ToolStripMenuItem Then
                                 CheckForMenuItemUpdates(CType(itm, ToolStripMenuItem))
                             End If

@@ -146,32 +146,32 @@ Partial Public Class DorviRio
         mnuAdmin.DropDownItems.Add(mnuChildAdmin)
 
         ' The Printing group has no Tag and no handler. Only its three children carry the system.
-        Dim dropDownPlotting As New ToolStripMenuItem("Printing")
+        Dim dropDownPrinting As New ToolStripMenuItem("Printing")
 
         mnuChildAdmin = New ToolStripMenuItem
         mnuChildAdmin.Text = "Print Layout Administration"
         mnuChildAdmin.Tag = mnuParent.Tag
         AddHandler mnuChildAdmin.Click, AddressOf AdministerPrintLayouts
 
-        dropDownPlotting.DropDownItems.Add(mnuChildAdmin)
+        dropDownPrinting.DropDownItems.Add(mnuChildAdmin)
 
         mnuChildAdmin = New ToolStripMenuItem
         mnuChildAdmin.Text = "Print Mapping Administration"
         mnuChildAdmin.Tag = mnuParent.Tag
         AddHandler mnuChildAdmin.Click, AddressOf AdministerPrintMappings
 
-        dropDownPlotting.DropDownItems.Add(mnuChildAdmin)
+        dropDownPrinting.DropDownItems.Add(mnuChildAdmin)
 
         mnuChildAdmin = New ToolStripMenuItem
         mnuChildAdmin.Text = "Print Link Administration"
         mnuChildAdmin.Tag = mnuParent.Tag
         AddHandler mnuChildAdmin.Click, AddressOf AdministerPrintLinks
 
-        dropDownPlotting.DropDownItems.Add(mnuChildAdmin)
+        dropDownPrinting.DropDownItems.Add(mnuChildAdmin)
 
         ' The Printing group is added after Analog Calibration, so it appears between that item
         ' and Watchdog Administration.
-        mnuAdmin.DropDownItems.Add(dropDownPlotting)
+        mnuAdmin.DropDownItems.Add(dropDownPrinting)
 
         mnuChildAdmin = New ToolStripMenuItem
         mnuChildAdmin.Text = "Watchdog Administration"
@@ -255,14 +255,11 @@ Partial Public Class DorviRio
 
         ' Screen recorder menu item.
 
-        Dim myScreenRecorderSystem As BeltadorNeighborhood.BeltadorSystem
-
         Dim mnuVideo As New ToolStripMenuItem
         mnuVideo.Tag = mnuParent.Tag
         mnuVideo.Text = "Screen Recordings"
         mnuVideo.Image = imgLive
         mnuVideo.ImageScaling = ToolStripItemImageScaling.None
-        myScreenRecorderSystem = mnuVideo.Tag
         AddHandler mnuVideo.Click, AddressOf ViewRemoteVideoRecorder
 
         mnuParent.DropDownItems.Add(mnuVideo)
@@ -271,14 +268,11 @@ Partial Public Class DorviRio
 
     Private Sub AddFileDrop(ByVal mnuParent As ToolStripMenuItem)
 
-        Dim myFileDropSystem As BeltadorNeighborhood.BeltadorSystem
-
         Dim mnuFileDrop As New ToolStripMenuItem
         mnuFileDrop.Tag = mnuParent.Tag
         mnuFileDrop.Text = "Remote File Drop"
         mnuFileDrop.Image = imgBackup
         mnuFileDrop.ImageScaling = ToolStripItemImageScaling.None
-        myFileDropSystem = mnuFileDrop.Tag
         AddHandler mnuFileDrop.Click, AddressOf LoadRemoteFileDrop
 
         mnuParent.DropDownItems.Add(mnuFileDrop)
@@ -363,7 +357,7 @@ Partial Public Class DorviRio
 
     ''' <summary>
     ''' Gives back the cached sniffer-test connection when it still matches this system, and
-    ''' otherwise builds a new one. A match needs the stored host to equal mySystem.IP and the
+    ''' otherwise builds a new one. A match needs the stored host to equal mySystem.HostToRead and the
     ''' stored port to equal mySystem.ListenPort. With no cached connection yet, a new one is always
     ''' built.
     ''' </summary>

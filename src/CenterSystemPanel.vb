@@ -25,7 +25,7 @@ Public Class CenterSystemPanel
     Private cpuValues As New ChartValues(Of PerformanceData)
     Private ramValues As New ChartValues(Of PerformanceData)
 
-    Private cpuchart As LiveCharts.WinForms.CartesianChart
+    Private cpuChart As LiveCharts.WinForms.CartesianChart
     Private ramChart As LiveCharts.WinForms.CartesianChart
 
     Private nameLabel As AntiAliasedLabel
@@ -54,7 +54,7 @@ Public Class CenterSystemPanel
                     currentDock.PerformanceClient.ResetHandler()
                     cpuValues?.Clear()
                     ramValues?.Clear()
-                    cpuchart?.Dispose()
+                    cpuChart?.Dispose()
                     ramChart?.Dispose()
                 Else
                     ' The whole version is compared with 3.0.8. "3.0.7" hides the panel,
@@ -138,12 +138,12 @@ Public Class CenterSystemPanel
     ''' window handle.
     ''' </summary>
     Private Sub OnDataAdded(ByVal sender As Object, ByVal e As DataAddedArgs)
-        If e.Data.Source = "Processor" AndAlso Not cpuchart Is Nothing AndAlso cpuchart.IsHandleCreated Then
+        If e.Data.Source = "Processor" AndAlso Not cpuChart Is Nothing AndAlso cpuChart.IsHandleCreated Then
 
             ' Keeps a window of ten points. At ten, the oldest by Time is removed and then the
             ' new one is added, so the count stays at ten.
             If cpuValues.Count >= 10 Then
-                Dim oldest = GetOldest(cpuchart)
+                Dim oldest = GetOldest(cpuChart)
                 If Not oldest Is Nothing Then
                     cpuValues.Remove(oldest)
                 End If
@@ -152,8 +152,8 @@ Public Class CenterSystemPanel
             cpuValues.Add(e.Data)
 
             ' Axis limits are set on the chart's UI thread.
-            cpuchart.Invoke(Sub()
-                                SetAxisLimits(cpuchart, Date.Now)
+            cpuChart.Invoke(Sub()
+                                SetAxisLimits(cpuChart, Date.Now)
 
                             End Sub)
             ' Stops processor samples from falling through to the memory chart.
@@ -212,10 +212,10 @@ Public Class CenterSystemPanel
         Me.Controls.Add(x)
 
 
-        cpuchart = New LiveCharts.WinForms.CartesianChart()
-        cpuchart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
-        cpuchart.Location = New Point((Me.Width / 2) - (cpuchart.Size.Width / 2), Me.Height * 0.15)
-        cpuchart.Background = New SolidColorBrush(Colors.Gainsboro)
+        cpuChart = New LiveCharts.WinForms.CartesianChart()
+        cpuChart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
+        cpuChart.Location = New Point((Me.Width / 2) - (cpuChart.Size.Width / 2), Me.Height * 0.15)
+        cpuChart.Background = New SolidColorBrush(Colors.Gainsboro)
         ' This registers the mapper in LiveCharts for every chart that uses PerformanceData. X
         ' is Time in ticks. Y is Value for processor samples and MemoryValue for all others.
         Charting.For(Of PerformanceData)(Mappers.Xy(Of PerformanceData)().X(Function(model) CDbl(model.Time.Ticks)).Y(Function(model) CDbl(IIf(model.Source = "Processor", model.Value, model.MemoryValue))), SeriesOrientation.All)
@@ -238,24 +238,24 @@ Public Class CenterSystemPanel
         x_axis.Separator.Step = TimeSpan.FromSeconds(1).Ticks
         ' Turns a tick value back into a date and shows it as minutes:seconds.
         x_axis.LabelFormatter = AddressOf FormatVal
-        cpuchart.AxisX = New AxesCollection()
-        cpuchart.AxisX.Add(x_axis)
+        cpuChart.AxisX = New AxesCollection()
+        cpuChart.AxisX.Add(x_axis)
 
-        SetAxisLimits(cpuchart, Date.Now)
+        SetAxisLimits(cpuChart, Date.Now)
 
-        cpuchart.AxisY = New AxesCollection()
+        cpuChart.AxisY = New AxesCollection()
         Dim y_axis = New Axis()
         ' The Y axis always starts at zero and is not fitted to the lowest sample.
         y_axis.MinValue = 0D
         y_axis.Foreground = New SolidColorBrush(Colors.DarkSlateGray)
         y_axis.LabelFormatter = AddressOf FormatCpu
         y_axis.Title = "CPU Usage"
-        cpuchart.AxisY.Add(y_axis)
-        cpuchart.Series = New SeriesCollection()
-        cpuchart.Series.Add(series)
+        cpuChart.AxisY.Add(y_axis)
+        cpuChart.Series = New SeriesCollection()
+        cpuChart.Series.Add(series)
 
 
-        Me.Controls.Add(cpuchart)
+        Me.Controls.Add(cpuChart)
 
         ramChart = New LiveCharts.WinForms.CartesianChart()
         ramChart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
@@ -312,7 +312,7 @@ Public Class CenterSystemPanel
     ''' Keeps the RGB and sets alpha to 170 of 255, about two thirds opaque, so the fill stays
     ''' lighter than the stroke.
     ''' </summary>
-    Private Function GetTransparentColor(ByVal color As System.Windows.Media.Color) As Object
+    Private Function GetTransparentColor(ByVal color As System.Windows.Media.Color) As System.Windows.Media.Color
         Return Windows.Media.Color.FromArgb(170, color.R, color.G, color.B)
     End Function
 
@@ -320,7 +320,7 @@ Public Class CenterSystemPanel
     ''' Scans by Time instead of taking the first item, so the result does not depend on the
     ''' order of the collection.
     ''' </summary>
-    Private Function GetOldest(ByVal chart As LiveCharts.WinForms.CartesianChart) As Object
+    Private Function GetOldest(ByVal chart As LiveCharts.WinForms.CartesianChart) As PerformanceData
         If chart Is Nothing OrElse chart.Series Is Nothing OrElse chart.Series.Count = 0 Then
             Return Nothing
         End If
@@ -335,7 +335,7 @@ Public Class CenterSystemPanel
         Return oldest
     End Function
 
-    Private Function GetNewest(ByVal chart As LiveCharts.WinForms.CartesianChart) As Object
+    Private Function GetNewest(ByVal chart As LiveCharts.WinForms.CartesianChart) As PerformanceData
         If chart Is Nothing OrElse chart.Series Is Nothing OrElse chart.Series.Count = 0 Then
             Return Nothing
         End If
@@ -378,14 +378,14 @@ Public Class CenterSystemPanel
     ''' panel's current Width and Height.
     ''' </summary>
     Public Sub Resized(size As Size)
-        If nameLabel Is Nothing OrElse cpuchart Is Nothing OrElse ramChart Is Nothing Then
+        If nameLabel Is Nothing OrElse cpuChart Is Nothing OrElse ramChart Is Nothing Then
             Return
         End If
 
         nameLabel.Size = New Size(Me.Width, 30)
         nameLabel.Location = New Size(0, 25)
-        cpuchart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
-        cpuchart.Location = New Point((Me.Width / 2) - (cpuchart.Size.Width / 2), Me.Height * 0.15)
+        cpuChart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
+        cpuChart.Location = New Point((Me.Width / 2) - (cpuChart.Size.Width / 2), Me.Height * 0.15)
         ramChart.Size = New Size(Me.Width * 2 / 3, Me.Height * 0.4)
         ramChart.Location = New Point((Me.Width / 2) - (ramChart.Size.Width / 2), Me.Height * 0.6)
     End Sub

@@ -13,7 +13,7 @@ Public Class LegacyConfigurationUtility
 
     Private Sub OpenInBrowserBTN_Click(sender As Object, e As EventArgs) Handles OpenInBrowserBTN.Click
         Try
-            Dim proc As Process = Process.Start(WebBrowser1.Url.AbsoluteUri)
+            Process.Start(WebBrowser1.Url.AbsoluteUri)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -19,7 +19,7 @@ Public Class LiveScreen
     Private bWantControl As Boolean = False
     Private dsSystem As BeltadorNeighborhood.BeltadorSystem
     Private bKilling As Boolean = False
-    Private recording As Object = False
+    Private recording As Boolean = False
     Private gr As Graphics
     ''' <summary>
     ''' The guid of this live view. Internal so other forms within the dashboard can locate this live view easily to receive their updates.
@@ -183,8 +183,6 @@ Public Class LiveScreen
             If VNCPanel1.BackgroundImage Is Nothing Then Exit Sub
             LastMouseInput = DateTime.Now
 
-            Dim v As Object = GetVersion()
-
             ' Set scaling vars - either of these should work, but only one should be allowed due to aspect ratio
             Dim screenPointX As Single
             Dim screenPointY As Single
@@ -269,8 +267,8 @@ Public Class LiveScreen
 
     Private Sub RecordScreenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RecordScreenToolStripMenuItem.Click
         recording = Not recording
-        Me.RecordScreenToolStripMenuItem.Text = If(CBool(recording), "Stop Recording", "Record Screen")
-        Dim url As String = String.Format("HTTP://{0}:{1}/{2}RECORDING", myHost, myPort, If(CBool(recording), "START", "STOP"))
+        Me.RecordScreenToolStripMenuItem.Text = If(recording, "Stop Recording", "Record Screen")
+        Dim url As String = String.Format("HTTP://{0}:{1}/{2}RECORDING", myHost, myPort, If(recording, "START", "STOP"))
         Dim ds As New DataSet
         ds.ReadXmlSchema(New StringReader("<?xml version=""1.0"" encoding=""utf-8""?><xs:schema attributeFormDefault=""unqualified"" elementFormDefault=""qualified"" xmlns:xs=""http://www.w3.org/2001/XMLSchema"">  <xs:element name=""BeltaDor_Response"">    <xs:complexType>      <xs:sequence>        <xs:element name=""Response"">          <xs:complexType>            <xs:sequence>              <xs:element name=""OriginalRequest"" type=""xs:string"" />              <xs:element name=""RequestGUID"" type=""xs:string"" />              <xs:element name=""ResponseStatus"" type=""xs:int"" />              <xs:element name=""ObjectClass"" type=""xs:string"" nillable=""true"" />              <xs:element name=""ObjectVersion"" type=""xs:decimal"" nillable=""true"" />              <xs:element name=""ObjectData"" type=""xs:string"" />              <xs:element name=""ObjectCompressed"" type=""xs:boolean"" />            </xs:sequence>          </xs:complexType>        </xs:element>      </xs:sequence>    </xs:complexType>  </xs:element></xs:schema>"))
         ds.ReadXml(url)

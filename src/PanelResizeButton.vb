@@ -15,7 +15,7 @@ Public Class PanelResizeButton
     ''' Width restored if the panel is expanded before it has been collapsed. The first collapse
     ''' replaces it with the real width.
     ''' </summary>
-    Private sizeCache As Object = 250
+    Private sizeCache As Integer = 250
 
 
 
@@ -36,11 +36,11 @@ Public Class PanelResizeButton
         Width = 26
         Height = 40
 
-        expand = My.Resources.Resources.expanda
-        collapse = My.Resources.Resources.collpase
+        expand = My.Resources.expanda
+        collapse = My.Resources.collpase
 
         ' Starts with the collapse image to match expanded = True.
-        Image = My.Resources.Resources.collpase
+        Image = My.Resources.collpase
     End Sub
 
 

@@ -68,16 +68,13 @@ Public Class SubTagViewer
             timer = Nothing
         End If
 
-        If RunningTask IsNot Nothing Then
-            Dim s = RunningTask.Status
-        End If
 
         CancelSource.Cancel()
 
     End Sub
 
     Private WithEvents timer As Windows.Forms.Timer
-    Private ReadOnly _tickLength = 500
+    Private ReadOnly _tickLength As Integer = 500
     Private RunningTask As Task
     Private CancelSource As CancellationTokenSource = New CancellationTokenSource
 

@@ -14,7 +14,7 @@ Public Class SizeablePanel
     Private Const cGripSize As Integer = 20
     Private mDragging As Boolean
     Private mDragPos As Point
-    Private Y As Object = 5
+    Private Y As Integer = 5
     Public resize As PanelResizeButton
     Public menu As ContextMenuStrip
 

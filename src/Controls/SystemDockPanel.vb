@@ -24,7 +24,7 @@ Public Class SystemDockPanel
     Shared WhiteBrush As New SolidBrush(Color.White)
     Shared TextFormat As New StringFormat
     Private mouseLocation As Point
-    Private dragging As Object = False
+    Private dragging As Boolean = False
     Private host As String = "localhost"
     Private port As String = "19336"
     Private client As TcpClient
@@ -34,10 +34,10 @@ Public Class SystemDockPanel
     Private ReadOnly imageLock As New Object
     Private cachedImage As Image
     Public system As BeltadorSystem
-    Private consecutiveFails As Object = 0
+    Private consecutiveFails As Integer = 0
     Shared warn As Image = ResizeImage(My.Resources.warn_icon, 24, 24)
     Dim wheel As Bitmap = My.Resources.wheel
-    Dim backwardsCompatibility As Object = False
+    Dim backwardsCompatibility As Boolean = False
     Dim showInfo As Boolean
     Dim ping As String = "100"
     Public isSelected As Boolean
@@ -94,7 +94,7 @@ Public Class SystemDockPanel
                     Exit Sub
                 End If
             End If
-            If Not IgnoreVersion AndAlso CBool(backwardsCompatibility) Then
+            If Not IgnoreVersion AndAlso backwardsCompatibility Then
                 Dim viewBounds As New Rectangle(35, 0, Width - 60, Height)
                 Dim panelBounds As New Rectangle(0, 0, Width, Height)
                 .FillRectangle(DarkBrush, panelBounds)
@@ -144,11 +144,11 @@ Public Class SystemDockPanel
 
                         If c.Count > 0 Then
                             Dim li As PerformanceData = c.Last
-                            If li Is Nothing = False Then cval = If(CStr(li.Value), "")
+                            If li IsNot Nothing Then cval = If(CStr(li.Value), "")
                         End If
                         If m.Count > 0 Then
                             Dim li As PerformanceData = m.Last
-                            If li Is Nothing = False Then mval = If(CStr(li.MemoryValue), "")
+                            If li IsNot Nothing Then mval = If(CStr(li.MemoryValue), "")
                         End If
                         Dim cpuBounds As New Rectangle(0, 20, Width, Height / 2 - 20)
                         .DrawString("CPU Usage: " & cval & "%", SmallFont, WhiteBrush, cpuBounds, TextFormat)
@@ -370,7 +370,7 @@ Public Class SystemDockPanel
             If ModifierKeys.HasFlag(Keys.Control) Then
                 isSelected = Not isSelected
             ElseIf e.Button <> MouseButtons.Right Then
-                isSelected = Nothing
+                isSelected = False
                 mouseLocation = e.Location
                 Parent.Controls.SetChildIndex(Me, 0)
                 DorviRio.CenterPanel.SelectedDock = Me

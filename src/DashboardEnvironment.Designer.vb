@@ -55,12 +55,12 @@ Partial Class DashboardEnvironment
         Me.UseSQLiteForCache = New System.Windows.Forms.CheckBox()
         Me.chkAutoCache = New System.Windows.Forms.CheckBox()
         Me.GroupBox7 = New System.Windows.Forms.GroupBox()
-        Me.CheckBox1 = New System.Windows.Forms.CheckBox()
+        Me.chkSingleInstance = New System.Windows.Forms.CheckBox()
         Me.GroupBox8 = New System.Windows.Forms.GroupBox()
         Me.fpsUpDown = New System.Windows.Forms.NumericUpDown()
         Me.GroupBox9 = New System.Windows.Forms.GroupBox()
         Me.Label13 = New System.Windows.Forms.Label()
-        Me.CheckBox2 = New System.Windows.Forms.CheckBox()
+        Me.chkIgnoreVersion = New System.Windows.Forms.CheckBox()
         Me.GroupBox1.SuspendLayout()
         CType(Me.udSeconds, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.udMinutes, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -388,7 +388,7 @@ Partial Class DashboardEnvironment
         '
         'GroupBox7
         '
-        Me.GroupBox7.Controls.Add(Me.CheckBox1)
+        Me.GroupBox7.Controls.Add(Me.chkSingleInstance)
         Me.GroupBox7.Controls.Add(Me.Label10)
         Me.GroupBox7.Location = New System.Drawing.Point(12, 236)
         Me.GroupBox7.Name = "GroupBox7"
@@ -396,15 +396,15 @@ Partial Class DashboardEnvironment
         Me.GroupBox7.TabIndex = 14
         Me.GroupBox7.TabStop = False
         '
-        'CheckBox1
+        'chkSingleInstance
         '
-        Me.CheckBox1.AutoSize = True
-        Me.CheckBox1.Location = New System.Drawing.Point(16, 32)
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.Size = New System.Drawing.Size(191, 17)
-        Me.CheckBox1.TabIndex = 13
-        Me.CheckBox1.Text = "One Dashboard at Any Given Time"
-        Me.CheckBox1.UseVisualStyleBackColor = True
+        Me.chkSingleInstance.AutoSize = True
+        Me.chkSingleInstance.Location = New System.Drawing.Point(16, 32)
+        Me.chkSingleInstance.Name = "chkSingleInstance"
+        Me.chkSingleInstance.Size = New System.Drawing.Size(191, 17)
+        Me.chkSingleInstance.TabIndex = 13
+        Me.chkSingleInstance.Text = "One Dashboard at Any Given Time"
+        Me.chkSingleInstance.UseVisualStyleBackColor = True
         '
         'GroupBox8
         '
@@ -428,7 +428,7 @@ Partial Class DashboardEnvironment
         '
         'GroupBox9
         '
-        Me.GroupBox9.Controls.Add(Me.CheckBox2)
+        Me.GroupBox9.Controls.Add(Me.chkIgnoreVersion)
         Me.GroupBox9.Controls.Add(Me.Label13)
         Me.GroupBox9.Location = New System.Drawing.Point(268, 236)
         Me.GroupBox9.Name = "GroupBox9"
@@ -447,15 +447,15 @@ Partial Class DashboardEnvironment
         Me.Label13.Text = "Version Override"
         Me.ttHelp.SetToolTip(Me.Label13, "The default time frame that the System Monitor will start with.")
         '
-        'CheckBox2
+        'chkIgnoreVersion
         '
-        Me.CheckBox2.AutoSize = True
-        Me.CheckBox2.Location = New System.Drawing.Point(30, 28)
-        Me.CheckBox2.Name = "CheckBox2"
-        Me.CheckBox2.Size = New System.Drawing.Size(130, 17)
-        Me.CheckBox2.TabIndex = 14
-        Me.CheckBox2.Text = "Ignore Engine Version"
-        Me.CheckBox2.UseVisualStyleBackColor = True
+        Me.chkIgnoreVersion.AutoSize = True
+        Me.chkIgnoreVersion.Location = New System.Drawing.Point(30, 28)
+        Me.chkIgnoreVersion.Name = "chkIgnoreVersion"
+        Me.chkIgnoreVersion.Size = New System.Drawing.Size(130, 17)
+        Me.chkIgnoreVersion.TabIndex = 14
+        Me.chkIgnoreVersion.Text = "Ignore Engine Version"
+        Me.chkIgnoreVersion.UseVisualStyleBackColor = True
         '
         'DashboardEnvironment
         '
@@ -529,7 +529,7 @@ Partial Class DashboardEnvironment
     Friend WithEvents chkAutoCache As System.Windows.Forms.CheckBox
     Friend WithEvents Label9 As System.Windows.Forms.Label
     Friend WithEvents GroupBox7 As System.Windows.Forms.GroupBox
-    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSingleInstance As System.Windows.Forms.CheckBox
     Friend WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents GroupBox8 As System.Windows.Forms.GroupBox
     Friend WithEvents fpsUpDown As System.Windows.Forms.NumericUpDown
@@ -538,6 +538,6 @@ Partial Class DashboardEnvironment
     Friend WithEvents nudMonthsToMaintain As System.Windows.Forms.NumericUpDown
     Friend WithEvents UseSQLiteForCache As System.Windows.Forms.CheckBox
     Friend WithEvents GroupBox9 As System.Windows.Forms.GroupBox
-    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkIgnoreVersion As System.Windows.Forms.CheckBox
     Friend WithEvents Label13 As System.Windows.Forms.Label
 End Class

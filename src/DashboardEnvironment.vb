@@ -30,8 +30,8 @@ Public Class DashboardEnvironment
         ' The range is 30000-1800000 ms (30 s to 30 min) in steps of 1000. A stored value outside
         ' it makes this assignment throw.
         udSecurityTimeout.Value = GetInstance.EnvironmentItems("SecurityTimeout").Value
-        CheckBox2.Checked = GetInstance.EnvironmentItems("IgnoreVersion").Value
-        CheckBox1.Checked = GetInstance.EnvironmentItems("SingleInstance").Value
+        chkIgnoreVersion.Checked = GetInstance.EnvironmentItems("IgnoreVersion").Value
+        chkSingleInstance.Checked = GetInstance.EnvironmentItems("SingleInstance").Value
         bFormChanging = False
     End Sub
 
@@ -168,11 +168,11 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("AutoCacheData").Value = chkAutoCache.Checked
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox1.CheckedChanged
+    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles chkSingleInstance.CheckedChanged
         If bFormChanging = True Then
             Return
         End If
-        GetInstance.EnvironmentItems("SingleInstance").Value = CheckBox1.Checked
+        GetInstance.EnvironmentItems("SingleInstance").Value = chkSingleInstance.Checked
     End Sub
 
     Private Sub FpsValueChanged(sender As Object, e As EventArgs) Handles fpsUpDown.ValueChanged
@@ -182,11 +182,11 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("LiveFPS").Value = fpsUpDown.Value
     End Sub
 
-    Private Sub CheckBox2_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox2.CheckedChanged
+    Private Sub CheckBox2_CheckedChanged(sender As Object, e As EventArgs) Handles chkIgnoreVersion.CheckedChanged
         If bFormChanging = True Then
             Return
         End If
-        GetInstance.EnvironmentItems("IgnoreVersion").Value = CheckBox2.Checked
+        GetInstance.EnvironmentItems("IgnoreVersion").Value = chkIgnoreVersion.Checked
     End Sub
 
     Private Sub UseSQLiteForCache_CheckedChanged(sender As Object, e As EventArgs) Handles UseSQLiteForCache.CheckedChanged
@@ -196,7 +196,7 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("CacheUseSQLite").Value = UseSQLiteForCache.Checked
     End Sub
 
-    Private Sub nudMonthsToMaintain_CheckedChanged(sender As Object, e As EventArgs) Handles nudMonthsToMaintain.ValueChanged
+    Private Sub nudMonthsToMaintain_ValueChanged(sender As Object, e As EventArgs) Handles nudMonthsToMaintain.ValueChanged
         If bFormChanging = True Then
             Return
         End If

@@ -87,10 +87,10 @@ Public Class RestartForm
             Me.Visible = False
             ' Runs off the UI thread so that Task.WaitAll inside does not freeze the window while
             ' every engine restarts.
-            Dim tasks As New Task(Sub()
+            Dim updateTask As New Task(Sub()
                                       UpdateMultipleSystems()
                                   End Sub)
-            tasks.Start()
+            updateTask.Start()
 
         End If
     End Sub

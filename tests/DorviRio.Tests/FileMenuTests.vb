@@ -29,7 +29,7 @@ Public Class FileMenuTests
         Assert.That(fps.Value, [Is].EqualTo(4))
         fps.Value = 12
         CType(env.Controls.Find("udIconSize", True).Single, NumericUpDown).Value = 40
-        CType(env.Controls.Find("CheckBox1", True).Single, CheckBox).Checked = True
+        CType(env.Controls.Find("chkSingleInstance", True).Single, CheckBox).Checked = True
         Assert.That(Mod_DashboardMain.imgAdd.Width, [Is].EqualTo(40))
         Assert.That(MenuItem(form, "Systems", "Groupings", "Add Grouping...").Image, [Is].SameAs(Mod_DashboardMain.imgAdd))
 
@@ -37,7 +37,7 @@ Public Class FileMenuTests
         Assert.That(CInt(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.EnvironmentItems("LiveFPS").Value), [Is].EqualTo(12))
         Assert.That(CInt(BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.EnvironmentItems("SystemIconSize").Value), [Is].EqualTo(40))
         MenuItem(form, "File", "Dashboard Environment Settings").PerformClick()
-        Assert.That(CType(form.MdiChildren.OfType(Of Global.DorviRio.DashboardEnvironment).Last.Controls.Find("CheckBox1", True).Single, CheckBox).Checked, "one dashboard, as kept")
+        Assert.That(CType(form.MdiChildren.OfType(Of Global.DorviRio.DashboardEnvironment).Last.Controls.Find("chkSingleInstance", True).Single, CheckBox).Checked, "one dashboard, as kept")
         Dim app = Activator.CreateInstance(GetType(Global.DorviRio.DorviRio).Assembly.GetType("DorviRio.My.MyApplication"), True)
         Assert.That(CBool(app.GetType.GetProperty("IsSingleInstance", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(app)), "the start keeps one dashboard")
     End Sub

@@ -97,20 +97,20 @@ Public Class ProcessSystemPicker
             '' Add the new process system
             If bGO Then
                 Dim sRecipeTable As String = txtRecipeTable.Text
-                Dim sRecipeModeLField As String = Nothing
+                Dim sRecipeModelField As String = Nothing
                 If cboRecipeModel.SelectedItem IsNot Nothing Then
-                    sRecipeModeLField = CType(cboRecipeModel.SelectedItem, Field).Name
+                    sRecipeModelField = CType(cboRecipeModel.SelectedItem, Field).Name
                 End If
                 Dim sOutputTable As String = txtOutputTable.Text
                 Dim oSelectedSystem As Object = cboSystems.SelectedItem
                 If (sRecipeTable Is Nothing) Or _
-                   (sRecipeModeLField Is Nothing) Or _
+                   (sRecipeModelField Is Nothing) Or _
                    (sOutputTable Is Nothing) Or _
                    (oSelectedSystem Is Nothing) Then
                     MsgBox("Invalid value(s)!")
                 Else
                     p.ProcessSystems.Add(New ProcessSystem(sRecipeTable, _
-                                                sRecipeModeLField, _
+                                                sRecipeModelField, _
                                                 sOutputTable, _
                                                 CType(oSelectedSystem, BeltadorSystem).GUID) _
                                                     )

@@ -205,10 +205,6 @@ Partial Public Class ProcessEvaluation
             Dim current_model As String = rows(0).Item("ModelNumber").ToString.ToUpper
             Dim current_model_total_runs As Integer = 0
 
-            Dim total_inputs As Integer = 0
-            Dim total_outputs As Integer = 0
-            Dim total_requests_run As Integer = 0
-            Dim total_serials_seen As Integer = 0
             If lvProduction.InvokeRequired Then
                 Me.Invoke(Sub() lvProduction.Items.Clear())
             Else
@@ -219,10 +215,6 @@ Partial Public Class ProcessEvaluation
                 ' Model names are compared upper-cased, so case variants of one model merge into
                 ' one line.
                 If row.Item("ModelNumber").ToString.ToUpper <> current_model Then 'Flush to Lv
-                    total_serials_seen += list_running.Count
-                    total_inputs += list_ready.Count
-                    total_requests_run += list_requests.Count
-                    total_outputs += list_complete.Count
                     Dim lvi As New ListViewItem(current_model)
                     lvi.SubItems.Add(list_complete.Count.ToString)
                     lvi.SubItems.Add(current_model_total_runs.ToString)
@@ -357,7 +349,7 @@ Partial Public Class ProcessEvaluation
             ' selection.
             If cboCompensationModel.SelectedIndex <> -1 AndAlso cboCompensationTimeRange.SelectedIndex <> -1 AndAlso CompRelXFieldCB.SelectedIndex <> -1 AndAlso CompRelYFieldCB.SelectedIndex <> -1 Then
                 'Based on this information, I can pop up a choose dates or whatever if necesary.
-                Dim _Dataset As DataRow() = Nothing
+                Dim outputRows As DataRow() = Nothing
                 ' Only the first selected station's output table is used for compensation data.
                 Dim ReportSystem As BeltadorSystem = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems(sProductionReportStationsGUIDs(0))
                 Dim OutputTable As BeltadorEngine3.BeltadorData.Table = ReportSystem.Tables(pProductionReportProcess.ProcessSystems(ReportSystem.GUID).OutputTable)
@@ -377,15 +369,15 @@ Partial Public Class ProcessEvaluation
                     AddHandler dp.DatesChosen, AddressOf CustomDatesChosen
                     customDates = Nothing
                     dp.ShowDialog()
-                    If customDates IsNot Nothing Then _Dataset = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & customDates(1).ToString & "' AND " & DateField & " >= '" & customDates(0).ToString & "'")
+                    If customDates IsNot Nothing Then outputRows = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & customDates(1).ToString & "' AND " & DateField & " >= '" & customDates(0).ToString & "'")
                 Else
                     Dim SpcTimeFrame As New SPCTimeFrame("", TimeRange)
                     SpcTimeFrame.RefreshDates()
                     ' Single quotes in the model value are doubled to keep the filter literal
                     ' intact. Only rows with code 1 inside the time frame are kept.
-                    _Dataset = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & SpcTimeFrame.StopDate.ToString & "' AND " & DateField & " >= '" & SpcTimeFrame.StartDate.ToString & "'")
+                    outputRows = dpSPC.ProcessData.OutputDataSet.Tables(OutputTable.DatabaseName).Select(ModelField & "='" & modelValue.Replace("'", "''") & "' AND " & CodeField & "=1 AND " & DateField & " <= '" & SpcTimeFrame.StopDate.ToString & "' AND " & DateField & " >= '" & SpcTimeFrame.StartDate.ToString & "'")
                 End If
-                Me.lblRecords.Text = CStr(If(_Dataset?.Count, 0))
+                Me.lblRecords.Text = CStr(If(outputRows?.Count, 0))
 
 
                 ' This local graph shadows the form's graph field, so the scatter panel's graph is
@@ -407,8 +399,8 @@ Partial Public Class ProcessEvaluation
 
                 Dim xfield As BeltadorEngine3.BeltadorData.Field = CType(Me.CompRelXFieldCB.SelectedItem, BeltadorEngine3.BeltadorData.Field)
                 Dim yfield As BeltadorEngine3.BeltadorData.Field = CType(Me.CompRelYFieldCB.SelectedItem, BeltadorEngine3.BeltadorData.Field)
-                If _Dataset IsNot Nothing AndAlso _Dataset.Count > 0 Then
-                    For Each dr As DataRow In _Dataset
+                If outputRows IsNot Nothing AndAlso outputRows.Count > 0 Then
+                    For Each dr As DataRow In outputRows
                         ' Rows lacking either chosen column are skipped rather than plotted.
                         If dr.Table.Columns.Contains(xfield.Name) AndAlso dr.Table.Columns.Contains(yfield.Name) Then
                             Dim x As Double = CDbl(dr.Item(xfield.Name))
@@ -503,8 +495,6 @@ Partial Public Class ProcessEvaluation
 
             Dim XAxisTitle As String = Me.xaxisLabel.Text
             Dim YAxisTitle As String = Me.yaxisLabel.Text
-            Dim GraphTitle As String = Me.graphTitle.Text
-            Dim XInterval As String = Me.HistogramInterval.Text
             Dim hcolumn As BeltadorEngine3.BeltadorData.Field = Me.HistogramColumn.SelectedItem
             Dim ViewOption As SPCTimeFrame.SPCTimeFrameTypes = DirectCast(Me.cboTimeFrame.SelectedItem, BeltadorEngine3.ComboItem).Value
             ' Only the first selected station's output table feeds the histogram.

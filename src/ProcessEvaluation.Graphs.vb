@@ -21,7 +21,7 @@ Partial Public Class ProcessEvaluation
     ''' <summary>
     ''' While this is True, the selection handlers ignore index changes and leave dpSPC alone.
     ''' </summary>
-    Private bFormChanging = False
+    Private bFormChanging As Boolean = False
 
     ''' <summary>
     ''' Keyed by station system GUID. Each entry holds the per-process data, indexed by process
@@ -96,11 +96,11 @@ Partial Public Class ProcessEvaluation
                 For Each rto As RecipeToOutputMappingSystem In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance().RecipeToOutputSystems
                     If rto.SystemGUID = sys.GUID Then
 
-                        Dim theseFields = From thisField In rto.Fields.Cast(Of Object) Select DirectCast(thisField, RecipeToOutputField)
+                        Dim theseFields = rto.Fields.Cast(Of RecipeToOutputField)()
 
                         ' Only the fields mapped to this process system's output table are offered
                         ' as relations.
-                        Dim listCurrentFields = From bob In theseFields Where bob.OutputTable = ps.OutputTable
+                        Dim listCurrentFields = From thisField In theseFields Where thisField.OutputTable = ps.OutputTable
 
                         ' The station entry is created on first use so that the dictionary lookup
                         ' below does not throw KeyNotFoundException.
@@ -118,18 +118,18 @@ Partial Public Class ProcessEvaluation
                         cboRelations.Items.Clear()
                         For Each fld As RecipeToOutputField In listCurrentFields
                             Dim sOutputDisplay As String = pdproc.GetFieldDescriptionByTableAndField(fld.OutputTable, fld.OutputField)
-                            Dim sRecipeLowDisplay As String = pdproc.GetFieldDescriptionByTableAndField(fld.RecipeTable, fld.MaxRecipeField)
-                            Dim sRecipeHighDisplay As String = ""
+                            Dim sMaxRecipeDisplay As String = pdproc.GetFieldDescriptionByTableAndField(fld.RecipeTable, fld.MaxRecipeField)
+                            Dim sMinRecipeDisplay As String = ""
 
                             If fld.MinRecipeField <> "" Then
-                                sRecipeHighDisplay = pdproc.GetFieldDescriptionByTableAndField(fld.RecipeTable, fld.MinRecipeField)
+                                sMinRecipeDisplay = pdproc.GetFieldDescriptionByTableAndField(fld.RecipeTable, fld.MinRecipeField)
                             End If
 
                             ' The text is the output description, then in parentheses the
                             ' MaxRecipeField description, followed by " - " and the MinRecipeField
                             ' description when MinRecipeField is set. For example: "Diameter (Max
                             ' Dia - Min Dia)".
-                            Dim sDisplay As String = sOutputDisplay & " (" & sRecipeLowDisplay & IIf(sRecipeHighDisplay = "", "", " - " & sRecipeHighDisplay) & ")"
+                            Dim sDisplay As String = sOutputDisplay & " (" & sMaxRecipeDisplay & IIf(sMinRecipeDisplay = "", "", " - " & sMinRecipeDisplay) & ")"
                             cboRelations.Items.Add(New ObjectComboItem(sDisplay, fld))
                         Next
 
@@ -326,7 +326,6 @@ Partial Public Class ProcessEvaluation
                     SetupRBAR()
 
                     Try
-                        Dim XBar = dpSPC.XbarR
                         SetupXBAR()
                     Catch ex As Exception
                         Dim bm As New Bitmap(pnlXBar.Width, pnlXBar.Height)

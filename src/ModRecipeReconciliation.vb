@@ -21,11 +21,12 @@ Module ModRecipeReconciliation
         dim DT as BeltadorData.Table = nothing
         Dim dsrtf As dataset = nothing
         Dim ps As ProcessSystem = Nothing
-        Try
+        ' A failure ends the comparison rather than running it over part of the group; the
+        ' caller shows the error.
         For Each rgm As RecipeGroupMember In rg.Members
             DSys = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Systems(rgm.SystemGUID)
             ' These messages only report. Execution goes on, and the null is dereferenced on the
-            ' next use, which throws into the catch and ends the comparison.
+            ' next use, which throws and ends the comparison.
             if Dsys is Nothing then msgbox("Sys nothing")
             Dim p As BeltadorNeighborhood.Process = BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.Processes(rgm.ProcessGUID)
             If p Is Nothing Then MsgBox("p nothing")
@@ -43,11 +44,6 @@ Module ModRecipeReconciliation
                 If Not RecipesOverall.Contains(model) Then RecipesOverall.Add(model)
             Next
         Next
-        catch ex as Exception
-            ' A failure ends the comparison rather than running it over part of the group; the
-            ' caller shows the error.
-            Throw
-        End Try
 
         ' Each unordered pair is compared once, with j above i. Three systems give the pairs 0-1,
         ' 0-2 and 1-2. The first system of a pair is the master side and the second is the child

@@ -355,7 +355,7 @@ Public Class RecipeReconciliation
         lvModelsByStation.Columns.Clear()
 
         Dim intSystemCount As Integer = 0
-        Dim intFieldCount As Integer = 0
+        Dim intModelIndex As Integer = 0
 
         For Each strModel In lstAllModels
 
@@ -374,7 +374,7 @@ Public Class RecipeReconciliation
                 ' Columns are only built during the first model's pass, giving one column per
                 ' station in the order of Item4.Values. If lstAllModels is empty, the grid gets no
                 ' columns.
-                If intFieldCount = 0 Then
+                If intModelIndex = 0 Then
 
                     Dim cdh As New ColumnHeader
                     cdh.Text = sys.Display
@@ -401,10 +401,10 @@ Public Class RecipeReconciliation
                         End If
                     Else
 
-                        ' intFieldCount is the row index of the current model. The first station
+                        ' intModelIndex is the row index of the current model. The first station
                         ' in each pass adds exactly one row per model, so row N always belongs to
                         ' the Nth model in lstAllModels.
-                        lvModelsByStation.Items.Item(intFieldCount).SubItems.Add(strModel)
+                        lvModelsByStation.Items.Item(intModelIndex).SubItems.Add(strModel)
 
                     End If
 
@@ -425,7 +425,7 @@ Public Class RecipeReconciliation
 
                         ' A blank cell keeps later stations aligned under their own column
                         ' headers.
-                        lvModelsByStation.Items.Item(intFieldCount).SubItems.Add("")
+                        lvModelsByStation.Items.Item(intModelIndex).SubItems.Add("")
 
                     End If
 
@@ -436,7 +436,7 @@ Public Class RecipeReconciliation
                 intSystemCount += 1
 
             Next
-            intFieldCount += 1
+            intModelIndex += 1
         Next
 
         For i = 0 To lvModelsByStation.Columns.Count - 1

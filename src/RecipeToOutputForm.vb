@@ -42,7 +42,6 @@ Public Class RecipeToOutputForm
         End Sub
 
         Public Function OutputField(ByVal sFieldName As String, ByVal sOutputMapping As String) As BeltadorData.Field
-            Dim myReturnValue As New BeltadorData.Field()
 
             ' Each step takes the first matching row with (0), and the Name uniqueness in the
             ' schemas means there is at most one. When nothing matches, the (0) throws
@@ -60,9 +59,8 @@ Public Class RecipeToOutputForm
             ' Table_Id, like CIRCUIT_Id, RECIPE_Id and OUTPUTMAPPING_Id elsewhere, is not in the
             ' XML files. ADO.NET creates it when ReadXmlSchema maps a nested element to a child
             ' table, and ReadXml fills it so child rows point at their parent.
-            myReturnValue = New BeltadorData.Field(myRows(0))
 
-            Return myReturnValue
+            Return New BeltadorData.Field(myRows(0))
         End Function
     End Class
 
@@ -889,7 +887,6 @@ Public Class RecipeToOutputForm
     ''' "Low", even if both its other fields differ.
     ''' </summary>
     Private Function MappingIsOverlapped(ByVal sRecipeTable As String, ByVal sOutputTable As String, ByVal sOutputField As String, ByVal sMaxRecipe As String, ByVal sMinRecipe As String) As Boolean
-        Dim myReturnValue As Boolean = False
 
         For Each myOtherSystem As RecipeToOutputMappingSystem In BeltadorNeighborhood.BeltadorNeighborhood.GetInstance.RecipeToOutputSystems
             For Each myMap As RecipeToOutputField In myOtherSystem.Fields
@@ -901,7 +898,7 @@ Public Class RecipeToOutputForm
             Next
         Next
 
-        Return myReturnValue
+        Return False
     End Function
 
     ''' <summary>

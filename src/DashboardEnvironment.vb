@@ -168,7 +168,7 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("AutoCacheData").Value = chkAutoCache.Checked
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles chkSingleInstance.CheckedChanged
+    Private Sub chkSingleInstance_CheckedChanged(sender As Object, e As EventArgs) Handles chkSingleInstance.CheckedChanged
         If bFormChanging = True Then
             Return
         End If
@@ -182,7 +182,7 @@ Public Class DashboardEnvironment
         GetInstance.EnvironmentItems("LiveFPS").Value = fpsUpDown.Value
     End Sub
 
-    Private Sub CheckBox2_CheckedChanged(sender As Object, e As EventArgs) Handles chkIgnoreVersion.CheckedChanged
+    Private Sub chkIgnoreVersion_CheckedChanged(sender As Object, e As EventArgs) Handles chkIgnoreVersion.CheckedChanged
         If bFormChanging = True Then
             Return
         End If

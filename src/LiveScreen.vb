@@ -450,7 +450,7 @@ Public Class LiveScreen
         'Version format typical:  3.0.3214.12772
         If Monitor.TryEnter(_clientScreenLock) Then
             Try
-                Dim sCmd As String = String.Format("GET /READSCREEN?SIZE={0}x{1}&AssemblyVersion={2}", Math.Max(1, Me.Width), Math.Max(1, Me.Height), VersionString()) & vbCrLf & vbCrLf
+                Dim sCmd As String = String.Format("GET /READSCREEN?SIZE={0}x{1}&AssemblyVersion={2}", Math.Max(1, VNCPanel1.Width), Math.Max(1, VNCPanel1.Height), VersionString()) & vbCrLf & vbCrLf
                 Dim bCmd() As Byte = Encoding.UTF8.GetBytes(sCmd)
 
                 If clientScreen Is Nothing OrElse Not clientScreen.Connected Then

@@ -446,14 +446,20 @@ Public Class StationServer
     Private recording As Boolean
     Private ReadOnly frames As New List(Of Byte())
 
-    ''' <summary>The station's screen: its name, the time, the pointer and the last input it was sent, and whether it records, as PNG bytes.</summary>
+    ''' <summary>The station's screen: its name, the time, the pointer and the last input it was sent, and whether it records, as PNG bytes.
+    ''' It is scaled to fit the size asked, keeping its aspect, and centred with black bars beside it.</summary>
     Private Function RenderScreen(width As Integer, height As Integer) As Byte()
         Using bmp As New Bitmap(width, height), g = Graphics.FromImage(bmp), ms As New MemoryStream
-            g.Clear(Color.FromArgb(30, 60, 90))
-            Using f As New Font(FontFamily.GenericSansSerif, Math.Max(6, height / 10.0F), GraphicsUnit.Pixel)
+            Dim scale = Math.Min(width / SCREEN_WIDTH, height / SCREEN_HEIGHT)
+            Dim screen As New RectangleF(CSng((width - SCREEN_WIDTH * scale) / 2), CSng((height - SCREEN_HEIGHT * scale) / 2), CSng(SCREEN_WIDTH * scale), CSng(SCREEN_HEIGHT * scale))
+            g.Clear(Color.Black)
+            Using back As New SolidBrush(Color.FromArgb(30, 60, 90))
+                g.FillRectangle(back, screen)
+            End Using
+            Using f As New Font(FontFamily.GenericSansSerif, Math.Max(6, screen.Height / 10.0F), GraphicsUnit.Pixel)
                 Dim format As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-                g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss") & vbLf & lastInput & If(recording, vbLf & "REC", ""), f, Brushes.White, New RectangleF(0, 0, width, height), format)
-                g.FillEllipse(Brushes.Yellow, pointer.X * width \ SCREEN_WIDTH - 4, pointer.Y * height \ SCREEN_HEIGHT - 4, 8, 8)
+                g.DrawString(Name & vbLf & Now.ToString("HH:mm:ss") & vbLf & lastInput & If(recording, vbLf & "REC", ""), f, Brushes.White, screen, format)
+                g.FillEllipse(Brushes.Yellow, CSng(screen.X + pointer.X * scale - 4), CSng(screen.Y + pointer.Y * scale - 4), 8, 8)
             End Using
             bmp.Save(ms, ImageFormat.Png)
             Return ms.ToArray

@@ -32,18 +32,27 @@ Public Class LiveViewTests
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Open Live Screen").PerformClick()
         Dim live = form.MdiChildren.OfType(Of Global.DorviRio.LiveScreen).Single
+        Dim panel = Member(Of Control)(live, "VNCPanel1")
+        Assert.That(WaitFor(Function() panel.BackgroundImage IsNot Nothing), "the station's screen is shown")
+        ' A quarter of the way into the station's screen as it is shown: its blue across the frame's middle row and column, stretched to the panel.
+        ' The pointer goes there before Take Control, so that every move the program sends is from there.
+        Dim frame = CType(panel.BackgroundImage, Bitmap)
+        Dim blue = Function(x As Integer, y As Integer) frame.GetPixel(x, y).ToArgb = Color.FromArgb(30, 60, 90).ToArgb
+        Dim across = Enumerable.Range(0, frame.Width).Where(Function(x) blue(x, frame.Height \ 2)).ToList
+        Dim down = Enumerable.Range(0, frame.Height).Where(Function(y) blue(frame.Width \ 2, y)).ToList
+        Dim quarter As New Point(CInt((across.First * 3 + across.Last) / 4 * panel.Width / frame.Width), CInt((down.First * 3 + down.Last) / 4 * panel.Height / frame.Height))
+        Cursor.Position = panel.PointToScreen(quarter)
         Dim menu = Member(Of ContextMenuStrip)(live, "ContextMenuStrip1").Items.OfType(Of ToolStripMenuItem)
         SignIn("admin")
         menu.Single(Function(i) i.Text = "Take Control").PerformClick()
         live.GetType.GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(live, {New KeyEventArgs(Keys.A)})
         Dim requests = Function() If(File.Exists(Path.Combine(data, "Requests.log")), File.ReadAllText(Path.Combine(data, "Requests.log")), "")
         Assert.That(WaitFor(Function() requests().Contains("Key 65 UP")), "the key reaches the station")
-        Dim panel = Member(Of Control)(live, "VNCPanel1")
-        panel.BackgroundImage = New Bitmap(8, 6)
-        Cursor.Position = panel.PointToScreen(New Point(panel.Width \ 2, panel.Height \ 2))
-        Mouse(panel, "Move", MouseButtons.None, panel.Width \ 2, panel.Height \ 2)
-        Mouse(panel, "Down", MouseButtons.Left, panel.Width \ 2, panel.Height \ 2)
-        Assert.That(WaitFor(Function() requests().Contains("Mouse LEFT DOWN at 400,300")), "the pointer reaches the middle of the station's screen")
+        Mouse(panel, "Move", MouseButtons.None, quarter.X, quarter.Y)
+        Mouse(panel, "Down", MouseButtons.Left, quarter.X, quarter.Y)
+        Dim landed = Function() Text.RegularExpressions.Regex.Match(requests(), "LEFT DOWN at (\d+),(\d+)")
+        Assert.That(WaitFor(Function() landed().Success))
+        Assert.That({CInt(landed().Groups(1).Value), CInt(landed().Groups(2).Value)}, [Is].EqualTo({200, 150}).Within(2), "the pointer reaches a quarter of the station's screen")
 
         menu.Single(Function(i) i.Text = "Record Screen").PerformClick()
         Assert.That(requests(), Does.Contain("STARTRECORDING"))

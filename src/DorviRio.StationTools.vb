@@ -292,8 +292,8 @@ Partial Public Class DorviRio
 
         system = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem)
 
-        ' Only the Build number is compared, with a threshold of 4: "3.0.3" is refused and "3.0.4" passes.
-        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion).Build < 4) Then
+        ' The whole version is compared: "3.0.3" is refused, and "3.0.4" or "4.0.0" passes.
+        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion) < New System.Version(3, 0, 4)) Then
             MsgBox("Video is not supported before version 3.0.4")
             Return
         End If
@@ -345,8 +345,8 @@ Partial Public Class DorviRio
 
         system = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, BeltadorSystem)
 
-        ' Only the Build number is compared, with a threshold of 3.
-        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion).Build < 3) Then
+        ' The whole version is compared: "3.0.2" is refused, and "3.0.3" or "4.0.0" passes.
+        If (system.AssemblyVersion Is Nothing) OrElse (New System.Version(system.AssemblyVersion) < New System.Version(3, 0, 3)) Then
             MsgBox("File Drop is not supported before version 3.0.3")
             Return
         End If

@@ -328,7 +328,7 @@ Public Class LiveScreen
     Private Sub OpenConnection()
 
         Dim ver As String = dsSystem.AssemblyVersion
-        If ver Is Nothing OrElse New Version(ver).Build < 6 Then
+        If ver Is Nothing OrElse New Version(ver) < New Version(3, 0, 6) Then
             Monitor.Enter(_clientScreenLock)
             Try
                 Dim sCmd As String = String.Format("GET /READSCREEN?AutoPoll=250&AssemblyVersion={0}", VersionString()) & vbCrLf & vbCrLf
@@ -501,11 +501,11 @@ Public Class LiveScreen
         If Me.Width < 15 Or dsSystem.WorkingOffline Then Return
         Try
             Dim v As Object = GetVersion() 'change to object.  object v only used as version or string.  no need for specific types
-            If v.Build < 2 Then Exit Sub
+            If v < New Version(3, 0, 2) Then Exit Sub
 
             RequestScreen()
 
-            If v.Build < 6 AndAlso v.Build > 1 Then
+            If v < New Version(3, 0, 6) AndAlso v >= New Version(3, 0, 2) Then
                 Try
                     clientScreen.ReceiveBufferSize = 1131072
                     Dim sIncomming As String = "" 'stashed incomming message
@@ -535,7 +535,7 @@ Public Class LiveScreen
             End If
 
 
-            If v.Build >= 6 Then
+            If v >= New Version(3, 0, 6) Then
 
                 If Monitor.TryEnter(_clientScreenLock) Then 'this is important -- the client read needs to happen on a single thread at a time, otherwise the clientscreen could be acted upon concurrently, killing the screen flashing.
                     Try
@@ -594,7 +594,7 @@ Public Class LiveScreen
         Try
             Static sIncomming As String = ""
             Dim v As String = dsSystem.AssemblyVersion
-            If v Is Nothing OrElse New Version(v).Build < 6 Then
+            If v Is Nothing OrElse New Version(v) < New Version(3, 0, 6) Then
 
                 If clientScreen.Available > 0 Then
                     Dim bRead(clientScreen.Available - 1) As Byte 'this is the RAW image

@@ -27,13 +27,13 @@ Public Class LiveViewTests
 
     <Test>
     Public Sub LiveScreenTakesControlAndRecordsAndTheRecordingIsListed()
-        Dim data = StationData()
+        Dim data = StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Charger 1</Name><Version>4.0.0</Version></STATION>"))
         Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         MenuItem(form, "Systems", "Groupings", "Charger 1", "Open Live Screen").PerformClick()
         Dim live = form.MdiChildren.OfType(Of Global.DorviRio.LiveScreen).Single
         Dim panel = Member(Of Control)(live, "VNCPanel1")
-        Assert.That(WaitFor(Function() panel.BackgroundImage IsNot Nothing), "the station's screen is shown")
+        Assert.That(WaitFor(Function() panel.BackgroundImage IsNot Nothing), "a 4.0.0 station's screen is shown")
         ' A quarter of the way into the station's screen as it is shown: its blue across the frame's middle row and column, stretched to the panel.
         ' The pointer goes there before Take Control, so that every move the program sends is from there.
         Dim frame = CType(panel.BackgroundImage, Bitmap)

@@ -72,7 +72,10 @@ Public Class OutputDataTests
 
     <Test>
     Public Sub FileDropSendsTheDroppedFileAndAMissingVideoFileGivesTheMessage()
-        Dim data = StationData(Sub(d) File.WriteAllText(Path.Combine(d, "Configuration", "Empty.txt"), "old text"))
+        Dim data = StationData(Sub(d)
+                                   File.WriteAllText(Path.Combine(d, "Configuration", "Empty.txt"), "old text")
+                                   File.WriteAllText(Path.Combine(d, "Station.xml"), "<STATION><Name>Charger 1</Name><Version>4.0.0</Version></STATION>")
+                               End Sub)
         Dim form = StartOn(data)
         Assert.That(WaitFor(Function() GetInstance.Systems(0).Online))
         StationMenu(form, "Remote File Drop").PerformClick()
